@@ -1,0 +1,10 @@
+namespace resourcesGui.WelvidexLicenseWizard
+{
+    public enum BadConnectionOptions
+    {
+        /// <summary>
+        /// RetryConnection is 0, so the default value means retrying the connection.
+        /// </summary>
+        RetryConnection = 0, GenerateOfflineRequest = 1
+    };
+}

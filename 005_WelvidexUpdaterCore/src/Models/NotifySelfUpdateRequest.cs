@@ -1,0 +1,12 @@
+namespace Welvidex.Updater.Core.Models;
+
+using Attributes;
+
+[RequestType("notify-self-update")]
+internal class NotifySelfUpdateRequest : ServiceRequest
+{
+	public override string RequestType => Constants.NotifySelfUpdateRequestType;
+	public NotifySelfUpdateRequest(FullVersion clientVersion) : base(clientVersion)
+	{
+	}
+}

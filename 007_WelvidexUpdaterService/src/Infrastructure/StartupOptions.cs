@@ -1,0 +1,11 @@
+namespace Welvidex.Updater.Service.Infrastructure;
+
+internal sealed class StartupOptions
+{
+    public bool ShowManagerOnStartup { get; }
+
+    public StartupOptions(string[] args)
+    {
+        ShowManagerOnStartup = ShellStartupHelper.HasShowManagerOnStartupArg(args);
+    }
+}

@@ -1,0 +1,228 @@
+using Welvidex.Updater.Core.Enums;
+using Welvidex.Updater.Service.Services.Downloads;
+using Welvidex.Updater.Service.Services.Registration;
+using Microsoft.Extensions.Logging;
+
+namespace Welvidex.Updater.Service.Services;
+
+/// <summary>
+/// Handles state transitions when manual update policy mode changes.
+/// Determines what actions to take based on mode changes:
+/// - AutoDownloadAuto → ManualOnly: Remove AutoStart, cancel downloads
+/// - ManualOnly → AutoDownloadAuto: Restore AutoStart, trigger re-check
+/// - Startup: Apply policy for the current mode
+/// </summary>
+internal class ManualUpdatePolicyTransitionHandler
+{
+    private readonly ILogger<ManualUpdatePolicyTransitionHandler> _logger;
+    private readonly DownloadStateManager _downloadStateManager;
+    private readonly IUpdateDownloadManager _downloadManager;
+    private readonly ProductRegistryManager _registryManager;
+    private readonly IAutoStartManager _autoStartManager;
+    private Action<IEnumerable<Welvidex.Updater.Core.Models.ProductRegistration>>? _forceUpdateCheckCallback;
+
+    public ManualUpdatePolicyTransitionHandler(
+        ILogger<ManualUpdatePolicyTransitionHandler> logger,
+        DownloadStateManager downloadStateManager,
+        IUpdateDownloadManager downloadManager,
+        ProductRegistryManager registryManager,
+        IAutoStartManager autoStartManager)
+    {
+        _logger = logger;
+        _downloadStateManager = downloadStateManager;
+        _downloadManager = downloadManager;
+        _registryManager = registryManager;
+        _autoStartManager = autoStartManager;
+    }
+
+    /// <summary>
+    /// Sets the callback to invoke when an update check must be forced.
+    /// This callback triggers an immediate update check for products.
+    /// </summary>
+    internal void SetForceUpdateCheckCallback(Action<IEnumerable<Welvidex.Updater.Core.Models.ProductRegistration>> callback)
+    {
+        _forceUpdateCheckCallback = callback;
+    }
+
+    /// <summary>
+    /// Applies policy on startup.
+    /// - ManualOnly: remove AutoStart and cancel all downloads
+    /// - AutoDownloadAuto: reset downloads that are not ready to install back to Notified
+    /// </summary>
+    internal async Task ApplyPolicyOnStartupAsync(ManualUpdatePolicyMode policy)
+    {
+        if (policy == ManualUpdatePolicyMode.Disabled)
+        {
+            return; // No special startup handling needed
+        }
+
+        _logger.LogInformation("Applying manual update policy on startup: {Policy}", policy);
+
+        if (policy == ManualUpdatePolicyMode.ManualOnly)
+        {
+            _autoStartManager.RemoveAutoStart();
+        }
+
+        var allStates = await _downloadStateManager.GetAllStatesAsync();
+
+        if (policy == ManualUpdatePolicyMode.ManualOnly)
+        {
+            foreach (var downloadState in allStates)
+            {
+                await _downloadManager.CancelDownloadAsync(downloadState);
+            }
+        }
+        else if (policy == ManualUpdatePolicyMode.AutoDownloadAuto)
+        {
+            foreach (var state in allStates)
+            {
+                if (state.State == DownloadState.ReadyToInstall)
+                {
+                    continue;
+                }
+
+                await _downloadManager.ResetToNotifiedAsync(state);
+            }
+        }
+    }
+
+    /// <summary>
+    /// Handles policy mode change event.
+    /// </summary>
+    internal async Task HandlePolicyTransitionAsync(
+        ManualUpdatePolicyMode previousMode,
+        ManualUpdatePolicyMode newMode)
+    {
+        _logger.LogInformation(
+            "Manual update policy transition: {Previous} → {New}",
+            previousMode,
+            newMode);
+
+        try
+        {
+            // Case 1: Disabled → Enabled (either ManualOnly or AutoDownloadAuto)
+            if (previousMode == ManualUpdatePolicyMode.Disabled)
+            {
+                await OnPolicyEnabledAsync(newMode);
+            }
+            // Case 2: Enabled → Disabled
+            else if (newMode == ManualUpdatePolicyMode.Disabled)
+            {
+                await OnPolicyDisabledAsync(previousMode);
+            }
+            // Case 3: AutoDownloadAuto ↔ ManualOnly
+            else if (previousMode == ManualUpdatePolicyMode.AutoDownloadAuto &&
+                     newMode == ManualUpdatePolicyMode.ManualOnly)
+            {
+                await OnPolicyEscalatedAsync();
+            }
+            else if (previousMode == ManualUpdatePolicyMode.ManualOnly &&
+                     newMode == ManualUpdatePolicyMode.AutoDownloadAuto)
+            {
+                await OnPolicyDeescalatedAsync();
+            }
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(
+                ex,
+                "Error handling manual update policy transition {Previous} → {New}",
+                previousMode,
+                newMode);
+        }
+    }
+
+    /// <summary>
+    /// Handles Disabled → ManualOnly or Disabled → AutoDownloadAuto transition.
+    /// Stops active downloads, then resets (AutoDownloadAuto) or cancels (ManualOnly) every download state.
+    /// </summary>
+    private async Task OnPolicyEnabledAsync(
+        ManualUpdatePolicyMode newMode)
+    {
+        var allStates = (await _downloadStateManager.GetAllStatesAsync()).ToList();
+
+        await _downloadManager.StopActiveDownloadsAsync();
+
+        if (newMode == ManualUpdatePolicyMode.AutoDownloadAuto)
+        {
+            foreach (var state in allStates)
+            {
+                await _downloadManager.ResetToNotifiedAsync(state);
+            }
+        }
+        else if (newMode == ManualUpdatePolicyMode.ManualOnly)
+        {
+            foreach (var state in allStates)
+            {
+                await _downloadManager.CancelDownloadAsync(state);
+            }
+
+            _autoStartManager.RemoveAutoStart();
+        }
+    }
+
+    /// <summary>
+    /// Handles ManualOnly → Disabled or AutoDownloadAuto → Disabled transition.
+    /// Restores AutoStart, clears download states that are ready to install or whose file is missing,
+    /// and forces an update check for the affected products.
+    /// </summary>
+    private async Task OnPolicyDisabledAsync(ManualUpdatePolicyMode previousMode)
+    {
+        _autoStartManager.EnableAutoStart();
+
+        var allStates = (await _downloadStateManager.GetAllStatesAsync()).ToList();
+        var productsToRecheck = new List<string>();
+
+        foreach (var state in allStates)
+        {
+            if (state.State == DownloadState.ReadyToInstall ||
+                string.IsNullOrWhiteSpace(state.FilePath) ||
+                !File.Exists(state.FilePath))
+            {
+                await _downloadManager.ClearDownloadStateAsync(state.ProductName, state.ProductVersion);
+                productsToRecheck.Add(state.ProductName);
+            }
+        }
+
+        // If transitioning from ManualOnly to Disabled, force immediate update check
+        if (productsToRecheck.Count > 0 || previousMode == ManualUpdatePolicyMode.ManualOnly)
+        {
+            var productRegistrations = await _registryManager.GetManagedProductsAsync();
+            var registrationsToRecheck = previousMode == ManualUpdatePolicyMode.ManualOnly
+                ? productRegistrations  // All products in disabled mode
+                : productRegistrations.Where(p => productsToRecheck.Contains(p.ProductCode, StringComparer.OrdinalIgnoreCase));
+
+            _forceUpdateCheckCallback?.Invoke(registrationsToRecheck);
+        }
+    }
+
+    /// <summary>
+    /// Handles AutoDownloadAuto → ManualOnly transition.
+    /// Removes AutoStart, stops active downloads and cancels every download state.
+    /// </summary>
+    private async Task OnPolicyEscalatedAsync()
+    {
+        _autoStartManager.RemoveAutoStart();
+
+        var downloadStates = (await _downloadStateManager.GetAllStatesAsync()).ToList();
+
+        await _downloadManager.StopActiveDownloadsAsync();
+
+        foreach (var state in downloadStates)
+        {
+            await _downloadManager.CancelDownloadAsync(state);
+        }
+    }
+
+    /// <summary>
+    /// Handles ManualOnly → AutoDownloadAuto transition.
+    /// Restores AutoStart and forces an immediate update check to trigger automatic downloads.
+    /// </summary>
+    private async Task OnPolicyDeescalatedAsync()
+    {
+        _autoStartManager.EnableAutoStart();
+
+        var productRegistrations = await _registryManager.GetManagedProductsAsync();
+        _forceUpdateCheckCallback?.Invoke(productRegistrations);
+    }
+}

@@ -1,0 +1,64 @@
+using Welvidex.Updater.Core.Models;
+using Welvidex.Updater.Service.Services.Requests;
+using Welvidex.Updater.Translations;
+using Microsoft.Extensions.Logging;
+using System.Threading.Tasks;
+
+namespace Welvidex.Updater.Service.Services.Registration
+{
+    /// <summary>
+    /// Handler for processing product unregistration requests from UIs
+    /// </summary>
+    internal class UnregisterProductHandler : IRequestHandler<UnregisterProductRequest, ServiceResponse>
+    {
+        private readonly ILogger<UnregisterProductHandler> _logger;
+        private readonly ProductRegistrationService _registrationService;
+        private ITranslator StringTranslatorCs { get; }
+
+        /// <summary>
+        /// Constructor
+        /// </summary>
+        public UnregisterProductHandler(ILogger<UnregisterProductHandler> logger, ITranslator translator, ProductRegistrationService registrationService)
+        {
+            _logger = logger;
+            StringTranslatorCs = translator;
+            _registrationService = registrationService;
+        }
+
+        /// <summary>
+        /// Handle a UnregisterProductRequest
+        /// </summary>
+        public async Task<ServiceResponse> HandleAsync(UnregisterProductRequest request)
+        {
+            // Check request is not null 
+            if (request == null)
+            {
+                string msg = string.Empty;
+                StringTranslatorCs.Translate("Le paramètre request est null", "request parameter is null", 100, ref msg);
+                return new ServiceResponse
+                {
+                    RequestId = string.Empty,
+                    IsSuccess = false,
+                    Message = msg
+                };
+            }
+
+            // Request unregister query
+            var result = await _registrationService.UnregisterProductAsync(request.ProductCode, request.Version, request.Instance);
+            return new ServiceResponse
+            {
+                RequestId = request.RequestId,
+                IsSuccess = result.Success,
+                Message = result.Message
+            };
+        }
+
+        /// <summary>
+        /// Handle a generic request
+        /// </summary>
+        async Task<ServiceResponse> IRequestHandler.HandleAsync(ServiceRequest request)
+        {
+            return await HandleAsync((UnregisterProductRequest)request);
+        }
+    }
+}

@@ -1,0 +1,1462 @@
+using System.Collections.Concurrent;
+using System.Diagnostics;
+using System.IO;
+using System.Threading;
+using Welvidex.Updater.Core.Enums;
+using Welvidex.Updater.Core.Exceptions;
+using Welvidex.Updater.Core.Interfaces;
+using Welvidex.Updater.Core.Logging;
+using Welvidex.Updater.Core.Models;
+using Welvidex.Updater.Core.Notifications;
+using Welvidex.Updater.Core.Policies;
+using Welvidex.Updater.Core.Progress;
+using Welvidex.Updater.Gui.Interfaces;
+using Welvidex.Updater.Service.Infrastructure;
+using Welvidex.Updater.Service.Services.Downloads;
+using Welvidex.Updater.Service.Services.Installation;
+using Welvidex.Updater.Service.Services.Operations;
+using Welvidex.Updater.Service.Services.Requests;
+using Welvidex.Updater.Service.Services.Registration;
+using Welvidex.Updater.Translations;
+using Microsoft.Extensions.Hosting;
+using Microsoft.Extensions.Logging;
+using Microsoft.Win32;
+
+namespace Welvidex.Updater.Service.Services;
+
+/// <summary>
+/// Background service that periodically checks for software updates and downloads them if available.
+/// </summary>
+internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterService
+{
+    private ITranslator StringTranslatorCs { get; }
+
+    private static readonly TimeSpan MinimumTrayIconUpdateInterval = TimeSpan.FromMilliseconds(500);
+    private static readonly TimeSpan ForceCheckCooldown = TimeSpan.FromMinutes(20);
+    
+    // Operation key prefixes
+    private const string OperationKeyPrefix_Download = "download";
+    private const string OperationKeyPrefix_Install = "install";
+    
+    private DateTimeOffset _lastForceCheckTime = DateTimeOffset.MinValue;
+    
+    /// <summary>
+    /// Whether a force update check can be performed (respects cooldown)
+    /// </summary>
+    public bool CanForceUpdateCheck => DateTimeOffset.Now - _lastForceCheckTime >= ForceCheckCooldown;
+    
+    private readonly ILogger<UpdaterBackgroundService> _logger;
+    private readonly NamedPipeServer _namedPipeServer;
+    private readonly ProductRegistryManager _registryManager;
+    private readonly IUpdateDownloadManager _downloadManager;
+    private readonly DownloadStateManager _downloadStateManager;
+    private readonly IUpdateSkipPreferenceManager _skipPreferenceManager;
+    private readonly UpdateInstallationManager _installationManager;
+    private readonly ProductCleanupService _cleanupService;
+    private readonly IHttpClientFactory _httpClientFactory;
+    private readonly ILoggerFactory _loggerFactory;
+    private readonly IUserSettingsProvider _userSettingsProvider;
+    private readonly IAutoStartManager _autoStartManager;
+    private readonly IManualUpdatePolicyProvider _policyProvider;
+    private readonly ITrayIconService? _trayIconService;
+    private readonly INotificationService? _notificationService;
+    private readonly IDownloadProgressTracker _progressTracker;
+    private readonly IHostApplicationLifetime _hostLifetime;
+    private readonly SelfUpdateManager _selfUpdateManager;
+    private readonly ProductRegistrationService _registrationService;
+    private readonly StartupOptions _startupOptions;
+    private readonly ManualUpdatePolicyTransitionHandler _policyTransitionHandler;
+    private Timer? _cleanupTimer;
+    private DateTimeOffset _serviceStartTime;
+    internal ManualUpdatePolicyMode _lastKnownPolicy;
+    
+    // Track active operations for tray icon with their last update timestamps
+    private readonly Dictionary<string, TrayIconOperation> _activeOperations = new();
+    private readonly Dictionary<string, DateTimeOffset> _lastTrayIconUpdateTimes = new();
+    private readonly object _operationsLock = new();
+
+    public UpdaterBackgroundService(
+        ILogger<UpdaterBackgroundService> logger,
+        NamedPipeServer namedPipeServer,
+        ProductRegistryManager registryManager,
+        IUpdateDownloadManager downloadManager,
+        DownloadStateManager downloadStateManager,
+        IUpdateSkipPreferenceManager skipPreferenceManager,
+        UpdateInstallationManager installationManager,
+        ProductCleanupService cleanupService,
+        IHttpClientFactory httpClientFactory,
+        ILoggerFactory loggerFactory,
+        ITranslator translator,
+        IAutoStartManager autoStartManager,
+        IDownloadProgressTracker progressTracker,
+        IUserSettingsProvider userSettingsProvider,
+        IHostApplicationLifetime hostLifetime,
+        SelfUpdateManager selfUpdateManager,
+        ProductRegistrationService registrationService,
+        StartupOptions startupOptions,
+        IManualUpdatePolicyProvider policyProvider,
+        ITrayIconService? trayIconService = null,
+        INotificationService? notificationService = null)
+    {
+        _logger = logger;
+        _namedPipeServer = namedPipeServer;
+        _registryManager = registryManager;
+        _downloadManager = downloadManager;
+        _downloadStateManager = downloadStateManager;
+        _skipPreferenceManager = skipPreferenceManager;
+        _installationManager = installationManager;
+        _cleanupService = cleanupService;
+        _httpClientFactory = httpClientFactory;
+        _loggerFactory = loggerFactory;
+        StringTranslatorCs = translator;
+        _autoStartManager = autoStartManager;
+        _progressTracker = progressTracker;
+        _userSettingsProvider = userSettingsProvider;
+        _hostLifetime = hostLifetime;
+        _selfUpdateManager = selfUpdateManager;
+        _registrationService = registrationService;
+        _startupOptions = startupOptions;
+        _policyProvider = policyProvider;
+        _trayIconService = trayIconService;
+        _notificationService = notificationService;
+
+        _policyTransitionHandler = new ManualUpdatePolicyTransitionHandler(
+            loggerFactory.CreateLogger<ManualUpdatePolicyTransitionHandler>(),
+            downloadStateManager,
+            downloadManager,
+            registryManager,
+            autoStartManager);
+
+        _policyTransitionHandler.OnForceUpdateCheckNeeded = ForceUpdateCheckForProducts;
+
+        _policyProvider.PolicyChanged += OnPolicyChanged;
+    }
+
+    protected override async Task ExecuteAsync(CancellationToken stoppingToken)
+    {
+        _logger.LogInformation("UpdaterBackgroundService is starting.");
+
+        try
+        {
+            _namedPipeServer.InstallationLock = InstallationLock.Instance;
+            _namedPipeServer.OnInstallationCompleted = async evt =>
+            {
+                if (!await _registryManager.RemoveProductRegistrationAsync(evt.ProductName))
+                {
+                    _logger.LogWarning(
+                        "[{ProductName}] Failed to remove installation registration after installation completion",
+                        evt.ProductName);
+                }
+            };
+            _namedPipeServer.PolicyOverride = _policyTransitionHandler;
+            _namedPipeServer.OnForceCheckTriggered = (registration) =>
+            {
+                if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.Auto)
+                {
+                    _logger.LogInformation("[{ProductName}] ForceCheckTriggered - keeping pending downloads (Auto policy)", registration.ProductName);
+                    return;
+                }
+
+                // Run fire-and-forget to avoid blocking the NamedPipeServer event loop.
+                _ = Task.Run(async () =>
+                {
+                    // Non-Auto policies: clear to allow fresh start
+                    await _downloadStateManager.ClearPendingAsync(registration.ProductName);
+                    _logger.LogInformation("[{ProductName}] ForceCheckTriggered - cleared pending downloads (Manual policy)", DebugInfo.GetProductName(registration));
+
+                    await _namedPipeServer.TriggerProductIfMonitoredAsync(registration, stoppingToken);
+                });
+            };
+
+            await Task.Run(() => _namedPipeServer.StartAsync(stoppingToken));
+            _logger.LogInformation("NamedPipeServer started and ready to accept connections.");
+
+            await RestoreActiveOperationsAsync();
+        }
+        catch (OperationCanceledException)
+        {
+            return;
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Failed to start NamedPipeServer. Service cannot function without IPC capability.");
+            throw;
+        }
+
+        await CheckForPendingInstallationsAsync();
+
+        _serviceStartTime = DateTimeOffset.Now;
+
+        await CheckForPendingInstallationsAsync();
+        await CleanupObsoleteOperationsAsync();
+        await CleanupObsoleteRegistrationsAsync();
+
+        _cleanupTimer = new Timer(
+            async state => await CleanupObsoleteOperationsAsync(),
+            state: null,
+            dueTime: TimeSpan.FromHours(1),
+            period: TimeSpan.FromHours(1));
+
+        // Always do an initial check when service starts (once per 24h) regardless of policy
+        await PerformPeriodicUpdateChecksAsync();
+    }
+
+    /// <summary>
+    /// Triggers an immediate check for the specified product, bypassing the once-per-24h limit.
+    /// Used when user manually triggers a reset/reinstall from the tray icon double-click.
+    /// </summary>
+    public async Task TriggerUpdateCheckAsync(ProductRegistration registration)
+    {
+        _logger.LogInformation("[{ProductName}] TriggerUpdateCheckAsync called - forcing download regardless of policy or last check time",
+            DebugInfo.GetProductName(registration));
+
+        // Fire-and-forget to avoid blocking the NamedPipeServer event loop.
+        _ = Task.Run(async () =>
+        {
+            // Clear pending downloads only for non-Auto policies
+            // With Auto policy, the NEW version check or the triggered download will clear it
+            if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.Auto)
+            {
+                _logger.LogInformation("[{ProductName}] Force check: keeping pending downloads (Auto policy)", 
+                    registration.ProductName);
+            }
+            else
+            {
+                // Non-Auto policies: clear to allow fresh start
+                _logger.LogInformation("[{ProductName}] Force check: clearing pending downloads (Manual policy)", 
+                    registration.ProductName);
+                await _downloadStateManager.ClearPendingAsync(registration.ProductName);
+            }
+            
+            // Continue with normal flow
+            await _namedPipeServer.TriggerProductIfMonitoredAsync(registration, CancellationToken.None);
+        });
+    }
+
+    /// <summary>
+    /// Triggers an immediate installation for a product from the tray icon context menu.
+    /// Downloads the update if needed, then installs it.
+    /// </summary>
+    public async Task TriggerInstallationAsync(string productName, FullVersion currentVersion, FullVersion targetVersion)
+    {
+        _logger.LogInformation("[{ProductName}] TriggerInstallationAsync called - installing version {Version}", 
+            productName, targetVersion);
+
+        try
+        {
+            // The UI already checked and got the version from server
+            // Now we need to download if not already pending, then install
+            
+            var pendingOps = await _downloadStateManager.GetPendingDownloadAsync(productName);
+            
+            // Check for orphaned installation (ReadyToInstall but system changed)
+            if (pendingOps.HasValue && 
+                pendingOps.Value.status.IsReadyToInstall() && 
+                pendingOps.Value.targetVersion == targetVersion)
+            {
+                var isSystemChanged = await _downloadManager.HasSystemChangedSinceDownloadAsync(productName);
+                
+                if (isSystemChanged)
+                {
+                    _logger.LogInformation("[{ProductName}] Orphaned installation detected (version {Version}, system changed). Re-downloading to get fresh files.", 
+                        productName, targetVersion);
+                    
+                    await _downloadStateManager.ClearPendingAsync(productName);
+                    await _downloadManager.ClearDownloadedUpdateAsync(productName);
+                    pendingOps = null;
+                }
+            }
+            
+            var downloadKey = $"{OperationKeyPrefix_Download}_{productName}_{targetVersion.ToPartialVersion()}";
+            var installKey = $"{OperationKeyPrefix_Install}_{productName}_{targetVersion.ToPartialVersion()}";
+            
+            // If not already downloaded and ready, download first
+            if (!pendingOps.HasValue || !pendingOps.Value.status.IsReadyToInstall() || pendingOps.Value.targetVersion != targetVersion)
+            {
+                _logger.LogInformation("[{ProductName}] Update needs download before installation", productName);
+                
+                // Track download operation
+                AddOrUpdateOperation(downloadKey, TrayIconOperation.ForDownloading(productName, targetVersion, 0), forceUpdate: true);
+                
+                // Download the update
+                var downloadResult = await DownloadUpdateAsync(productName, currentVersion, targetVersion);
+                
+                // Remove download operation
+                RemoveOperation(downloadKey);
+                
+                // Check download completion
+                if (!downloadResult.status.IsFile())
+                {
+                    _logger.LogWarning("[{ProductName}] Download incomplete, cannot install: {Status}", productName, downloadResult.status);
+                    SafeUpdateTrayIconStatus(TrayIconStatus.Error, productName);
+                    throw new OperationCanceledException($"Download was not completed: {downloadResult.status}");
+                }
+                
+                pendingOps = downloadResult;
+                _logger.LogInformation("[{ProductName}] Download completed, proceeding to installation", productName);
+            }
+            
+            // Now install - track installation operation
+            AddOrUpdateOperation(installKey, TrayIconOperation.ForInstalling(productName, targetVersion, null, DateTimeOffset.Now), forceUpdate: true);
+            
+            var updateResult = await InstallUpdateAsync(productName, currentVersion, targetVersion);
+            
+            // Remove installation operation
+            RemoveOperation(installKey);
+            
+            if (updateResult.status == UpdateStatus.LockNotAcquired)
+            {
+                _logger.LogWarning("[{ProductName}] Installation could not proceed: {Reason}", productName, updateResult.errorMessage);
+                SafeUpdateTrayIconStatus(TrayIconStatus.Normal, productName);
+                return;
+            }
+            
+            if (updateResult.status != UpdateStatus.UpdateInstalled)
+            {
+                _logger.LogError("[{ProductName}] Installation failed: {Status}", productName, updateResult.status);
+                
+                var errorInfo = new UpdateErrorInfo
+                {
+                    ProductName = productName,
+                    FromVersion = currentVersion,
+                    ToVersion = targetVersion,
+                    ErrorStatus = updateResult.status,
+                    ErrorMessage = updateResult.errorMessage
+                };
+                
+                await SendUpdateAvailableNotificationAsync(productName);
+                SafeUpdateTrayIconStatus(TrayIconStatus.Error, productName);
+                
+                throw new UpdateInstallationException(updateResult.status, errorInfo);
+            }
+            
+            _logger.LogInformation("[{ProductName}] Installation completed successfully", productName);
+            SafeUpdateTrayIconStatus(TrayIconStatus.Normal, productName);
+        }
+        catch (Exception ex) when (ex is not UpdateInstallationException)
+        {
+            _logger.LogError(ex, "[{ProductName}] Error during installation trigger", productName);
+            SafeUpdateTrayIconStatus(TrayIconStatus.Error, productName);
+            
+            throw new UpdateInstallationException(UpdateStatus.UnknownError, ex, new UpdateErrorInfo
+            {
+                ProductName = productName,
+                FromVersion = currentVersion,
+                ToVersion = targetVersion,
+                ErrorStatus = UpdateStatus.UnknownError,
+                ErrorMessage = $"Installation trigger failed: {ex.Message}",
+                StackTrace = ex.StackTrace,
+                ExceptionDetails = ex.Message
+            });
+        }
+    }
+
+    /// <summary>
+    /// Defers an update installation to the next application launch.
+    /// </summary>
+    public async Task DeferUpdateAsync(string productName, FullVersion currentVersion, FullVersion targetVersion)
+    {
+        _logger.LogDebug("[{ProductName}] DeferUpdateAsync called - marking update for deferred installation",
+            productName);
+
+        var pendingOps = await _downloadStateManager.GetPendingDownloadAsync(productName);
+        
+        if (pendingOps.HasValue)
+        {
+            // Mark as deferred until closed for next launch installation
+            var updatedOps = pendingOps.Value.WithStatus(PendingUpdateStatus.ReadyToInstallDeferredUntilClosed);
+            await _downloadStateManager.AddOrUpdatePendingAsync(updatedOps);
+            
+            await _downloadStateManager.AddVetoedVersionAsync(productName, targetVersion);
+            
+            _logger.LogInformation("[{ProductName}] Update for version {Version} deferred successfully - from now on, the update will be installed at the next launch of the product",
+                productName, targetVersion);
+        }
+        else
+        {
+            _logger.LogWarning("[{ProductName}] No pending download found to defer for version {Version} - no action taken",
+                productName, targetVersion);
+        }
+    }
+
+    /// <summary>
+    /// Marks a specific build version as skipped.
+    /// </summary>
+    public async Task SkipBuildAsync(string productName, FullVersion currentVersion, FullVersion targetVersion)
+    {
+        _logger.LogInformation("[{ProductName}] SkipBuildAsync called - marking version {Version} as skipped",
+            productName, targetVersion);
+
+        try
+        {
+            // Add to veto list
+            await _downloadStateManager.AddVetoedVersionAsync(productName, targetVersion);
+            
+            // Clear pending downloads for this version
+            var pendingOps = await _downloadStateManager.GetPendingDownloadAsync(productName);
+            if (pendingOps.HasValue && pendingOps.Value.targetVersion == targetVersion)
+            {
+                await _downloadStateManager.ClearPendingAsync(productName);
+                _logger.LogDebug("[{ProductName}] Cleared pending download for skipped version {Version}",
+                    productName, targetVersion);
+            }
+
+            _logger.LogInformation("[{ProductName}] Version {Version} successfully marked as skipped",
+                productName, targetVersion);
+
+            try
+            {
+                await _notificationService!.ShowNotificationAsync(
+                    StringTranslatorCs["UpdaterNotifications.BuildSkipped.Title"],
+                    string.Format(StringTranslatorCs["UpdaterNotifications.BuildSkipped.Message"], productName, targetVersion),
+                    NotificationType.Information);
+            }
+            catch (Exception notifEx)
+            {
+                _logger.LogWarning(notifEx, "[{ProductName}] Failed to send skip notification", productName);
+            }
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "[{ProductName}] Error during skip version operation for version {Version}",
+                productName, targetVersion);
+        }
+    }
+
+    /// <summary>
+    /// Adds a product to the never-update list (Accio ignores it permanently).
+    /// </summary>
+    public async Task NeverUpdateProductAsync(string productName, FullVersion currentVersion)
+    {
+        _logger.LogInformation("[{ProductName}] NeverUpdateProductAsync called - adding product to permanent skip list",
+            productName);
+
+        try
+        {
+            // Add product to never-update list
+            await _skipPreferenceManager.AddSkippedProductAsync(productName);
+
+            _logger.LogInformation("[{ProductName}] Product successfully added to never-update list",
+                productName);
+
+            // Notify via tray icon
+            try
+            {
+                await _notificationService!.ShowNotificationAsync(
+                    StringTranslatorCs["UpdaterNotifications.ProductSkipped.Title"],
+                    string.Format(StringTranslatorCs["UpdaterNotifications.ProductSkipped.Message"], productName),
+                    NotificationType.Information);
+            }
+            catch (Exception notifEx)
+            {
+                _logger.LogWarning(notifEx, "[{ProductName}] Failed to send skip groups notification", productName);
+            }
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "[{ProductName}] Error adding product to never-update list",
+                productName);
+        }
+    }
+
+    /// <summary>
+    /// Checks if the updater can safely exit without interrupting update operations.
+    /// </summary>
+    public bool CanExitSafely()
+    {
+        lock (_operationsLock)
+        {
+            // CanExitSafely returns true if no installation is in progress
+            // Downloading operations don't prevent exit since they're cancellable
+            return !_activeOperations.Values.Any(o => o.Status == TrayIconStatus.Installing);
+        }
+    }
+
+    /// <summary>
+    /// Requests the updater to exit safely, stopping downloads if in progress.
+    /// </summary>
+    public async Task RequestExitAsync()
+    {
+        _logger.LogInformation("UpdaterBackgroundService.RequestExitAsync called - requesting safe shutdown");
+
+        try
+        {
+            // Stop accepting new operations
+            // The actual service shutdown is handled by calling Dispose() in TrayIconService
+            
+            _logger.LogInformation("UpdaterBackgroundService exit request processed - ready to shutdown");
+
+            // Give a brief moment for cleanup to start
+            await Task.Delay(TimeSpan.FromMilliseconds(100));
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Error processing exit request");
+            throw;
+        }
+    }
+    
+    /// <summary>
+    /// Forces an immediate update check for all monitored products, bypassing the 24h window.
+    /// </summary>
+    /// <returns>True if check was initiated, false if cooldown is still active</returns>
+    public async Task<bool> ForceUpdateCheckAsync()
+    {
+        if (!CanForceUpdateCheck)
+        {
+            _logger.LogInformation("Force update check blocked - cooldown active");
+            return false;
+        }
+        
+        _logger.LogInformation("ForceUpdateCheckAsync called - triggering immediate check for all monitored products");
+        _lastForceCheckTime = DateTimeOffset.Now;
+
+        try
+        {
+            // Clear pending downloads only for non-Auto policies
+            // With Auto policy, the NEW version check will handle clearing if needed
+            if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.Auto)
+            {
+                _logger.LogInformation("Force check: keeping pending downloads (Auto policy)");
+            }
+            else
+            {
+                // Non-Auto policies: clear to allow fresh start
+                _logger.LogInformation("Force check: clearing pending downloads (Manual policy)");
+                await _downloadStateManager.ClearPendingAsync();
+            }
+
+            // Get all monitored products from registry
+            var registrations = await _registryManager.GetRegisteredProductsAsync();
+            var productList = registrations.ToList();
+            
+            if (productList.Count == 0)
+            {
+                _logger.LogInformation("No monitored products found for force check");
+                return true;
+            }
+            
+            _logger.LogInformation("Force checking {Count} products (excluding skipped)", productList.Count);
+            
+            // Trigger immediate check for each product, bypassing the 24-hour limit
+            await CheckUpdatesForRegistrationsAsync(productList, forceCheck: true);
+            
+            _logger.LogInformation("Force check completed for all monitored products");
+            return true; // Check was performed
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Error during force update check on products");
+            return false;
+        }
+    }
+
+    /// <summary>
+    /// Checks for available updates for the specified product and version.
+    /// </summary>
+    /// <remarks>
+    /// Returns information about available updates, including compatibility warnings if applicable.
+    /// </remarks>
+    private async Task<UpdateInfo> CheckForUpdatesAsync(string productName, FullVersion currentVersion, UpdateStrategy updateStrategy = UpdateStrategy.General)
+    {
+        _logger.LogInformation("[{ProductName}] Checking for updates for version {CurrentVersion} with strategy {UpdateStrategy}",
+            productName, currentVersion, updateStrategy);
+
+        UpdateService? updateService = null;
+        try
+        {
+            updateService = new UpdateService(_loggerFactory.CreateLogger<UpdateService>(), _httpClientFactory, progressTracker: _progressTracker);
+
+            var updateCheckResult = await updateService.CheckForUpdateAsync(productName, currentVersion, updateStrategy: updateStrategy);
+            return updateCheckResult;
+        }
+        finally
+        {
+            updateService?.Dispose();
+        }
+    }
+
+    /// <summary>
+    /// Installs an update for the specified product and version, using a shared lock for safety.
+    /// </summary>
+    private async Task<UpdateResult> InstallUpdateAsync(string productName, FullVersion version, FullVersion targetVersion)
+    {
+        _logger.LogInformation("[{ProductName}] Installing update for version {Version}", productName, version);
+
+        var updateInstaller = new UpdateManager(
+            _loggerFactory.CreateLogger<UpdateManager>(),
+            _httpClientFactory,
+            InstallationLock.Instance,
+            _progressTracker,
+            _downloadManager,
+            _installationManager);
+
+        var updateResult = await updateInstaller.InstallUpdateAsync(productName, version, targetVersion);
+
+        if (updateResult.status == UpdateStatus.UpdateInstalled)
+        {
+            await _skipPreferenceManager.RemoveSkippedProductAsync(productName);
+            var pendingOps = await _downloadStateManager.GetPendingDownloadAsync(productName);
+            if (pendingOps.HasValue && pendingOps.Value.targetVersion == targetVersion)
+                await _downloadStateManager.MarkAsInstalledAsync(productName);
+        }
+
+        _logger.LogInformation("[{ProductName}] Update installation completed with status: {Status}", productName, updateResult.status);
+        return updateResult;
+    }
+
+    /// <summary>
+    /// Checks and processes any pending update actions from Pipe.
+    /// </summary>
+    /// <remarks>
+    /// This method examines pending downloads and installs/applies
+    /// them based on product state and update policies.
+    /// </remarks>
+    private async Task CheckForPendingInstallationsAsync()
+    {
+        _logger.LogDebug("Checking for pending update actions.");
+
+        var allPending = await _downloadStateManager.GetAllPendingDownloadsAsync();
+
+        if (!allPending.Any())
+        {
+            _logger.LogDebug("No pending updates found.");
+            return;
+        }
+
+        foreach (var pendingUpdateOps in allPending.Where(o => o.status != PendingUpdateStatus.ReadyToInstallDeferredUntilClosed))
+        {
+            var pendingStr = pendingUpdateOps.ToString();
+            _logger.LogDebug("Checking pending update {Details}", pendingStr);
+
+            // Verify that the pending update is still valid.
+            // First, get current installed version to determine if update is still needed
+            var currentVersion = await _registrationService.GetLocalInstalledVersionAsync(pendingUpdateOps.productName, StringTranslatorCs);
+            
+            var (reason, isStillValid) = pendingUpdateOps.CheckIfStillValid(currentVersion);
+
+            if (!isStillValid)
+            {
+                _logger.LogInformation("Pending update for {ProductName} ({FilePath}): {Reason}",
+                    pendingUpdateOps.productName, pendingUpdateOps.filePath, reason);
+                
+                await _downloadStateManager.ClearPendingAsync(pendingUpdateOps.productName);
+                continue;
+            }
+
+            // Only proceed with installation if policy allows it automatically
+            var shouldInstallUpdate = pendingUpdateOps.status.IsReadyToInstall() &&
+                                     this._policyProvider.ManualUpdatePolicyMode != ManualUpdatePolicyMode.NeverAutoInstall &&
+                                     this._policyProvider.ManualUpdatePolicyMode != ManualUpdatePolicyMode.FirstLaunch &&
+                                     !_startupOptions.IsLaunchedByUser;
+
+            if (shouldInstallUpdate)
+            {
+                _logger.LogInformation("Update {OperationId} is ready to install and policy allows, attempting update application.",
+                    pendingStr);
+                
+                try
+                {
+                    var result = await _installationManager.InstallUpdateFromPendingAsync(pendingUpdateOps);
+                    _logger.LogInformation("Update {OperationId} completed with status {Status}",
+                        pendingStr, result.status);
+
+                    if (result.status == UpdateStatus.UpdateInstalled)
+                    {
+                        await InstallationLock.Instance.ReleaseAsync();
+                        _ = Task.Run(async () =>
+                        {
+                            try
+                            {
+                                await Task.Delay(TimeSpan.FromSeconds(10));
+                                await InstallationLock.Instance.ClearAsync();
+                            }
+                            catch (Exception clearEx)
+                            {
+                                _logger.LogError(clearEx, "Failed to clear installation lock after post-install delay");
+                            }
+                        });
+                    }
+                    else
+                    {
+                        await InstallationLock.Instance.ReleaseAsync();
+                        if (result.status != UpdateStatus.LockNotAcquired)
+                            await InstallationLock.Instance.ClearAsync();
+                    }
+                }
+                catch (Exception ex)
+                {
+                    _logger.LogError(ex, "Unhandled exception during startup installation {OperationId}", pendingStr);
+                    await InstallationLock.Instance.ReleaseAsync();
+                    await InstallationLock.Instance.ClearAsync();
+                }
+            }
+            else
+            {
+                if (pendingUpdateOps.status.IsReadyToInstall())
+                    _logger.LogInformation("Update {OperationId} is ready but policy ({Policy}, user started: {UserStarted}) prevents automatic installation.",
+                        pendingStr, this._policyProvider.ManualUpdatePolicyMode, _startupOptions.IsLaunchedByUser);
+            }
+        }
+    }
+
+    /// <summary>
+    /// Performs periodic update checks on a set schedule or at startup.
+    /// This method handles checking for updates in the background.
+    /// </summary>
+    private async Task PerformPeriodicUpdateChecksAsync()
+    {
+        var registrations = await _registryManager.GetRegisteredProductsAsync();
+
+        if (!registrations.Any())
+        {
+            _logger.LogWarning("No registered products found.");
+        }
+        
+        _logger.LogDebug("Found {Count} product registrations.", registrations.Count());
+        await CheckUpdatesForRegistrationsAsync(registrations);
+    }
+
+    private static int GetUpdateCheckPriority(ProductRegistration product)
+    {
+        // Prioritize Gestion products
+        if (product.ProductName.Contains("Gestion"))
+            return 0; // Highest priority
+        
+        // Then other products that haven't been updated recently
+        if (!(product.LastUpdateAttempt.HasValue && DateTimeOffset.Now - product.LastUpdateAttempt.Value < TimeSpan.FromHours(6)))
+            return 1; // Medium priority
+        
+        // Recently checked products last
+        return 2; // Lowest priority
+    }
+
+    /// <summary>
+    /// Handles policy changes detected by the policy provider.
+    /// </summary>
+    private void OnPolicyChanged(object? sender, PolicyChangedEventArgs e)
+    {
+        _ = Task.Run(async () =>
+        {
+            _logger.LogInformation("Policy changed from {OldMode} to {NewMode} (source: {Source})",
+                e.PreviousMode, e.NewMode, e.Source);
+
+            if (e.NewMode == ManualUpdatePolicyMode.Auto && e.PreviousMode == ManualUpdatePolicyMode.NeverAutoInstall)
+            {
+                var preserveMode = await LoadOriginalPolicyFromBackupAsync();
+                if (preserveMode != ManualUpdatePolicyMode.Unknown)
+                {
+                    await SavePolicyModeAsync(preserveMode);
+                    _logger.LogInformation("Policy updated: restoring original PolicyMode={PolicyMode}, EnableAutoUpdate=true",
+                        preserveMode);
+                }
+                else
+                {
+                    await SavePolicyModeAsync(e.NewMode);
+                }
+            }
+            else
+            {
+                await SavePolicyModeAsync(e.NewMode);
+            }
+
+            await _policyTransitionHandler.OnPolicyChangedAsync(e);
+        });
+    }
+
+    private async Task SavePolicyModeAsync(ManualUpdatePolicyMode mode)
+    {
+        try
+        {
+            using var key = Registry.CurrentUser.CreateSubKey(
+                $"{RegistryPaths.AccioManagement}\\{RegistryValues.GlobalEntryName}");
+
+            if (key == null)
+            {
+                _logger.LogError("Failed to open AccioManagement registry key for writing");
+                return;
+            }
+
+            key.SetValue(RegistryValues.PolicyModeName, mode.ToString());
+            _logger.LogInformation("PolicyMode saved to Registry: {Mode}", mode);
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Error saving PolicyMode to Registry");
+        }
+    }
+
+    private void ForceUpdateCheckForProducts(IEnumerable<ProductRegistration> products)
+    {
+        _ = Task.Run(async () =>
+        {
+            await CheckUpdatesForRegistrationsAsync(products);
+        });
+    }
+    
+    private async Task CheckUpdatesForRegistrationsAsync(IEnumerable<ProductRegistration> registrations, bool forceCheck = false)
+    {
+        // Filter out products in never-update list
+        var productsToCheck = new List<ProductRegistration>();
+        foreach (var product in registrations)
+        {
+            if (await _skipPreferenceManager.ShouldSkipProductAsync(product.ProductName))
+            {
+                _logger.LogInformation("[{ProductName}] Skipping: product is in never-update list",
+                    product.ProductName);
+                continue;
+            }
+            productsToCheck.Add(product);
+        }
+
+        if (productsToCheck.Count == 0)
+        {
+            _logger.LogInformation("No products to check for updates (all filtered out)");
+            return;
+        }
+
+        // Clean up obsolete products and skipped versions before checking updates
+        await _cleanupService.CleanupObsoleteProductsAndSkippedVersionsAsync(productsToCheck);
+
+        // Sort products by priority: Gestion products first, then by last check time
+        var orderedRegistrations = productsToCheck
+            .OrderBy(p => GetUpdateCheckPriority(p))
+            .ThenBy(p => p.LastUpdateAttempt ?? DateTimeOffset.MinValue)
+            .ToList();
+
+        _logger.LogDebug("Processing {Count} products in priority order", orderedRegistrations.Count);
+        
+        // Add checking operations for each product
+        var checkingOperationKeys = new HashSet<string>();
+        foreach (var product in orderedRegistrations)
+        {
+            var checkKey = $"check_{product.ProductName}";
+            checkingOperationKeys.Add(checkKey);
+            AddOrUpdateOperation(checkKey, TrayIconOperation.ForChecking(product.ProductName));
+        }
+
+        try
+        {
+            // Process products
+            foreach (var product in orderedRegistrations)
+            {
+                _selfUpdateManager.CheckAndDownloadUpdateIfNeededAsync(product, forceCheck);
+                // Perform the update check sequentially instead of in parallel
+                var updateResult = await CheckAndDownloadUpdateForProductAsync(product);
+                
+                if (updateResult == true)
+                {
+                    _logger.LogDebug("Checking for updates for product {ProductName} completed.", DebugInfo.GetProductName(product));
+                }
+                else
+                {
+                    _logger.LogDebug("Checking for updates for product {ProductName} failed.", DebugInfo.GetProductName(product));
+                }
+            }
+
+            // Update tray icon with verified updates
+            await UpdateTrayIconForVerifiedDownloadsAsync();
+        }
+        finally
+        {
+            // Clean up checking operations
+            lock (_operationsLock)
+            {
+                foreach (var key in checkingOperationKeys)
+                {
+                    _activeOperations.Remove(key);
+                }
+            }
+        }
+    }
+
+    /// <summary>
+    /// Determines if a product should be checked for updates based on last check time and product state.
+    /// Checks every 24 hours regardless of update policy (policy only handles approval/installation).
+    /// </summary>
+    private async Task<bool> ShouldCheckForUpdate(ProductRegistration product)
+    {
+        var now = DateTimeOffset.Now;
+        var timeSinceLastCheck = now - product.LastUpdateAttempt;
+
+        // Always check if never checked before
+        if (timeSinceLastCheck == null)
+        {
+            _logger.LogDebug("[{ProductName}] Should check for update - product has never been checked", product.ProductName);
+            return true;
+        }
+
+        // Check once per 24 hours regardless of policy
+        // The policy determines if found updates are approved/installed, not whether we check
+        var shouldCheck = timeSinceLastCheck >= TimeSpan.FromHours(24);
+        
+        if (shouldCheck)
+        {
+            _logger.LogDebug("[{ProductName}] Should check for update - 24 hours have passed since last check", product.ProductName);
+        }
+        else
+        {
+            _logger.LogDebug("[{ProductName}] Should check for update - {TimeSinceLastCheck} hours since last check (checking every 24h)",
+                product.ProductName, timeSinceLastCheck.Value.TotalHours.ToString("F1"));
+        }
+
+        return shouldCheck;
+    }
+
+    /// <summary>
+    /// Performs update check and download for a single product without installation.
+    /// Only downloads updates; installation occurs on next product launch via NamedPipeServer.
+    /// </summary>
+    private async Task<bool?> CheckAndDownloadUpdateForProductAsync(ProductRegistration product)
+    {
+        try
+        {
+            // NeverAutoInstall policy restricts all automatic operations
+            if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.NeverAutoInstall)
+            {
+                _logger.LogDebug("[{ProductName}] Manual update policy prevents automatic checking/downloading",
+                    product.ProductName);
+
+                return true;
+            }
+
+            // Check with last 24 hour limit
+            var shouldCheck = await ShouldCheckForUpdate(product);
+            if (!shouldCheck)
+            {
+                return null;
+            }
+
+            _logger.LogInformation("[{ProductName}] Checking for updates for version {CurrentVersion} ({FullVersion})",
+                product.ProductName, product.CurrentPartialVersion, DebugInfo.ToString(product.LocalVersion));
+
+            var updateCheckResult = await CheckForUpdatesAsync(product.ProductName, product.LocalVersion, updateStrategy: product.UpdateStrategy);
+
+            // Update last check time
+            await MarkCheckSucceededAsync(product);
+
+            switch (updateCheckResult.CheckResult)
+            {
+                case UpdateCheckResult.UpdateAvailable:
+                    var newVersion = updateCheckResult.TargetVersion;
+
+                    // Check if this version was skipped previously
+                    if (await _skipPreferenceManager.ShouldSkipVersionAsync(product.ProductName, newVersion))
+                    {
+                        _logger.LogInformation("[{ProductName}] Skipping: version {Version} is in veto list",
+                            product.ProductName, newVersion);
+                        return false;
+                    }
+
+                    // Compatibility check
+                    if (updateCheckResult.CompatibilityInfo?.NotReady?.Count > 0)
+                    {
+                        await _notificationService!.ShowNotificationAsync(
+                            StringTranslatorCs["UpdaterNotifications.CompatibilityIssue.Title"],
+                            StringTranslatorCs["UpdaterNotifications.CompatibilityIssue.Message"],
+                            NotificationType.Warning);
+                    }
+
+                    var pendingOps = await DownloadUpdateAsync(product.ProductName, product.LocalVersion, newVersion, updateCheckResult);
+
+                    if (pendingOps.status.IsFile())
+                    {
+                        _logger.LogInformation("[{ProductName}] Update {Version} downloaded to {FilePath}, awaiting installation at next product launch",
+                            product.ProductName, newVersion, Path.GetFileName(pendingOps.filePath!));
+                    }
+                    else
+                    {
+                        _logger.LogWarning("[{ProductName}] Update {Version} download failed or pending",
+                            product.ProductName, newVersion);
+                    }
+
+                    return true;
+                case UpdateCheckResult.NoUpdateSkipped:
+                    _logger.LogDebug("[{ProductName}] Product is in never-update list, skipping check",
+                        product.ProductName);
+                    return null;
+                case UpdateCheckResult.SkippedBuildTimeExecution:
+                    _logger.LogDebug("[{ProductName}] Skipping; build time of version {Version} has not been reached to look for updates",
+                        product.ProductName, DebugInfo.ToString(product.TargetVersion ?? new FullVersion { TimeStamp = -1 }));
+                    return null;
+                default:
+                    // No newer version available — check if we can anticipate an upcoming known build
+                    var anticipatedVersion = await _registrationService.GetAnticipatedVersionAsync(product.ProductName, StringTranslatorCs);
+                    if (anticipatedVersion != new FullVersion())
+                    {
+                        _logger.LogInformation("[{ProductName}] Anticipating next version {Version} (known build at {BuildTime})",
+                            product.ProductName, anticipatedVersion, anticipatedVersion.GetBuildDateTimeUtc());
+
+                        var anticipatedOps = await _downloadManager.DownloadUpdateAsync(new UpdateInfo
+                        {
+                            ProductName = product.ProductName,
+                            CurrentVersion = product.LocalVersion,
+                            TargetVersion = anticipatedVersion,
+                        });
+
+                        if (anticipatedOps.status.IsFile())
+                        {
+                            _logger.LogInformation("[{ProductName}] Anticipated version {Version} downloaded to {FilePath}",
+                                product.ProductName, anticipatedVersion, Path.GetFileName(anticipatedOps.filePath!));
+                        }
+                        else
+                        {
+                            _logger.LogWarning("[{ProductName}] Anticipated version {Version} download failed: {Error}",
+                                product.ProductName, anticipatedVersion, anticipatedOps.statusDetails);
+                        }
+                    }
+                    else
+                    {
+                        _logger.LogInformation("[{ProductName}] No update available for current version {CurrentVersion}",
+                            product.ProductName, product.LocalVersion);
+                    }
+
+                    return false;
+            }
+
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "[{ProductName}] An unexpected error occurred during background update check and download",
+                product.ProductName);
+            return null;
+        }
+    }
+
+    /// <summary>
+    /// Marks the last check attempt time for a product as of now.
+    /// </summary>
+    private async Task MarkCheckSucceededAsync(ProductRegistration product)
+    {
+        product.LastUpdateAttempt = DateTimeOffset.Now;
+        var registrations = await _registryManager.GetRegisteredProductsAsync();
+            
+        if (!await _registryManager.UpdateSpecificProductInfoAsync(product))
+        {
+            _logger.LogWarning("[{ProductName}] Failed to update last check time in registry", product.ProductName);
+        }
+    }
+
+    /// <summary>
+    /// Sends an update notification to the user about an available update for a product.
+    /// </summary>
+    private async Task SendUpdateAvailableNotificationAsync(string productName)
+    {
+        try
+        {
+            _logger.LogInformation("[{ProductName}] Update available notification sent to user", productName);
+        }
+        catch (Exception ex)
+        {
+            _logger.LogWarning(ex, "[{ProductName}] Failed to send update available notification", productName);
+        }
+    }
+
+    /// <summary>
+    /// Updates tray icon for products with verified updates.
+    /// </summary>
+    private async Task UpdateTrayIconForVerifiedDownloadsAsync()
+    {
+        try
+        {
+            // Tray should only show products explicitly registered in Registry.
+            var monitored = await _registryManager.GetRegisteredProductsAsync();
+            if (!monitored.Any())
+            {
+                _trayIconService?.UpdateStatus(TrayIconStatus.Normal);
+                _logger.LogDebug("No registered products - tray icon set to Normal");
+                return;
+            }
+
+            _logger.LogDebug("Found {Count} monitored products for tray icon check", monitored.Count());
+
+            // Consider all pending downloads (files, including ones not yet verified),
+            // regardless of integrity verification. Any active download or pending file should keep the tray icon visible.
+            var allDownloadedUpdates = await _downloadStateManager.GetAllPendingDownloadsAsync();
+            
+            _logger.LogInformation("Found {Count} downloaded updates to check (including unverified)", allDownloadedUpdates.Count());
+
+            // Check if tray icon should be shown
+            // Show if:
+            // 1. There are new downloads (files ready to install)
+            // 2. There are skipped products blocking updates
+            var skippedProducts = await _skipPreferenceManager.GetSkippedProductsAsync();
+
+            var hasSkippedProduct = false;
+
+            foreach (var reg in monitored)
+            {
+                var shouldSkip = await _skipPreferenceManager.ShouldSkipProductAsync(reg.ProductName);
+                var hasSkippedVersion = allDownloadedUpdates
+                    .Any(u => string.Equals(u.productName, reg.ProductName, StringComparison.OrdinalIgnoreCase));
+
+                _logger.LogDebug("Product {ProductName}: ShouldSkipProduct={ShouldSkip}, HasSkippedVersion={HasSkippedVersion}",
+                    reg.ProductName, shouldSkip, hasSkippedVersion);
+
+                if (shouldSkip || hasSkippedVersion)
+                {
+                    hasSkippedProduct = true;
+                    break;
+                }
+            }
+
+            var hasNewDownloads = allDownloadedUpdates.Any(o => o.status.IsFile());
+
+            if (!hasNewDownloads && !hasSkippedProduct)
+            {
+                // No verified downloads and no skipped products — show the static Services
+                // icon only while a product is missing from Registry. If the registry contains
+                // products, show the normal icon.
+                var registryProducts = await _registryManager.GetRegisteredProductsAsync();
+                if (registryProducts == null || !registryProducts.Any())
+                {
+                    _trayIconService?.UpdateStatus(TrayIconStatus.Services);
+                    _logger.LogDebug("No registry entries found - tray icon shows Services icon");
+                }
+                else
+                {
+                    _trayIconService?.UpdateStatus(TrayIconStatus.Normal);
+                    _logger.LogDebug("Registry entries present - tray icon set to Normal");
+                }
+            }
+
+            // Add separate tray operations for new updates based on priority order
+            foreach (var monitoredProduct in monitored)
+            {
+                var productName = monitoredProduct.ProductName;
+                
+                // Find matching new available update for this product
+                var matchingUpdate = allDownloadedUpdates
+                    .Where(u => u.status.IsFile() && 
+                                string.Equals(u.productName, productName, StringComparison.OrdinalIgnoreCase))
+                    .FirstOrDefault(u => !u.status.IsReadyToInstall());
+
+                _logger.LogInformation("Matching update for {ProductName}: {MatchingUpdate}",
+                    productName, matchingUpdate != null ? "found" : "not found");
+                
+                if (matchingUpdate != null)
+                {
+                    // Determine the display state based on veto/skip priority hierarchy
+                    bool shouldShowSkipped = false;
+                    
+                    // Check veto first (highest priority)
+                    var isVetoed = await _skipPreferenceManager.ShouldSkipVersionAsync(productName, matchingUpdate.targetVersion);
+                    if (isVetoed)
+                    {
+                        shouldShowSkipped = true;
+                        _logger.LogInformation("[{ProductName}] Version {Version} is vetoed (blocked), showing skipped state",
+                            productName, matchingUpdate.targetVersion);
+                    }
+                    else
+                    {
+                        if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.NeverAutoInstall)
+                        {
+                            shouldShowSkipped = true;
+                            _logger.LogInformation("[{ProductName}] Policy is OFF - showing new version {Version} in tray but scheduling for archival (options bypassed)",
+                                productName, matchingUpdate.targetVersion);
+
+                            await _downloadStateManager.AddVetoedVersionAsync(productName, matchingUpdate.targetVersion);
+                        }
+                        else
+                        {
+                            shouldShowSkipped = false;
+                            _logger.LogInformation("[{ProductName}] Version {Version} is new, showing new version state",
+                                productName, matchingUpdate.targetVersion);
+                        }
+                    }
+                    
+                    if (shouldShowSkipped)
+                    {
+                        // Product is skipped - show skipped status
+                        AddOrUpdateOperation($"skipped_{productName}", TrayIconOperation.ForSkipped(productName), forceUpdate: false);
+                        _logger.LogDebug("[{ProductName}] Updated tray: product skipped (vetoed or policy=NeverAutoInstall)", productName);
+                    }
+                    else
+                    {
+                        // Product is eligible normally - show new version as available
+                        var availableOperation = TrayIconOperation.ForAvailable(productName,
+                            matchingUpdate.currentVersion, matchingUpdate.targetVersion);
+                        AddOrUpdateOperation($"available_{productName}", availableOperation, forceUpdate: false);
+                        _logger.LogDebug("[{ProductName}] Updated tray: version {Version} is available",
+                            productName, matchingUpdate.targetVersion);
+                    }
+                }
+                else
+                {
+                    // No new update - remove any stale 'available_' operation for this product
+                    RemoveOperation($"available_{productName}");
+                }
+            }
+
+            // Update tray icon with current operations overview
+            UpdateTrayIconWithOperations();
+            _logger.LogDebug("Tray icon updated with {Count} operations", _activeOperations.Count);
+        }
+        catch (Exception ex)
+        {
+            _logger.LogWarning(ex, "Failed to update tray icon with download status");
+        }
+    }
+
+    /// <summary>
+    /// Safely updates the tray icon status without throwing exceptions.
+    /// </summary>
+    private void SafeUpdateTrayIconStatus(TrayIconStatus status, string? productName = null, int? progress = null)
+    {
+        try
+        {
+            _trayIconService?.UpdateStatus(status, productName, progress);
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Failed to update tray icon status to {Status} for product {ProductName}", status, productName ?? "unknown");
+        }
+    }
+
+    /// <summary>
+    /// Adds or updates a tray icon operation with throttling to prevent excessive icon updates.
+    /// </summary>
+    private void AddOrUpdateOperation(string key, TrayIconOperation operation, bool forceUpdate = false)
+    {
+        lock (_operationsLock)
+        {
+            _activeOperations[key] = operation;
+            
+            var now = DateTimeOffset.Now;
+            
+            // Check if we should throttle this update
+            if (forceUpdate || !_lastTrayIconUpdateTimes.TryGetValue(key, out var lastUpdate) || 
+                (now - lastUpdate) >= MinimumTrayIconUpdateInterval)
+            {
+                _lastTrayIconUpdateTimes[key] = now;
+                UpdateTrayIconWithOperations();
+            }
+        }
+    }
+
+    /// <summary>
+    /// Removes a tray icon operation.
+    /// </summary>
+    private void RemoveOperation(string key)
+    {
+        lock (_operationsLock)
+        {
+            _activeOperations.Remove(key);
+            _lastTrayIconUpdateTimes.Remove(key);
+            UpdateTrayIconWithOperations();
+        }
+    }
+
+    /// <summary>
+    /// Updates tray icon with current operations.
+    /// </summary>
+    private void UpdateTrayIconWithOperations()
+    {
+        try
+        {
+            List<TrayIconOperation> operations;
+            lock(_operationsLock)
+            {
+                operations = _activeOperations.Values.ToList();
+            }
+            
+            _trayIconService?.UpdateOperations(operations);
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Failed to update tray icon with operations");
+        }
+    }
+
+    /// <summary>
+    /// Restores active operation states to tray icon after service restart.
+    /// </summary>
+    private async Task RestoreActiveOperationsAsync()
+    {
+        try
+        {
+            _logger.LogInformation("Restoring active operation states to tray icon");
+            
+            // 1. Restore download operations from active downloads
+            foreach (var (progress, isActive) in _downloadStateManager.AllDownloads)
+            {
+                if (!isActive || progress.Status != DownloadOperationStatus.InProgress)
+                    continue;
+                    
+                var operation = TrayIconOperation.ForDownloading(progress.ProductName, progress.Version, (int)(progress.ProgressRatio * 100));
+                AddOrUpdateOperation($"{OperationKeyPrefix_Download}_{progress.ProductName}", operation, forceUpdate: true);
+                
+                _logger.LogDebug("Restored download operation: {Operation}", operation);
+            }
+            
+            // 2. Restore installation operations from pending downloads that are ready to install
+            var allPending = await _downloadStateManager.GetAllPendingDownloadsAsync();
+            
+            foreach (var pending in allPending)
+            {
+                if (pending.status.IsReadyToInstall())
+                {
+                    var operation = TrayIconOperation.ForInstalling(pending.productName, pending.targetVersion, null, pending.updatedAt);
+                    AddOrUpdateOperation($"{OperationKeyPrefix_Install}_{pending.productName}", operation, forceUpdate: true);
+                    
+                    _logger.LogDebug("Restored install operation: {Operation}", operation);
+                }
+            }
+            
+            _logger.LogInformation("Restored {OperationCount} active operations to tray icon", _activeOperations.Count);
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Failed to restore active operations to tray icon");
+        }
+    }
+
+    /// <summary>
+    /// Cleans up obsolete operations from the tray icon.
+    /// </summary>
+    private async Task CleanupObsoleteOperationsAsync()
+    {
+        try
+        {
+            _logger.LogDebug("Checking for obsolete operations to clean up");
+            
+            var obsoleteOperations = new List<string>();
+            
+            lock (_operationsLock)
+            {
+                foreach (var kvp in _activeOperations)
+                {
+                    // Check download operations against active downloads
+                    if (kvp.Key.StartsWith($"{OperationKeyPrefix_Download}_"))
+                    {
+                        var productName = kvp.Key.Replace($"{OperationKeyPrefix_Download}_", "");
+                        var isActive = _downloadStateManager.IsDownloadActive(productName);
+                        
+                        if (!isActive)
+                        {
+                            obsoleteOperations.Add(kvp.Key);
+                            _logger.LogDebug("Found obsolete download operation for {ProductName}", productName);
+                        }
+                    }
+                    // Check install operations against pending downloads
+                    else if (kvp.Key.StartsWith($"{OperationKeyPrefix_Install}_"))
+                    {
+                        var productName = kvp.Key.Replace($"{OperationKeyPrefix_Install}_", "");
+                        
+                        // Synchronous check for any pending download indicator
+                        var hasPending = _downloadStateManager.AllDownloads.Any(d => 
+                            d.IsActive && d.Progress.ProductName == productName && 
+                            d.Progress.Status == DownloadOperationStatus.InProgress);
+                        
+                        if (!hasPending)
+                        {
+                            obsoleteOperations.Add(kvp.Key);
+                            _logger.LogDebug("Found obsolete install operation for {ProductName}", productName);
+                        }
+                    }
+                }
+                
+                foreach (var key in obsoleteOperations)
+                {
+                    _activeOperations.Remove(key);
+                    _lastTrayIconUpdateTimes.Remove(key);
+                }
+            }
+            
+            if (obsoleteOperations.Any())
+            {
+                _logger.LogInformation("Cleaned up {Count} obsolete operations", obsoleteOperations.Count);
+                UpdateTrayIconWithOperations();
+            }
+            else
+            {
+                _logger.LogDebug("No obsolete operations found");
+            }
+        }
+        catch (Exception ex)
+        {
+            _logger.LogError(ex, "Failed to cleanup obsolete operations");
+        }
+    }
+
+    /// <summary>
+    /// Removes registrations for products that are no longer installed.
+    /// </summary>
+    private async Task CleanupObsoleteRegistrationsAsync()
+    {
+        try
+        {
+            _logger.LogDebug("Checking for obsolete registry entries to clean up");
+            
+            var registrations = await _registryManager.GetRegisteredProductsAsync();
+            var productList = registrations.ToList();
+            
+            if (productList.Count == 0)
+            {
+                _logger.LogDebug("No registrations found for cleanup check");
+                return;
+            }
+            
+            _logger.LogDebug("Checking {Count} registrations for obsolete entries", productList.Count);
+            
+            // Use ProductCleanupService to handle the cleanup logic
+            var incompatibleCount = await _cleanupService.CleanupObsoleteProductsAndSkippedVersionsAsync(productList);
+            
+            _logger.LogInformation("Registry cleanup completed");
+            
+            // Update tray icon if any registrations were removed or incompatible changes detected
+            if (incompatibleCount > 0)
+            {
+                await UpdateTrayIconForVerifiedDownloadsAsync();
+                _logger.LogInformation("Updated tray icon after registry cleanup (incompatible changes: {Count})", incompatibleCount);
+            }
+        }
+        catch (Exception ex)
+        {
+            _logger.LogUnhandledExceptionWarning(ex, "Failed to cleanup obsolete registry entries");
+        }
+    }
+
+    public override void Dispose()
+    {
+        _cleanupTimer?.Dispose();
+        _policyProvider.Dispose();
+        base.Dispose();
+    }
+
+    /// <summary>
+    /// Parses an operation key to extract prefix, product name, and version.
+    /// </summary>
+    private static bool TryParseOperationKey(
+        string key,
+        out string prefix,
+        out string productName,
+        out PartialVersion version)
+    {
+        prefix = string.Empty;
+        productName = string.Empty;
+        version = default;
+        
+        var prefixIndex = key.IndexOf('_');
+        if (prefixIndex == -1)
+            return false;
+        
+        prefix = key.Substring(0, prefixIndex);
+        var rest = key.Substring(prefixIndex + 1);
+        
+        var productNameIndex = rest.IndexOf('_');
+        if (productNameIndex == -1)
+            return false;
+        
+        productName = rest.Substring(0, productNameIndex);
+        var versionStr = rest.Substring(productNameIndex + 1);
+        
+        if (string.IsNullOrEmpty(versionStr))
+            return false;
+        
+        if (!PartialVersion.TryParse(versionStr, out version))
+            return false;
+        
+        return !string.IsNullOrEmpty(prefix) && !string.IsNullOrEmpty(productName);
+    }
+}
