@@ -1,13 +1,9 @@
-using Welvidex.Updater.Core.Services;
-using Welvidex.Updater.Core.Database.Services;
-using Welvidex.Updater.Core.Database.Interfaces;
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Gui.Interfaces;
 using Welvidex.Updater.Gui.Services;
-using Welvidex.Updater.Service.Helpers;
+using Welvidex.Updater.Service.Extensions;
 using Welvidex.Updater.Service.Infrastructure;
-using Welvidex.Updater.Service.Options;
 using Welvidex.Updater.Service.Services;
-using Welvidex.Updater.Service.Ui;
 using Welvidex.Updater.Translations;
 using Microsoft.Extensions.Configuration;
 using Microsoft.Extensions.DependencyInjection;
@@ -26,16 +22,16 @@ internal class Program
 
     internal static int Main(string[] args)
     {
-        ILoggerFactory loggerFactory = LoggerFactory.Create(builder => LoggingConfigurator.t(builder));
+        ILoggerFactory loggerFactory = LoggerFactory.Create(builder => builder.AddUpdaterProviders());
 
         try
         {
             var logger = loggerFactory.CreateLogger<Program>();
 
-            if (!CapabilityHelper.IsInstalled(args))
+            if (!ShadowCopyLauncher.IsShadowMode(args))
             {
                 logger.LogInformation(UpdaterService.IsNotInstalled);
-                return MachineHelper.StopRestartMachine(logger);
+                return ShadowCopyLauncher.RunLauncher(logger);
             }
 
             using var singleInstance = new SingleInstanceManager(loggerFactory.CreateLogger<SingleInstanceManager>());
@@ -44,14 +40,14 @@ internal class Program
             bool showManager = false;
             try
             {
-                if (!singleInstance.SetOrBringToForeground())
+                if (!singleInstance.TryAcquire())
                 {
-                    logger.LogError(UpdaterService.AlreadyRunning, ServiceName, SharedInstanceHolder28.t());
+                    logger.LogError(UpdaterService.AlreadyRunning, ServiceName, SingleInstanceManager.GetMutexName());
                     return 1;
                 }
 
                 var builder = Host.CreateApplicationBuilder(args);
-                builder.Services.AddSingleton(StartupOptions.Create(args));
+                builder.Services.AddSingleton(new StartupOptions(args));
 
                 ConfigureServices(builder);
 
@@ -62,8 +58,8 @@ internal class Program
 
                 host.Run();
 
-                shouldRestart = autoUpdate?.IsUpdateApplied == true;
-                showManager = statusWindowService?.IsManagerVisible == true;
+                shouldRestart = autoUpdate?.PendingSelfUpdate == true;
+                showManager = statusWindowService?.IsManagerWindowOpen == true;
             }
             catch (HostAbortedException)
             {
@@ -77,7 +73,7 @@ internal class Program
 
             if (shouldRestart)
             {
-                singleInstance.ReleaseToRestart();
+                singleInstance.Release();
                 RestartWithUpdatedFiles(logger, showManager);
             }
 
@@ -93,8 +89,8 @@ internal class Program
     {
         try
         {
-            using var key = Registry.LocalMachine.OpenSubKey(UpdaterApp.RegistryPath);
-            var exePath = key?.GetValue(UpdaterApp.RegValueInstallDir) as string;
+            using var key = Registry.LocalMachine.OpenSubKey(UpdaterConstants.REGISTRY_KEY_PATH);
+            var exePath = key?.GetValue(UpdaterConstants.REGISTRY_SERVICE_PATH_VALUE) as string;
             if (string.IsNullOrEmpty(exePath) || !File.Exists(exePath))
             {
                 logger.LogError(UpdaterService.InvalidInstallPath);
@@ -128,9 +124,9 @@ internal class Program
 
     private static void ConfigureServices(HostApplicationBuilder builder)
     {
-        MachineHelper.ConfigureHostServices(builder.Services);
-        OptionsRegistrar.t(builder.Services, builder.Configuration);
-        LoggingRegistrar.t(builder.Services);
-        HostedServicesRegistrar.t(builder);
+        builder.Services.AddUpdaterDatabases();
+        builder.Services.AddUpdaterServices(builder.Configuration);
+        builder.Services.AddUpdaterHostedService();
+        builder.AddUpdaterLogging();
     }
 }

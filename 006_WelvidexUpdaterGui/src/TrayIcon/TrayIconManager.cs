@@ -7,6 +7,7 @@ using System.Threading;
 using System.Windows;
 using System.Windows.Forms;
 using Welvidex.Updater.Gui.Navigator;
+using Welvidex.Updater.Gui.Helpers;
 using Welvidex.Updater.Gui.Interfaces;
 using Welvidex.Updater.Translations;
 
@@ -78,7 +79,7 @@ internal class TrayIconManager(
             {
                 if (e.Button == MouseButtons.Right)
                 {
-                    int cmd = _contextMenu.ShowAtCursor(System.Windows.Forms.Control.MousePosition.X, System.Windows.Forms.Control.MousePosition.Y, _canExit());
+                    int cmd = _contextMenu.Show(System.Windows.Forms.Control.MousePosition.X, System.Windows.Forms.Control.MousePosition.Y, _canExit());
                     if (cmd == 1)
                     {
                         ShowManagerWindow();

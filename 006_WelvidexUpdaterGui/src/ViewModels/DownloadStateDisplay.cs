@@ -1,4 +1,3 @@
-using Welvidex.Updater.Core.Configuration;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Gui.Helpers;
@@ -18,9 +17,9 @@ internal class DownloadStateDisplay : IEquatable<DownloadStateDisplay>, ISmartUp
 
     public string DisplayName { get; set; } = string.Empty;
 
-    public FullVersion CurrentVersion { get; set; } = new();
+    public FullVersion CurrentVersion { get; set; } = FullVersion.Empty;
 
-    public FullVersion TargetVersion { get; set; } = new();
+    public FullVersion TargetVersion { get; set; } = FullVersion.Empty;
 
     public DownloadState State { get; set; }
 

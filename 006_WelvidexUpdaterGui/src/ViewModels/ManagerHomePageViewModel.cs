@@ -193,7 +193,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
 
     public RelayCommand CheckForUpdatesCommand => _checkForUpdatesCommand ??= new RelayCommand(
         OnCheckForUpdates,
-        _ => _updaterService.IsNetworkAvailable());
+        _ => _updaterService.CanForceUpdateCheck);
 
     public string CheckForUpdatesTooltip => _checkForUpdatesTooltip;
 
@@ -296,7 +296,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     /// <returns>True if execution is allowed.</returns>
     private bool CanInstall(object? parameter)
     {
-        return parameter is DownloadStateDisplay download && download.ActionsVisibility;
+        return parameter is DownloadStateDisplay download && download.ShowInstallButton;
     }
 
     /// <summary>
@@ -309,10 +309,10 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
 
         try
         {
-            await _updaterService.UnleashWorkflowAsync(
+            await _updaterService.TriggerInstallationAsync(
                 download.ProductName,
-                download.TargetVersion,
-                download.BuildString).ConfigureAwait(true);
+                download.CurrentVersion,
+                download.TargetVersion).ConfigureAwait(true);
             await LoadActiveDownloadsAsync().ConfigureAwait(true);
         }
         catch (Exception ex)
@@ -331,10 +331,10 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
 
         try
         {
-            await _updaterService.NotifyUpdateLaterAsync(
+            await _updaterService.DeferUpdateAsync(
                 download.ProductName,
-                download.TargetVersion,
-                download.BuildString).ConfigureAwait(true);
+                download.CurrentVersion,
+                download.TargetVersion).ConfigureAwait(true);
             await LoadActiveDownloadsAsync().ConfigureAwait(true);
         }
         catch (Exception ex)
@@ -353,10 +353,10 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
 
         try
         {
-            await _updaterService.SkipThisVersionAsync(
+            await _updaterService.SkipBuildAsync(
                 download.ProductName,
-                download.TargetVersion,
-                download.BuildString).ConfigureAwait(true);
+                download.CurrentVersion,
+                download.TargetVersion).ConfigureAwait(true);
             await LoadActiveDownloadsAsync().ConfigureAwait(true);
         }
         catch (Exception ex)
@@ -375,9 +375,9 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
 
         try
         {
-            await _updaterService.NeverForThisProductAsync(
+            await _updaterService.NeverUpdateProductAsync(
                 download.ProductName,
-                download.TargetVersion).ConfigureAwait(true);
+                download.CurrentVersion).ConfigureAwait(true);
             await LoadActiveDownloadsAsync().ConfigureAwait(true);
         }
         catch (Exception ex)
@@ -393,7 +393,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     {
         try
         {
-            var checkStarted = await _updaterService.UnleashWorkflowAsync().ConfigureAwait(true);
+            var checkStarted = await _updaterService.ForceUpdateCheckAsync().ConfigureAwait(true);
             if (checkStarted)
                 Refresh();
         }
@@ -472,14 +472,14 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     /// </summary>
     private void InitializeEnvironmentWarning()
     {
-        var info = EnvironmentInfo.Collect();
-        ShowEnvironmentWarning = !info.IsManaged;
+        var info = EnvironmentHelper.Current;
+        ShowEnvironmentWarning = !info.IsProduction;
 
         if (ShowEnvironmentWarning)
         {
             var template = string.Empty;
             StringTranslatorCs.Translate("interface_environmentWarningText", "interface", 100, out template);
-            _environmentWarningText = string.Format(template, info.ToDisplayString());
+            _environmentWarningText = string.Format(template, info.DisplayName);
         }
     }
 
@@ -496,32 +496,32 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
 
     private void UpdatePolicyState()
     {
-        var mode = _policyProvider.Mode;
-        IsViewOnlyMode = mode == ManualUpdatePolicyMode.Block;
-        IsManagedByAdmin = mode == ManualUpdatePolicyMode.Limit;
-        IsManualUpdatesDisabled = mode != ManualUpdatePolicyMode.Permit;
+        var mode = _policyProvider.GetCurrentPolicy();
+        IsViewOnlyMode = mode == ManualUpdatePolicyMode.ViewOnly;
+        IsManagedByAdmin = mode == ManualUpdatePolicyMode.FullyManaged;
+        IsManualUpdatesDisabled = mode != ManualUpdatePolicyMode.Allowed;
     }
 
     private async Task LoadRegisteredProductsAsync()
     {
         try
         {
-            var products = await _storageProvider.GetRegisteredProductsAsync().ConfigureAwait(true);
+            var products = await _storageProvider.GetAllProductsAsync().ConfigureAwait(true);
             var displayProducts = OrderRegisteredProducts(products.Select(product =>
             {
                 return new ProductRegistrationDisplay
                 {
-                    ProductName = product.ProductName,
-                    ApplicationName = product.Description,
-                    CurrentVersion = product.CurrentVersion,
-                    LastCheckedString = FormatLastChecked(product.LastChecked),
+                    Name = product.Name,
+                    DisplayName = product.DisplayName,
+                    Version = product.Version,
+                    LastCheckedFormatted = FormatLastChecked(product.LastChecked),
                     LastCheckedTooltip = GetSucceededTooltip(product.LastChecked),
-                    LastFailedString = FormatLastChecked(product.LastFailed),
-                    LastFailedTooltip = GetFailedTooltip(product.LastFailed),
-                    IsLastFailedMoreRecent = IsLastFailedMoreRecent(product.LastChecked, product.LastFailed),
+                    LastFailedFormatted = FormatLastChecked(product.LastFailedCheck),
+                    LastFailedTooltip = GetFailedTooltip(product.LastFailedCheck),
+                    IsLastCheckFailed = IsLastFailedMoreRecent(product.LastChecked, product.LastFailedCheck),
                     IsComponent = ProductData.IsComponent(product),
-                    IconData = GetProductIcon(product),
-                    ApplicationType = ProductData.IsComponent(product) ? ComponentText : ApplicationText,
+                    Icon = GetProductIcon(product),
+                    IconTooltip = ProductData.IsComponent(product) ? ComponentText : ApplicationText,
                 };
             })).ToList();
 
@@ -541,7 +541,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     private static string GetProductIcon(ProductRegistration? product)
     {
         if (product is null) return ProductStatusIcons.UP_DOWN;
-        if (product.ProductName == UpdaterService.PRODUCT_NAME)
+        if (product.Name == UpdaterService.PRODUCT_NAME)
             return ProductStatusIcons.UP_DOWN_RED;
         if (!ProductData.IsComponent(product))
             return ProductStatusIcons.UP_DOWN;
@@ -552,29 +552,29 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     {
         try
         {
-            var downloads = await _storageProvider.GetDownloadStatesAsync().ConfigureAwait(true);
-            var products = await _storageProvider.GetRegisteredProductsAsync().ConfigureAwait(true);
+            var downloads = await _storageProvider.GetAllDownloadStatesAsync().ConfigureAwait(true);
+            var products = await _storageProvider.GetAllProductsAsync().ConfigureAwait(true);
             var activeDownloads = downloads
-                .Where(d => d.CurrentState != DownloadState.InstallationSucceeded && d.CurrentState != DownloadState.SkippedUpdate)
+                .Where(d => d.State != DownloadState.Installed && d.State != DownloadState.SkippedUpdate)
                 .ToList();
 
             // The pending approval request of the test product, if any.
-            var latestApprovalRequest = activeDownloads.FirstOrDefault(d => d.ProductName == "WinupdaterTest" && d.CurrentState == DownloadState.ApprovalPending);
+            var latestApprovalRequest = activeDownloads.FirstOrDefault(d => d.ProductName == "WinupdaterTest" && d.State == DownloadState.AvailableUpdate);
 
             var displayDownloads = new List<DownloadStateDisplay>();
             foreach (var download in activeDownloads)
             {
-                var matchingProduct = products.FirstOrDefault(p => p.ProductName == download.ProductName);
-                var componentName = (matchingProduct is not null && !string.IsNullOrEmpty(matchingProduct.Description)) ? matchingProduct.Description : download.ProductName;
-                bool isApprovalPending = await _skipPreferenceManager.IsDownloadApprovalPendingFor(download.ProductName, download.TargetVersion).ConfigureAwait(true);
-                var isApprovalRequestPending = !_isViewOnlyMode && download.CurrentState == DownloadState.ApprovalPending;
+                var matchingProduct = products.FirstOrDefault(p => p.Name == download.ProductName);
+                var componentName = (matchingProduct is not null && !string.IsNullOrEmpty(matchingProduct.DisplayName)) ? matchingProduct.DisplayName : download.ProductName;
+                bool isApprovalPending = !await _skipPreferenceManager.ShouldSkipUpdateAsync(download.ProductName, download.CurrentVersion, download.TargetVersion).ConfigureAwait(true);
+                var isApprovalRequestPending = !_isViewOnlyMode && download.State == DownloadState.AvailableUpdate;
                 int? downloadProgressPercent = null;
                 bool downloadVisibilityProgressBar = false;
 
                 Brush? progressBarForegroundBrush = null;
-                switch (download.CurrentState)
+                switch (download.State)
                 {
-                    case DownloadState.DownloadPending:
+                    case DownloadState.Pending:
                         downloadVisibilityProgressBar = true;
                         progressBarForegroundBrush = UiColors.PendingColor;
                         break;
@@ -582,15 +582,15 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                         downloadProgressPercent = _progressTracker.GetProgress(download.ProductName, download.TargetVersion);
                         progressBarForegroundBrush = UiColors.DownloadingColor;
                         break;
-                    case DownloadState.DownloadSucceeded:
+                    case DownloadState.Verified:
                         downloadProgressPercent = 100;
                         progressBarForegroundBrush = UiColors.DownloadingColor;
                         break;
-                    case DownloadState.InstallationPending:
+                    case DownloadState.Installing:
                         downloadVisibilityProgressBar = true;
                         progressBarForegroundBrush = UiColors.InstallingColor;
                         break;
-                    case DownloadState.InstallationSucceeded:
+                    case DownloadState.Installed:
                         downloadProgressPercent = 100;
                         progressBarForegroundBrush = UiColors.InstallingColor;
                         break;
@@ -603,28 +603,28 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                 var displayItem = new DownloadStateDisplay
                 {
                     ProductName = download.ProductName,
-                    ProductNameString = componentName,
+                    DisplayName = componentName,
+                    CurrentVersion = download.CurrentVersion,
                     TargetVersion = download.TargetVersion,
-                    BuildString = download.TargetBuild,
-                    StatusType = download.CurrentState,
-                    StatStringTooltip = TranslateDownloadState(download.CurrentState),
-                    ProgressPercentageString = FormatProgress(download.CurrentState, download.ProductName, download.TargetVersion),
-                    ErrorMessageString = download.OptionalErrorMessage ?? string.Empty,
-                    ActionsVisibility = isApprovalRequestPending,
-                    ActionsVisibilityBool = isApprovalPending,
-                    ActionsVisibilityBoolTopPending = isTopPendingDownload,
+                    State = download.State,
+                    StateText = TranslateDownloadState(download.State),
+                    ProgressText = FormatProgress(download.State, download.ProductName, download.TargetVersion),
+                    ErrorMessage = download.ErrorMessage ?? string.Empty,
+                    ShowInstallButton = isApprovalRequestPending,
+                    IsEnabled = isApprovalPending,
+                    HasDeferredUpdate = !isTopPendingDownload,
                 };
                 displayItem.IsComponent = matchingProduct is not null ? matchingProduct.IsComponent : false;
-                displayItem.ProgressPercentageValue = downloadProgressPercent;
-                displayItem.ProgressBarVisibility = downloadVisibilityProgressBar;
-                displayItem.ProgressBarForeground = progressBarForegroundBrush;
+                displayItem.ProgressPercentage = downloadProgressPercent;
+                displayItem.IsIndeterminate = downloadVisibilityProgressBar;
+                displayItem.ProgressBarColor = progressBarForegroundBrush;
                 displayItem.ReleaseDate = download.ReleaseDate;
-                displayItem.ReleaseDateString = FormatReleaseDate(download.ReleaseDate);
+                displayItem.ReleaseDateFormatted = FormatReleaseDate(download.ReleaseDate);
                 displayItem.ReleaseDateTooltip = download.ReleaseDate != DateTimeOffset.MinValue
                     ? download.ReleaseDate.ToLocalTime().ToString("g")
                     : string.Empty;
-                displayItem.IconData = GetProductIcon(matchingProduct);
-                displayItem.ApplicationType = matchingProduct is not null
+                displayItem.Icon = GetProductIcon(matchingProduct);
+                displayItem.IconTooltip = matchingProduct is not null
                     ? (ProductData.IsComponent(matchingProduct) ? ComponentText : ApplicationText)
                     : null;
 
@@ -650,8 +650,8 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     {
         return products
             .OrderBy(p => p.IsComponent)
-            .ThenBy(p => p.ProductName == UpdaterService.PRODUCT_NAME)
-            .ThenBy(p => p.ApplicationName);
+            .ThenBy(p => p.Name == UpdaterService.PRODUCT_NAME)
+            .ThenBy(p => p.DisplayName);
     }
 
     /// <summary>
@@ -662,16 +662,16 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     {
         return downloads
             .OrderByDescending(d => d.ProductName == UpdaterService.PRODUCT_NAME)
-            .ThenBy(d => GetDownloadStatePriority(d.StatusType))
+            .ThenBy(d => GetDownloadStatePriority(d.State))
             .ThenBy(d => d.IsComponent)
-            .ThenBy(d => d.ProductNameString, StringComparer.OrdinalIgnoreCase);
+            .ThenBy(d => d.DisplayName, StringComparer.OrdinalIgnoreCase);
     }
 
     internal static int GetDownloadStatePriority(DownloadState state) => state switch
     {
-        DownloadState.DownloadPending or DownloadState.Downloading or DownloadState.DownloadSucceeded => 1,
-        DownloadState.ApprovalPending or DownloadState.SkippedUpdate or DownloadState.InstallationPending
-            or DownloadState.InstallationSucceeded or DownloadState.DownloadFailed => 0,
+        DownloadState.Pending or DownloadState.Downloading or DownloadState.Verified => 1,
+        DownloadState.AvailableUpdate or DownloadState.SkippedUpdate or DownloadState.Installing
+            or DownloadState.Installed or DownloadState.Failed => 0,
         _ => 2,
     };
 
@@ -687,9 +687,9 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
             return;
 
         var relevantDownloads = downloads
-            .Where(d => d.StatusType == DownloadState.DownloadPending ||
-                        d.StatusType == DownloadState.Downloading ||
-                        d.StatusType == DownloadState.InstallationPending)
+            .Where(d => d.State == DownloadState.Pending ||
+                        d.State == DownloadState.Downloading ||
+                        d.State == DownloadState.Installing)
             .ToList();
 
         // Show no progress when no relevant downloads exist
@@ -709,16 +709,16 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
         var pending = relevantDownloads[0];
 
         // Single pending task without a measurable progress (indeterminate spinning bar)
-        if (pending.ProgressBarVisibility)
+        if (pending.IsIndeterminate)
         {
             NavigationService.SetTaskbarProgress(TaskbarItemProgressState.Indeterminate, 0.0);
             return;
         }
 
         // Single pending task with progress tracking
-        if (pending.ProgressPercentageValue.HasValue)
+        if (pending.ProgressPercentage.HasValue)
         {
-            double value = pending.ProgressPercentageValue.Value / 100.0;
+            double value = pending.ProgressPercentage.Value / 100.0;
             NavigationService.SetTaskbarProgress(TaskbarItemProgressState.Normal, value);
         }
     }
@@ -727,13 +727,13 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     {
         switch (state)
         {
-            case DownloadState.ApprovalPending:
+            case DownloadState.AvailableUpdate:
                 {
                     var text = string.Empty;
                     StringTranslatorCs.Translate("interface_downloadStatusWaitingApproval", "interface", 100, out text);
                     return text;
                 }
-            case DownloadState.DownloadPending:
+            case DownloadState.Pending:
                 {
                     var text = string.Empty;
                     StringTranslatorCs.Translate("interface_downloadStatusScheduling", "interface", 100, out text);
@@ -745,19 +745,19 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                     StringTranslatorCs.Translate("interface_downloadStatusDownloading", "interface", 100, out text);
                     return text;
                 }
-            case DownloadState.DownloadSucceeded:
+            case DownloadState.Verified:
                 {
                     var text = string.Empty;
                     StringTranslatorCs.Translate("interface_downloadStatusDownloadSucceeded", "interface", 100, out text);
                     return text;
                 }
-            case DownloadState.InstallationPending:
+            case DownloadState.Installing:
                 {
                     var text = string.Empty;
                     StringTranslatorCs.Translate("interface_downloadStatusInstalling", "interface", 100, out text);
                     return text;
                 }
-            case DownloadState.InstallationSucceeded:
+            case DownloadState.Installed:
                 {
                     var text = string.Empty;
                     StringTranslatorCs.Translate("interface_downloadStatusInstallationSucceeded", "interface", 100, out text);
@@ -769,7 +769,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                     StringTranslatorCs.Translate("interface_downloadStatusApprovalCancelled", "interface", 100, out text);
                     return text;
                 }
-            case DownloadState.DownloadFailed:
+            case DownloadState.Failed:
                 {
                     var text = string.Empty;
                     StringTranslatorCs.Translate("interface_downloadStatusApprovalCancelled", "interface", 100, out text);
@@ -787,9 +787,9 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
             var detail = _progressTracker.GetDetailedProgress(productName, currentVersion);
             if (detail is not null)
             {
-                var speed = FormatSpeed(detail.BytesPerSecond);
-                var eta = FormatEta(detail.EstimatedTimeRemaining);
-                return $"{detail.Percentage}% {speed} ETA {eta}";
+                var speed = FormatSpeed(detail.DownloadSpeed);
+                var eta = FormatEta(detail.EstimatedTimeRemainingSeconds);
+                return $"{detail.ProgressPercentage}% {speed} ETA {eta}";
             }
             else
             {
@@ -799,11 +799,11 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                 return "0%";
             }
         }
-        else if (state == DownloadState.DownloadSucceeded || state == DownloadState.ApprovalPending)
+        else if (state == DownloadState.Verified || state == DownloadState.AvailableUpdate)
         {
             return "100%";
         }
-        else if (state == DownloadState.InstallationPending)
+        else if (state == DownloadState.Installing)
         {
             var text = string.Empty;
             StringTranslatorCs.Translate("interface_downloadStatusInstalling", "interface", 100, out text);

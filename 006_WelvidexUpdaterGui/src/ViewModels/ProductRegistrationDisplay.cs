@@ -1,4 +1,3 @@
-using Welvidex.Updater.Core.Configuration;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Gui.Helpers;
@@ -17,7 +16,7 @@ internal class ProductRegistrationDisplay : IEquatable<ProductRegistrationDispla
 
     public string DisplayName { get; set; } = string.Empty;
 
-    public FullVersion Version { get; set; } = new();
+    public FullVersion Version { get; set; } = FullVersion.Empty;
 
     public string LastCheckedFormatted { get; set; } = string.Empty;
 

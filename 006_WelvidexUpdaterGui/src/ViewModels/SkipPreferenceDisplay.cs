@@ -36,7 +36,7 @@ internal class SkipPreferenceDisplay : IEquatable<SkipPreferenceDisplay>, ISmart
     /// <summary>
     /// Skip type display.
     /// </summary>
-    public SkipType SkipType { get; set; } = SkipType.SkipVersion;
+    public SkipType SkipType { get; set; } = SkipType.SkipBuild;
 
     /// <summary>
     /// Skip type localized text.

@@ -1,7 +1,7 @@
 namespace Welvidex.Updater.Service.Configuration;
 
 using System.Text.Json;
-using Welvidex.Updater.Service.Json;
+using Welvidex.Updater.Service.Services.Requests;
 
 /// <summary>
 /// Factory for creating JsonSerializerOptions with Updater-specific converters.

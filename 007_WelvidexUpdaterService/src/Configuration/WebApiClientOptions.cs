@@ -1,6 +1,7 @@
 namespace Welvidex.Updater.Service.Configuration;
 
 using System.ComponentModel.DataAnnotations;
+using Welvidex.Updater.Core.Constants;
 
 /// <summary>
 /// Configuration options for the WebApiClient.
@@ -12,12 +13,21 @@ internal class WebApiClientOptions
 	/// </summary>
 	public const string SectionName = "WebApiClient";
 
+	/// <summary>Name of the HttpClient that calls the update web API.</summary>
+	public const string HttpClientServerName = "server";
+
+	/// <summary>Name of the HttpClient that downloads update packages (absolute URLs, no API key).</summary>
+	public const string HttpClientDownloadName = "download";
+
+	/// <summary>Header that carries <see cref="ApiKey"/> to the update web API.</summary>
+	public const string ApiKeyHeaderName = "X-Api-Key";
+
 	/// <summary>
 	/// Gets or sets the Web API base URL.
 	/// </summary>
 	[Required]
 	[Url]
-	public string BaseUrl { get; set; } = WebApiEndpoints.Current.ProductionUrl;
+	public string BaseUrl { get; set; } = UpdaterConstants.PRODUCTION_BASE_URL;
 
 	/// <summary>
 	/// Gets or sets the HTTP request timeout in seconds.
@@ -29,4 +39,7 @@ internal class WebApiClientOptions
 	/// Gets or sets the User-Agent header value.
 	/// </summary>
 	public string UserAgent { get; set; } = "Welvidex.Updater.Service/1.0";
+
+	/// <summary>Key the update web API expects in <see cref="ApiKeyHeaderName"/>.</summary>
+	public string ApiKey { get; set; } = string.Empty;
 }

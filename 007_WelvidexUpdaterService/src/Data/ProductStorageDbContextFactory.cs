@@ -16,7 +16,7 @@ internal class ProductStorageDbContextFactory : IDesignTimeDbContextFactory<Prod
 
 	internal static DbContextOptionsBuilder ApplyOptions( DbContextOptionsBuilder optionsBuilder )
 	{
-		var databasePath = ProductStorageOptions.GetDefaultDatabasePath();
+		var databasePath = ProductStorageDatabasePathProvider.GetDatabasePath();
 		optionsBuilder.UseSqlite( $"Data Source={databasePath}" );
 		return optionsBuilder;
 	}

@@ -1,5 +1,7 @@
 using System.Net;
 using System.Security.Cryptography.X509Certificates;
+using Welvidex.Updater.Core.Constants;
+using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Security;
 using Welvidex.Updater.Gui.Interfaces;
 using Welvidex.Updater.Gui.Navigator;
@@ -42,7 +44,7 @@ internal static class ServiceCollectionExtensions
     {
         var translationsFactory = new CoreTranslationDbContextFactory();
         services.AddDbContext<TranslationDbContext>(options =>
-                FileLockResilientDbContextExtensions.ConfigureFileLockResilientDbContext(options),
+                CoreTranslationDbContextFactory.ApplyOptions(options),
             contextLifetime: ServiceLifetime.Scoped,
             optionsLifetime: ServiceLifetime.Scoped);
         services.AddSingleton(sp =>
@@ -52,12 +54,12 @@ internal static class ServiceCollectionExtensions
         services.AddSingleton<ITranslator>(sp =>
         {
             var mapper = sp.GetRequiredService<CultureToLanguageMapper>();
-            return new SQLiteTranslator(() => translationsFactory.CreateDbContext([]), mapper);
+            return new MultiLanguageEfTranslator(() => translationsFactory.CreateDbContext([]), mapper);
         });
 
         var productStorageFactory = new ProductStorageDbContextFactory();
         services.AddDbContext<ProductStorageDbContext>(options =>
-            options.ConfigureProductStorageDbContext(),
+            ProductStorageDbContextFactory.ApplyOptions(options),
             contextLifetime: ServiceLifetime.Scoped,
             optionsLifetime: ServiceLifetime.Scoped);
 
@@ -154,22 +156,22 @@ internal static class ServiceCollectionExtensions
         services.AddHttpClient(WebApiClientOptions.HttpClientServerName, (sp, client) =>
         {
             var options = sp.GetRequiredService<IOptions<WebApiClientOptions>>().Value;
-            if (!options.InboundBaseUri.StartsWith("https", StringComparison.OrdinalIgnoreCase))
+            if (!options.BaseUrl.StartsWith("https", StringComparison.OrdinalIgnoreCase))
             {
                 var logger = sp.GetRequiredService<ILogger<WebApiClientService>>();
                 logger.LogWarning(
                     "WebApiClient is using non-HTTPS traffic to {BaseUri}. Authentication credentials exchanged with the API client will be visible and easy to steal on open networks.",
-                    options.InboundBaseUri);
+                    options.BaseUrl);
             }
 
-            client.BaseAddress = new Uri(options.InboundBaseUri);
-            client.DefaultRequestHeaders.Add(WebApiClientOptions.ApiKeyHeaderName, options.InboundApiKey);
-            client.Timeout = TimeSpan.FromSeconds(options.ConnectTimeoutSeconds);
+            client.BaseAddress = new Uri(options.BaseUrl);
+            client.DefaultRequestHeaders.Add(WebApiClientOptions.ApiKeyHeaderName, options.ApiKey);
+            client.Timeout = TimeSpan.FromSeconds(options.TimeoutSeconds);
         })
         .ConfigurePrimaryHttpMessageHandler(sp =>
         {
             var options = sp.GetRequiredService<IOptions<WebApiClientOptions>>().Value;
-            var connectTimeout = TimeSpan.FromSeconds(options.ConnectTimeoutSeconds / 2.0);
+            var connectTimeout = TimeSpan.FromSeconds(options.TimeoutSeconds / 2.0);
             var connector = new HappyEyeballsConnector(sp.GetRequiredService<ILogger<HappyEyeballsConnector>>(), connectTimeout);
             var handler = new SocketsHttpHandler
             {
@@ -215,16 +217,16 @@ internal static class ServiceCollectionExtensions
             return new TrayIconManager(
                 translator,
                 windowFactory,
-                () => sp.GetRequiredService<IUpdaterService>().IsBusy,
+                () => sp.GetRequiredService<IUpdaterService>().CanExitSafely(),
                 () => _ = Task.Run(async () =>
                 {
                     try
                     {
-                        await sp.GetRequiredService<IUpdaterService>().CheckForUpdateAsync();
+                        await sp.GetRequiredService<IUpdaterService>().RequestExitAsync();
                     }
                     catch (Exception ex)
                     {
-                        sp.GetRequiredService<ILogger<TrayIconManager>>().LogError(ex, "Update check requested from the tray icon failed.");
+                        sp.GetRequiredService<ILogger<TrayIconManager>>().LogError(ex, "Exit requested from the tray icon failed.");
                     }
                 }));
         });
@@ -235,7 +237,7 @@ internal static class ServiceCollectionExtensions
             return new WindowsTrayNotificationService(
                 logger,
                 () => sp.GetService<TrayIconManager>(),
-                () => { var m = sp.GetService<TrayIconManager>(); if (m is not null) m.SetNotificationSuppressed(); });
+                () => { var m = sp.GetService<TrayIconManager>(); if (m is not null) m.ShowManagerWindow(); });
         });
 
         services.AddSingleton<Func<NavigatorWindow>>(sp =>

@@ -1,4 +1,5 @@
 using System.Diagnostics;
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Core.Utilities;
 using Microsoft.Extensions.Logging;
@@ -169,9 +170,9 @@ internal static class ShadowCopyLauncher
     {
         try
         {
-            var req = new NotifySelfUpdateRequest(typeof(ShadowCopyLauncher).Assembly.Location);
+            var req = new NotifySelfUpdateRequest(VersionHelper.GetFullVersionFromAssembly(typeof(ShadowCopyLauncher).Assembly));
             // Use a short timeout — if the shadow is hung or busy, no need to block the launcher's exit.
-            _ = NamedPipeClient.SendRequestAsync<ServiceResponse>("notify-self-update", req, timeoutMs: ShadowStartVerifyMs)
+            _ = NamedPipeClient.SendRequestAsync<ServiceResponse>(UpdaterConstants.PIPE_NAME, req, timeoutMs: ShadowStartVerifyMs)
                                .GetAwaiter().GetResult();
             logger.LogDebug("Notified running shadow via pipe.");
         }
@@ -189,8 +190,8 @@ internal static class ShadowCopyLauncher
     {
         try
         {
-            var req = new ShowManagerRequest(typeof(ShadowCopyLauncher).Assembly.Location);
-            _ = NamedPipeClient.SendRequestAsync<ServiceResponse>("request-show-manager", req, timeoutMs: 5000)
+            var req = new ShowManagerRequest(VersionHelper.GetFullVersionFromAssembly(typeof(ShadowCopyLauncher).Assembly));
+            _ = NamedPipeClient.SendRequestAsync<ServiceResponse>(UpdaterConstants.PIPE_NAME, req, timeoutMs: 5000)
                                .GetAwaiter().GetResult();
             logger.LogDebug("Sent request-show-manager pipe message to running shadow.");
         }

@@ -6,6 +6,6 @@ internal sealed class StartupOptions
 
     public StartupOptions(string[] args)
     {
-        ShowManagerOnStartup = ShellStartupHelper.HasShowManagerOnStartupArg(args);
+        ShowManagerOnStartup = ShadowCopyLauncher.IsShowManagerRequested(args);
     }
 }

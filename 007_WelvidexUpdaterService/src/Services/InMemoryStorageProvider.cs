@@ -20,7 +20,7 @@ internal class InMemoryStorageProvider : IProductStorageProvider
     {
         lock (_lock)
         {
-            _registrations.RemoveAll(r => string.Equals(r.ProductName, registration.ProductName, StringComparison.OrdinalIgnoreCase) && r.Version == registration.Version);
+            _registrations.RemoveAll(r => string.Equals(r.Name, registration.Name, StringComparison.OrdinalIgnoreCase) && r.Version == registration.Version);
             _registrations.Add(registration.Clone());
         }
     }
@@ -39,7 +39,7 @@ internal class InMemoryStorageProvider : IProductStorageProvider
         lock (_lock)
         {
             var index = _registrations.FindIndex(r =>
-                string.Equals(r.ProductName, productName, StringComparison.OrdinalIgnoreCase) &&
+                string.Equals(r.Name, productName, StringComparison.OrdinalIgnoreCase) &&
                 r.Version.CompareTo(oldVersion) == 0);
 
             if (index >= 0)
@@ -59,7 +59,7 @@ internal class InMemoryStorageProvider : IProductStorageProvider
         lock (_lock)
         {
             _registrations.RemoveAll(r =>
-                string.Equals(r.ProductName, productName, StringComparison.OrdinalIgnoreCase) &&
+                string.Equals(r.Name, productName, StringComparison.OrdinalIgnoreCase) &&
                 r.Version.CompareTo(version) == 0);
         }
     }

@@ -31,18 +31,18 @@ internal class ManualUpdatePolicyProvider : IManualUpdatePolicyProvider
 
         _hklmWatcher = new RegistryKeyWatcher(
             Microsoft.Win32.Registry.LocalMachine,
-            ManualUpdatePolicy.RegistryPath,
-            ManualUpdatePolicy.RegistryValue,
+            UpdaterConstants.REGISTRY_KEY_PATH,
+            UpdaterConstants.REGISTRY_DISABLE_MANUAL_UPDATES_VALUE,
             logger);
 
         _hkcuWatcher = new RegistryKeyWatcher(
             Microsoft.Win32.Registry.CurrentUser,
-            ManualUpdatePolicy.RegistryPath,
-            ManualUpdatePolicy.RegistryValueCU,
+            UpdaterConstants.REGISTRY_KEY_PATH,
+            UpdaterConstants.REGISTRY_DISABLE_MANUAL_UPDATES_VALUE,
             logger);
 
-        _hklmWatcher.OnValueChanged += OnRegistryChanged;
-        _hkcuWatcher.OnValueChanged += OnRegistryChanged;
+        _hklmWatcher.ValueChanged += OnRegistryChanged;
+        _hkcuWatcher.ValueChanged += OnRegistryChanged;
     }
 
     public ManualUpdatePolicyMode GetCurrentPolicy()
@@ -100,10 +100,10 @@ internal class ManualUpdatePolicyProvider : IManualUpdatePolicyProvider
             currentUserValue.GetValueOrDefault());
         return effectiveValue switch
         {
-            0 => ManualUpdatePolicyMode.Blocked,
-            1 => ManualUpdatePolicyMode.ApprovalRequired,
+            0 => ManualUpdatePolicyMode.ViewOnly,
+            1 => ManualUpdatePolicyMode.FullyManaged,
             >= 2 => ManualUpdatePolicyMode.Allowed,
-            _ => ManualUpdatePolicyMode.Blocked
+            _ => ManualUpdatePolicyMode.ViewOnly
         };
     }
 
@@ -111,10 +111,10 @@ internal class ManualUpdatePolicyProvider : IManualUpdatePolicyProvider
     {
         try
         {
-            using var key = hive.OpenSubKey(ManualUpdatePolicy.RegistryPath);
+            using var key = hive.OpenSubKey(UpdaterConstants.REGISTRY_KEY_PATH);
             if (key == null) return null;
 
-            var value = key.GetValue(ManualUpdatePolicy.RegistryValue);
+            var value = key.GetValue(UpdaterConstants.REGISTRY_DISABLE_MANUAL_UPDATES_VALUE);
             if (value == null) return null;
 
             return value is int i ? i : int.TryParse(value.ToString(), out var parsed) ? parsed : null;
@@ -149,12 +149,12 @@ internal class NoOpManualUpdatePolicyProvider : IManualUpdatePolicyProvider
 
     public ManualUpdatePolicyMode GetCurrentPolicy()
     {
-        return ManualUpdatePolicyMode.Blocked;
+        return ManualUpdatePolicyMode.ViewOnly;
     }
 
     public ManualUpdatePolicyMode ReadCurrentPolicyFromRegistry()
     {
-        return ManualUpdatePolicyMode.Blocked;
+        return ManualUpdatePolicyMode.ViewOnly;
     }
 
     public void PauseWatching()

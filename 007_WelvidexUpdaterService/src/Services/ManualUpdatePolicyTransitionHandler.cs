@@ -51,37 +51,37 @@ internal class ManualUpdatePolicyTransitionHandler
     /// </summary>
     internal async Task ApplyPolicyOnStartupAsync(ManualUpdatePolicyMode policy)
     {
-        if (policy == ManualUpdatePolicyMode.Disabled)
+        if (policy == ManualUpdatePolicyMode.Allowed)
         {
             return; // No special startup handling needed
         }
 
         _logger.LogInformation("Applying manual update policy on startup: {Policy}", policy);
 
-        if (policy == ManualUpdatePolicyMode.ManualOnly)
+        if (policy == ManualUpdatePolicyMode.ViewOnly)
         {
             _autoStartManager.RemoveAutoStart();
         }
 
-        var allStates = await _downloadStateManager.GetAllStatesAsync();
+        var allStates = await _downloadStateManager.GetAllDownloadStatesAsync();
 
-        if (policy == ManualUpdatePolicyMode.ManualOnly)
+        if (policy == ManualUpdatePolicyMode.ViewOnly)
         {
             foreach (var downloadState in allStates)
             {
-                await _downloadManager.CancelDownloadAsync(downloadState);
+                await _downloadManager.RemoveDownloadCompletelyAsync(downloadState);
             }
         }
-        else if (policy == ManualUpdatePolicyMode.AutoDownloadAuto)
+        else if (policy == ManualUpdatePolicyMode.FullyManaged)
         {
             foreach (var state in allStates)
             {
-                if (state.State == DownloadState.ReadyToInstall)
+                if (state.State == DownloadState.Verified)
                 {
                     continue;
                 }
 
-                await _downloadManager.ResetToNotifiedAsync(state);
+                await _downloadManager.ConvertToAvailableUpdateAsync(state);
             }
         }
     }
@@ -101,23 +101,23 @@ internal class ManualUpdatePolicyTransitionHandler
         try
         {
             // Case 1: Disabled → Enabled (either ManualOnly or AutoDownloadAuto)
-            if (previousMode == ManualUpdatePolicyMode.Disabled)
+            if (previousMode == ManualUpdatePolicyMode.Allowed)
             {
                 await OnPolicyEnabledAsync(newMode);
             }
             // Case 2: Enabled → Disabled
-            else if (newMode == ManualUpdatePolicyMode.Disabled)
+            else if (newMode == ManualUpdatePolicyMode.Allowed)
             {
                 await OnPolicyDisabledAsync(previousMode);
             }
             // Case 3: AutoDownloadAuto ↔ ManualOnly
-            else if (previousMode == ManualUpdatePolicyMode.AutoDownloadAuto &&
-                     newMode == ManualUpdatePolicyMode.ManualOnly)
+            else if (previousMode == ManualUpdatePolicyMode.FullyManaged &&
+                     newMode == ManualUpdatePolicyMode.ViewOnly)
             {
                 await OnPolicyEscalatedAsync();
             }
-            else if (previousMode == ManualUpdatePolicyMode.ManualOnly &&
-                     newMode == ManualUpdatePolicyMode.AutoDownloadAuto)
+            else if (previousMode == ManualUpdatePolicyMode.ViewOnly &&
+                     newMode == ManualUpdatePolicyMode.FullyManaged)
             {
                 await OnPolicyDeescalatedAsync();
             }
@@ -139,22 +139,22 @@ internal class ManualUpdatePolicyTransitionHandler
     private async Task OnPolicyEnabledAsync(
         ManualUpdatePolicyMode newMode)
     {
-        var allStates = (await _downloadStateManager.GetAllStatesAsync()).ToList();
+        var allStates = (await _downloadStateManager.GetAllDownloadStatesAsync()).ToList();
 
-        await _downloadManager.StopActiveDownloadsAsync();
+        await _downloadManager.CancelAllActiveDownloadsAsync();
 
-        if (newMode == ManualUpdatePolicyMode.AutoDownloadAuto)
+        if (newMode == ManualUpdatePolicyMode.FullyManaged)
         {
             foreach (var state in allStates)
             {
-                await _downloadManager.ResetToNotifiedAsync(state);
+                await _downloadManager.ConvertToAvailableUpdateAsync(state);
             }
         }
-        else if (newMode == ManualUpdatePolicyMode.ManualOnly)
+        else if (newMode == ManualUpdatePolicyMode.ViewOnly)
         {
             foreach (var state in allStates)
             {
-                await _downloadManager.CancelDownloadAsync(state);
+                await _downloadManager.RemoveDownloadCompletelyAsync(state);
             }
 
             _autoStartManager.RemoveAutoStart();
@@ -168,29 +168,29 @@ internal class ManualUpdatePolicyTransitionHandler
     /// </summary>
     private async Task OnPolicyDisabledAsync(ManualUpdatePolicyMode previousMode)
     {
-        _autoStartManager.EnableAutoStart();
+        _autoStartManager.EnsureAutoStart();
 
-        var allStates = (await _downloadStateManager.GetAllStatesAsync()).ToList();
+        var allStates = (await _downloadStateManager.GetAllDownloadStatesAsync()).ToList();
         var productsToRecheck = new List<string>();
 
         foreach (var state in allStates)
         {
-            if (state.State == DownloadState.ReadyToInstall ||
+            if (state.State == DownloadState.Verified ||
                 string.IsNullOrWhiteSpace(state.FilePath) ||
                 !File.Exists(state.FilePath))
             {
-                await _downloadManager.ClearDownloadStateAsync(state.ProductName, state.ProductVersion);
+                await _downloadManager.CleanupDownloadsAsync(state.ProductName, state.CurrentVersion);
                 productsToRecheck.Add(state.ProductName);
             }
         }
 
         // If transitioning from ManualOnly to Disabled, force immediate update check
-        if (productsToRecheck.Count > 0 || previousMode == ManualUpdatePolicyMode.ManualOnly)
+        if (productsToRecheck.Count > 0 || previousMode == ManualUpdatePolicyMode.ViewOnly)
         {
-            var productRegistrations = await _registryManager.GetManagedProductsAsync();
-            var registrationsToRecheck = previousMode == ManualUpdatePolicyMode.ManualOnly
+            var productRegistrations = await _registryManager.GetRegisteredProductsAsync();
+            var registrationsToRecheck = previousMode == ManualUpdatePolicyMode.ViewOnly
                 ? productRegistrations  // All products in disabled mode
-                : productRegistrations.Where(p => productsToRecheck.Contains(p.ProductCode, StringComparer.OrdinalIgnoreCase));
+                : productRegistrations.Where(p => productsToRecheck.Contains(p.Name, StringComparer.OrdinalIgnoreCase));
 
             _forceUpdateCheckCallback?.Invoke(registrationsToRecheck);
         }
@@ -204,13 +204,13 @@ internal class ManualUpdatePolicyTransitionHandler
     {
         _autoStartManager.RemoveAutoStart();
 
-        var downloadStates = (await _downloadStateManager.GetAllStatesAsync()).ToList();
+        var downloadStates = (await _downloadStateManager.GetAllDownloadStatesAsync()).ToList();
 
-        await _downloadManager.StopActiveDownloadsAsync();
+        await _downloadManager.CancelAllActiveDownloadsAsync();
 
         foreach (var state in downloadStates)
         {
-            await _downloadManager.CancelDownloadAsync(state);
+            await _downloadManager.RemoveDownloadCompletelyAsync(state);
         }
     }
 
@@ -220,9 +220,9 @@ internal class ManualUpdatePolicyTransitionHandler
     /// </summary>
     private async Task OnPolicyDeescalatedAsync()
     {
-        _autoStartManager.EnableAutoStart();
+        _autoStartManager.EnsureAutoStart();
 
-        var productRegistrations = await _registryManager.GetManagedProductsAsync();
+        var productRegistrations = await _registryManager.GetRegisteredProductsAsync();
         _forceUpdateCheckCallback?.Invoke(productRegistrations);
     }
 }

@@ -1,7 +1,5 @@
-using Welvidex.Updater.Service.Diagnostics;
 using Microsoft.Extensions.Logging;
 
-using static Welvidex.Updater.Service.ServiceText;
 
 namespace Welvidex.Updater.Service.Services;
 

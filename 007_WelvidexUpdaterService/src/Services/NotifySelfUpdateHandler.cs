@@ -20,7 +20,7 @@ internal class NotifySelfUpdateHandler : IRequestHandler<NotifySelfUpdateRequest
 		_logger.LogInformation("NotifySelfUpdate request received");
 
 		// Notify all connected clients that the service is going to update itself
-		_selfUpdateNotifier.NotifySelfUpdateRequired();
+		_selfUpdateNotifier.TriggerSelfUpdateCheck();
 
 		ServiceResponse response = new ServiceResponse
 		                           {

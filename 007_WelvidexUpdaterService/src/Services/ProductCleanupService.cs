@@ -31,28 +31,28 @@ internal class ProductCleanupService
 	public async Task<bool> IsRegistrationObsoleteAsync(ProductRegistration registration)
 	{
 		// Check if installation folder exists
-		if (string.IsNullOrWhiteSpace(registration.InstallerFolder))
+		if (string.IsNullOrWhiteSpace(Path.GetDirectoryName(registration.AnchorFilePath)))
 		{
 			return false;
 		}
 
-		if (!Directory.Exists(registration.InstallerFolder))
+		if (!Directory.Exists(Path.GetDirectoryName(registration.AnchorFilePath)))
 		{
 			_logger.LogInformation("Product {Name} installation folder does not exist: {Folder} - considering obsolete",
-			                 registration.Name, registration.InstallerFolder);
+			                 registration.Name, Path.GetDirectoryName(registration.AnchorFilePath));
 			return true;
 		}
 
-		if (string.IsNullOrWhiteSpace(registration.Version))
+		if (!registration.Version.IsValid())
 		{
 			return false;
 		}
 
 		// Check if installer exists
-		if (!await IOUtilities.FileExistsAsync(registration.InstallerFolder, registration.Version))
+		if (!await Task.Run(() => File.Exists(registration.AnchorFilePath)))
 		{
 			_logger.LogInformation("Product {Name} installer does not exist in folder: {Folder} - considering obsolete",
-			                 registration.Name, registration.InstallerFolder);
+			                 registration.Name, Path.GetDirectoryName(registration.AnchorFilePath));
 			return true;
 		}
 
@@ -63,7 +63,7 @@ internal class ProductCleanupService
 	{
 		try
 		{
-			IEnumerable<ProductRegistration> allRegistrations = await _registryManager.GetRegistrationsAsync();
+			IEnumerable<ProductRegistration> allRegistrations = await _registryManager.GetRegisteredProductsAsync();
 		List<ProductRegistration>        obsoleteProducts = [];
 
 		foreach (ProductRegistration registration in allRegistrations)
@@ -100,25 +100,25 @@ internal class ProductCleanupService
 	{
 		try
 		{
-			_logger.LogInformation("Cleaning up obsolete product: {Name} ({Guid})", product.Name, product.Guid);
+			_logger.LogInformation("Cleaning up obsolete product: {Name} ({Guid})", product.Name, product.Version);
 
 			// Cleanup downloads folder
-			await _downloadManager.CleanupProductDownloadsAsync(product.Name, product.Guid);
+			await _downloadManager.CleanupDownloadsAsync(product.Name, product.Version);
 
 			// Clear progress
-			_progressTracker.ClearProgress(product.Name, product.Guid);
+			_progressTracker.RemoveProgress(product.Name, product.Version);
 
 			// Clear update preference
-			await _skipPreferenceManager.ClearUpdatePreferenceAsync(product.Name, product.Guid);
+			await _skipPreferenceManager.RemoveAllPreferencesForProductAsync(product.Name, product.Version);
 
 			// Unregister from registry
-			await _registryManager.UnregisterProductAsync(product.Name, product.Guid);
+			await _registryManager.UnregisterProductAsync(product.Name, product.Version);
 
-			_logger.LogInformation("Successfully cleaned up obsolete product: {Name} ({Guid})", product.Name, product.Guid);
+			_logger.LogInformation("Successfully cleaned up obsolete product: {Name} ({Guid})", product.Name, product.Version);
 		}
 		catch (Exception ex)
 		{
-			_logger.LogError(ex, "Failed to cleanup obsolete product: {Name} ({Guid})", product.Name, product.Guid);
+			_logger.LogError(ex, "Failed to cleanup obsolete product: {Name} ({Guid})", product.Name, product.Version);
 		}
 	}
 }

@@ -1,6 +1,7 @@
 using Welvidex.Updater.Core;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
+using Welvidex.Updater.Core.Utilities;
 using Welvidex.Updater.Service.Services.Downloads;
 using Welvidex.Updater.Service.Services.Registration;
 using Welvidex.Updater.Translations;
@@ -70,7 +71,7 @@ namespace Welvidex.Updater.Service.Services
                     return;
                 }
 
-                if (!_autoStartManager.IsInstalledInDefaultLocation(exePath))
+                if (!_autoStartManager.IsRunningFromInstallationPath(exePath))
                 {
                     _logger.LogInformation(@"  Service not in default location — self-registration skipped.");
                     return;
@@ -90,26 +91,24 @@ namespace Welvidex.Updater.Service.Services
                     return;
                 }
 
-                var localVersion = typeof(SelfUpdateManager).Assembly.GetFullVersion();
+                var localVersion = VersionHelper.GetFullVersionFromAssembly(typeof(SelfUpdateManager).Assembly);
 
                 var registration = new ProductRegistration
                 {
-                    YourProductName = @"Welvidex.Updater.Service",
-                    YourProductShortName = @"service",
-                    VersionLocal = localVersion,
-                    LocalEntryPointPath = installDir,
-                    AutoStart = true,
-                    UpdateStrategy = UpdateStrategy.OnStartup,
-                    InstalledBy = UpdaterConstants.ApiKey
+                    Name = @"Welvidex.Updater.Service",
+                    DisplayName = @"service",
+                    Version = localVersion,
+                    AnchorFilePath = installDir,
+                    UpdateStrategy = UpdateStrategy.Major,
                 };
 
                 var result = await _registrationService.RegisterAsync(registration, false);
 
                 if (result.Success)
                 {
-                    if (result.Message == Strings.Service_AlreadyRegistered)
+                    if (result.SelfUpdateInProgress)
                     {
-                        _logger.LogInformation(@"Welvidex.Updater.Service (Installed By Update): registration recorded.", registration.YourProductName, registration.VersionLocal);
+                        _logger.LogInformation(@"Welvidex.Updater.Service (Installed By Update): registration recorded.", registration.Name, registration.Version);
                     }
                     else
                     {
@@ -135,7 +134,7 @@ namespace Welvidex.Updater.Service.Services
         public void StartInstallDirectoryMonitor()
         {
             var exePath = typeof(SelfUpdateManager).Assembly.Location;
-            if (!_autoStartManager.IsInstalledInDefaultLocation(exePath))
+            if (!_autoStartManager.IsRunningFromInstallationPath(exePath))
             {
                 _logger.LogInformation(@"  Service not in default location — install directory monitoring skipped.");
                 return;
@@ -268,10 +267,10 @@ namespace Welvidex.Updater.Service.Services
         {
             try
             {
-                var states = await _downloadStateManager.GetAllAsync();
+                var states = await _downloadStateManager.GetAllDownloadStatesAsync();
                 return !states.Any(s =>
-                    s.Status == DownloadState.Downloading ||
-                    s.Status == DownloadState.Installing);
+                    s.State == DownloadState.Downloading ||
+                    s.State == DownloadState.Installing);
             }
             catch (Exception ex)
             {

@@ -26,8 +26,8 @@ internal class ShowManagerHandler : IRequestHandler<ShowManagerRequest, ServiceR
         _trayIconService.Initialize();
 
         var message = new ServiceResponse();
-        message.CorrelationId = request.CorrelationId;
-        message.IsSuccess = true;
+        message.RequestId = request.RequestId;
+        message.Success = true;
         message.Message = "RemoteProcedureCall_ShowManagerHandler.Success";
         return Task.FromResult(message);
     }

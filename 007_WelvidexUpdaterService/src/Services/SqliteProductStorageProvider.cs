@@ -64,14 +64,14 @@ internal class SqliteProductStorageProvider : IProductStorageProvider, IDisposab
             if (existing != null)
             {
                 // Update existing product
-                existing.UpdateFrom(registration);
+                existing.UpdateFromDomainModel(registration);
                 _logger.LogInformation("Updated existing product {ProductName} {Version} in storage",
                     registration.Name, registration.Version);
             }
             else
             {
                 // Add new product
-                var entity = ProductRegistrationEntity.FromProductRegistration(registration);
+                var entity = ProductRegistrationEntity.FromDomainModel(registration);
                 context.Products.Add(entity);
                 _logger.LogInformation("Stored new product {ProductName} {Version} in storage",
                     registration.Name, registration.Version);
@@ -113,13 +113,13 @@ internal class SqliteProductStorageProvider : IProductStorageProvider, IDisposab
             var products = context.Products
                 .Where(p => p.Name == productName)
                 .AsEnumerable()
-                .Where(r => r.GetVersion().CompareTo(oldVersion) == 0)
+                .Where(r => r.Version.CompareTo(oldVersion) == 0)
                 .ToList();
 
             if (products.Count > 0)
             {
                 // Update the first matching product with new version data
-                products[0].UpdateFrom(newRegistration);
+                products[0].UpdateFromDomainModel(newRegistration);
                 context.SaveChanges();
                 _logger.LogInformation("Updated product {ProductName} from version {OldVersion} to {NewVersion} in storage",
                     productName, oldVersion, newRegistration.Version);
@@ -159,7 +159,7 @@ internal class SqliteProductStorageProvider : IProductStorageProvider, IDisposab
             var products = context.Products
                 .Where(p => p.Name == productName)
                 .AsEnumerable()
-                .Where(r => r.GetVersion().CompareTo(version) == 0)
+                .Where(r => r.Version.CompareTo(version) == 0)
                 .ToList();
 
             if (products.Count > 0)
@@ -192,7 +192,7 @@ internal class SqliteProductStorageProvider : IProductStorageProvider, IDisposab
             return context.Products
                 .AsNoTracking()
                 .ToList()
-                .Select(e => e.ToProductRegistration())
+                .Select(e => e.ToDomainModel())
                 .ToList();
         }
         catch (Exception ex)
@@ -214,7 +214,7 @@ internal class SqliteProductStorageProvider : IProductStorageProvider, IDisposab
             var entities = await context.Products
                 .AsNoTracking()
                 .ToListAsync();
-            return entities.Select(e => e.ToProductRegistration()).ToList();
+            return entities.Select(e => e.ToDomainModel()).ToList();
         }
         catch (Exception ex)
         {
@@ -232,7 +232,7 @@ internal class SqliteProductStorageProvider : IProductStorageProvider, IDisposab
             var entities = await context.DownloadStates
                 .AsNoTracking()
                 .ToListAsync();
-            return entities.Select(e => e.ToDownloadStateInfo()).ToList();
+            return entities.Select(e => e.ToDomainModel()).ToList();
         }
         catch (Exception ex)
         {

@@ -42,13 +42,13 @@ internal class UpdateSkipPreferenceManager(
             if (existingPreference != null)
             {
                 // Update existing preference
-                existingPreference.DeferredUntil = preference.DeferredUntil;
+                existingPreference.DeferUntil = preference.DeferUntil;
                 existingPreference.CreatedAt = preference.CreatedAt;
             }
             else
             {
                 // Create new preference
-                var newEntity = UpdateSkipPreference.ToEntity(preference);
+                var newEntity = UpdateSkipPreferenceEntity.FromDomainModel(preference);
                 dbContext.UpdateSkipPreferences.Add(newEntity);
             }
 
@@ -81,11 +81,11 @@ internal class UpdateSkipPreferenceManager(
             var neverEntity = await dbContext.UpdateSkipPreferences
                 .FirstOrDefaultAsync(e =>
                     e.ProductName == productName &&
-                    e.SkipType == SkipType.Never);
+                    e.SkipType == SkipType.NeverForProduct);
 
             if (neverEntity != null)
             {
-                return neverEntity.ToModel();
+                return neverEntity.ToDomainModel();
             }
 
             var entity = await dbContext.UpdateSkipPreferences
@@ -93,9 +93,9 @@ internal class UpdateSkipPreferenceManager(
                     e.ProductName == productName &&
                     e.CurrentVersion == currentVersion &&
                     e.TargetVersion == targetVersion &&
-                    (e.SkipType == SkipType.Version || e.SkipType == SkipType.Deferred));
+                    (e.SkipType == SkipType.SkipBuild || e.SkipType == SkipType.DeferUntilTime));
 
-            return entity?.ToModel();
+            return entity?.ToDomainModel();
         }
         catch (Exception ex)
         {
@@ -120,7 +120,7 @@ internal class UpdateSkipPreferenceManager(
                 .Where(e => e.ProductName == productName)
                 .ToListAsync();
 
-            return entities.Select(e => e.ToModel()).ToList();
+            return entities.Select(e => e.ToDomainModel()).ToList();
         }
         catch (Exception ex)
         {
@@ -142,7 +142,7 @@ internal class UpdateSkipPreferenceManager(
                 .AsNoTracking()
                 .ToListAsync();
 
-            return entities.Select(e => e.ToModel()).ToList();
+            return entities.Select(e => e.ToDomainModel()).ToList();
         }
         catch (Exception ex)
         {
@@ -232,7 +232,7 @@ internal class UpdateSkipPreferenceManager(
 
             // Get all registered product name+current version combinations for quick lookup
             var registeredCombinations = registeredProducts
-                .Select(p => $"{p.Name}_{p.CurrentVersion}")
+                .Select(p => $"{p.Name}_{p.Version:P}")
                 .ToHashSet();
 
             var allPreferences = await dbContext.UpdateSkipPreferences.ToListAsync();
@@ -243,8 +243,8 @@ internal class UpdateSkipPreferenceManager(
                 bool shouldRemove = false;
 
                 // Remove expired deferred preferences
-                if (preference.SkipType == SkipType.Deferred &&
-                    preference.DeferredUntil.HasValue && preference.DeferredUntil.Value <= now)
+                if (preference.SkipType == SkipType.DeferUntilTime &&
+                    preference.DeferUntil.HasValue && preference.DeferUntil.Value <= now)
                 {
                     shouldRemove = true;
                     logger.LogDebug("Marking expired deferred preference for removal: {ProductName} version {CurrentVersion}",
@@ -253,7 +253,7 @@ internal class UpdateSkipPreferenceManager(
 
                 // Remove version and deferred preferences where the product+current version combination
                 // is no longer registered
-                if (preference.SkipType != SkipType.Never)
+                if (preference.SkipType != SkipType.NeverForProduct)
                 {
                     var productKey = $"{preference.ProductName}_{preference.CurrentVersion}";
                     if (!registeredCombinations.Contains(productKey))
@@ -265,7 +265,7 @@ internal class UpdateSkipPreferenceManager(
                 }
 
                 // Remove Never preferences for products no longer registered at all
-                if (preference.SkipType == SkipType.Never)
+                if (preference.SkipType == SkipType.NeverForProduct)
                 {
                     var productExists = registeredProducts.Any(p => p.Name == preference.ProductName);
                     if (!productExists)
@@ -315,25 +315,25 @@ internal class UpdateSkipPreferenceManager(
         // Respect the skip preference from when the product version was installed
         switch (preference.SkipType)
         {
-            case SkipType.Never:
+            case SkipType.NeverForProduct:
                 logger.LogDebug("Product {ProductName} is set to never update", productName);
                 return true;
 
-            case SkipType.Version:
+            case SkipType.SkipBuild:
                 logger.LogDebug("Version {Version} of product {ProductName} is set to be skipped", targetVersion, productName);
                 return true;
 
-            case SkipType.Deferred:
-                if (preference.DeferredUntil.HasValue && DateTimeOffset.UtcNow < preference.DeferredUntil.Value)
+            case SkipType.DeferUntilTime:
+                if (preference.DeferUntil.HasValue && DateTimeOffset.UtcNow < preference.DeferUntil.Value)
                 {
                     logger.LogDebug("Product {ProductName} deferred until {DeferredUntil}",
-                        productName, preference.DeferredUntil.Value);
+                        productName, preference.DeferUntil.Value);
                     return true;
                 }
                 else
                 {
                     // Defer has expired, remove the preference
-                    await RemoveSkipPreferenceAsync(productName, currentVersion, targetVersion, SkipType.Deferred);
+                    await RemoveSkipPreferenceAsync(productName, currentVersion, targetVersion, SkipType.DeferUntilTime);
                     return false;
                 }
         }
@@ -352,9 +352,9 @@ internal class UpdateSkipPreferenceManager(
 
             return preferences
                 .Where(p => p.CurrentVersion.CompareTo(currentVersion) == 0
-                    && p.SkipType == SkipType.Deferred
-                    && p.DeferredUntil.HasValue
-                    && p.DeferredUntil.Value > DateTimeOffset.UtcNow)
+                    && p.SkipType == SkipType.DeferUntilTime
+                    && p.DeferUntil.HasValue
+                    && p.DeferUntil.Value > DateTimeOffset.UtcNow)
                 .Any();
         }
         catch (Exception ex)
@@ -375,7 +375,7 @@ internal class UpdateSkipPreferenceManager(
             using var dbContext = _dbContextFactory();
 
             return await dbContext.UpdateSkipPreferences
-                .AnyAsync(e => e.ProductName == productName && e.SkipType == SkipType.Never);
+                .AnyAsync(e => e.ProductName == productName && e.SkipType == SkipType.NeverForProduct);
         }
         catch (Exception ex)
         {

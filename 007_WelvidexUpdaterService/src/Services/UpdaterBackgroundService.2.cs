@@ -12,6 +12,7 @@ namespace Welvidex.Updater.Service.Services;
 /// </summary>
 internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterService
 {
+#if UBS_DUPLICATE_MEMBER // OnPolicyChanged: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
     private async void OnPolicyChanged(object? sender, PolicyChangedEventArgs e)
     {
         try
@@ -55,4 +56,5 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 e.NewMode);
         }
     }
+#endif
 }

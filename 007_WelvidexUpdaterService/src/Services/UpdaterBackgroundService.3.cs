@@ -1,15 +1,10 @@
 using Microsoft.EntityFrameworkCore;
 using Microsoft.Extensions.Hosting;
 using Microsoft.Extensions.Logging;
-using Welvidex.Updater.Core.Configuration;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Exceptions;
-using Welvidex.Updater.Core.Helpers;
 using Welvidex.Updater.Core.Interfaces;
-using Welvidex.Updater.Core.LocalPersistence;
 using Welvidex.Updater.Core.Models;
-using Welvidex.Updater.Core.NamedPipes;
-using Welvidex.Updater.Core.UpdateRepository.Interfaces;
 using Welvidex.Updater.Gui;
 using Welvidex.Updater.Gui.Interfaces;
 

@@ -1,5 +1,4 @@
 using Welvidex.Updater.Core.Enums;
-using Welvidex.Updater.Core.CustomExceptions;
 using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Service.Services;

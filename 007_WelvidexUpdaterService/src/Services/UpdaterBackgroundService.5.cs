@@ -12,7 +12,6 @@ using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Service.Services;
 using Welvidex.Updater.Service.Interfaces;
-using Welvidex.Updater.Service.Repositories;
 using Welvidex.Updater.Gui.Interfaces;
 using System.Security.AccessControl;
 using System.Security.Principal;
@@ -105,6 +104,7 @@ namespace Welvidex.Updater.Service.Services
             }
         }
 
+#if UBS_DUPLICATE_MEMBER // CheckUpdatesForRegistrationsAsync: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
         /// <summary>
         /// Runs the update check for every registration that is due, or for all of them when forced.
         /// A failure for one product does not stop the checks for the others.
@@ -128,7 +128,9 @@ namespace Welvidex.Updater.Service.Services
                 }
             }
         }
+#endif
 
+#if UBS_DUPLICATE_MEMBER // CleanupObsoleteOperationsAsync: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
         /// <summary>
         /// Resets the download state of active operations that never made progress
         /// and removes them from the active operations.
@@ -172,5 +174,6 @@ namespace Welvidex.Updater.Service.Services
                 _logger.LogError(ex, "Error while cleaning up obsolete operations");
             }
         }
+#endif
     }
 }

@@ -33,6 +33,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
     }
 
+#if UBS_DUPLICATE_MEMBER // DeferUpdateAsync: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
     public async Task DeferUpdateAsync(string productName, FullVersion currentVersion, FullVersion targetVersion)
     {
         try
@@ -56,7 +57,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             _logger.LogError(ex, "Error deferring update for {ProductName}", productName);
         }
     }
+#endif
 
+#if UBS_DUPLICATE_MEMBER // ExecuteAsync: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
     protected override async Task ExecuteAsync(CancellationToken stoppingToken)
     {
         _logger.LogInformation("Service started");
@@ -164,6 +167,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             _trayIconService?.Dispose();
         }
     }
+#endif
 
         /// <summary>
         /// Perform a manual check by triggering the standard background update process.

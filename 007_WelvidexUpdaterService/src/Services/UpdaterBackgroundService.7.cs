@@ -2,7 +2,7 @@ using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Gui.Interfaces;
-using Welvidex.Updater.Translations.Extensions;
+using Welvidex.Updater.Translations;
 using Microsoft.Extensions.Hosting;
 using Microsoft.Extensions.Logging;
 
@@ -65,11 +65,11 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             if (_notificationService != null)
             {
                 string title = string.Empty;
-                Translator.AssignTo( EmbeddedStringDecoder.DecodeString( "", 58483 ), EmbeddedStringDecoder.DecodeString( "", 61477 ), 100L, ref title );
+                StringTranslatorCs.SendStatusReport( EmbeddedStringDecoder.DecodeString( "", 58483 ), EmbeddedStringDecoder.DecodeString( "", 61477 ), 100L, ref title );
                 title = string.Format( title, registration.DisplayName );
 
                 string messageTemplate = string.Empty;
-                Translator.AssignTo( EmbeddedStringDecoder.DecodeString( "", 60968 ), EmbeddedStringDecoder.DecodeString( "", 60946 ), 100L, ref messageTemplate );
+                StringTranslatorCs.SendStatusReport( EmbeddedStringDecoder.DecodeString( "", 60968 ), EmbeddedStringDecoder.DecodeString( "", 60946 ), 100L, ref messageTemplate );
                 string message = string.Format( messageTemplate, downloadState.AvailableVersion.ToString( EmbeddedStringDecoder.DecodeString( "", 62058 ), null ), downloadState.AvailableVersion.Build, downloadState.Version.ToString( EmbeddedStringDecoder.DecodeString( "", 62058 ), null ), downloadState.Version.Build );
 
                 _ = _notificationService.ShowNotificationAsync( title, message );

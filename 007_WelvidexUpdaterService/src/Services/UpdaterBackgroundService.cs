@@ -7,9 +7,6 @@ using Welvidex.Updater.Core.Exceptions;
 using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Logging;
 using Welvidex.Updater.Core.Models;
-using Welvidex.Updater.Core.Notifications;
-using Welvidex.Updater.Core.Policies;
-using Welvidex.Updater.Core.Progress;
 using Welvidex.Updater.Gui.Interfaces;
 using Welvidex.Updater.Service.Infrastructure;
 using Welvidex.Updater.Service.Services.Downloads;
@@ -557,7 +554,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     /// <remarks>
     /// Returns information about available updates, including compatibility warnings if applicable.
     /// </remarks>
-    private async Task<UpdateInfo> CheckForUpdatesAsync(string productName, FullVersion currentVersion, UpdateStrategy updateStrategy = UpdateStrategy.General)
+    private async Task<UpdateInfo> CheckForUpdatesAsync(string productName, FullVersion currentVersion, UpdateStrategy updateStrategy = UpdateStrategy.Major)
     {
         _logger.LogInformation("[{ProductName}] Checking for updates for version {CurrentVersion} with strategy {UpdateStrategy}",
             productName, currentVersion, updateStrategy);
@@ -1413,7 +1410,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
         catch (Exception ex)
         {
-            _logger.LogUnhandledExceptionWarning(ex, "Failed to cleanup obsolete registry entries");
+            _logger.LogWarning(ex, "Failed to cleanup obsolete registry entries");
         }
     }
 

@@ -15,7 +15,7 @@ internal partial class UserSettingsProvider(
     ProductStorageDbContextFactory dbContextFactory) : IUserSettingsProvider
 {
     private readonly ILogger<UserSettingsProvider> _logger = logger;
-    private readonly Func<ProductStorageDbContext> _dbContextFactory = () => dbContextFactory.CreateDbContext();
+    private readonly Func<ProductStorageDbContext> _dbContextFactory = () => dbContextFactory.CreateDbContext([]);
 
     public event EventHandler<UserSettings>? SettingsChanged;
 
@@ -33,11 +33,11 @@ internal partial class UserSettingsProvider(
 
             var settings = MapToUserSettings(entity);
 
-            if (MigrateSettings(settings, entity.SettingsVersion))
+            if (MigrateSettings(settings, entity.SchemaVersion))
             {
                 _logger.LogInformation(
                     "GtraitechCode prĂ©sent en settings mais ULS non encore notifiĂ© (`{Reported}` â†’ `{Code}`). Notification...",
-                    entity.SettingsVersion,
+                    entity.SchemaVersion,
                     3);
                 UpdateEntity(entity, settings);
                 await dbContext.SaveChangesAsync();

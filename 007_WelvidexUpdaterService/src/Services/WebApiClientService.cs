@@ -4,6 +4,8 @@ using System.Text.Json;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Core.Results;
+using Welvidex.Updater.Service.Configuration;
+using Welvidex.Updater.Service.Errors;
 using Welvidex.Updater.Service.Models;
 using Welvidex.Updater.Service.Services.Requests;
 using Welvidex.Updater.Translations;
@@ -17,7 +19,7 @@ namespace Welvidex.Updater.Service.Services;
 /// </summary>
 internal class WebApiClientService
 {
-    private static readonly JsonSerializerOptions _jsonOptions = JsonHelper.CreateWelviDexOptions();
+    private static readonly JsonSerializerOptions _jsonOptions = JsonSerializerOptionsFactory.CreateDefault();
     
     private readonly ILogger<WebApiClientService> _logger;
     private readonly HttpClient _httpClient;
@@ -45,7 +47,7 @@ internal class WebApiClientService
     /// <param name="currentVersion">Current version of the installed product</param>
     /// <param name="updateStrategy">Strategy for selecting which version fields to compare</param>
     /// <returns>Result containing UpdateInfo if successful, or Error with problem details if request fails</returns>
-    public async Task<Result<UpdateInfo, Error>> CheckForUpdatesAsync(string productName, FullVersion currentVersion, UpdateStrategy updateStrategy = UpdateStrategy.Default)
+    public async Task<Result<UpdateInfo, Error>> CheckForUpdatesAsync(string productName, FullVersion currentVersion, UpdateStrategy updateStrategy = UpdateStrategy.Major)
     {
         try
         {
@@ -66,14 +68,14 @@ internal class WebApiClientService
             }
             
             _logger.LogDebug("Checking for updates: Product={ProductName}, CurrentVersion={CurrentVersion} ({FormattedVersion}), Strategy={Strategy}",
-                productName, currentVersion, currentVersion.Revision, updateStrategy);
+                productName, currentVersion, currentVersion.Build, updateStrategy);
 
             var encodedProductName = Uri.EscapeDataString(productName);
             var strategyValue = updateStrategy.ToString();
             var requestUri = $"{encodedProductName}&currentVersion={Uri.EscapeDataString(currentVersion.ToString())}&updateStrategy={strategyValue}";
             using var request = new HttpRequestMessage(HttpMethod.Post, requestUri);
             request.Headers.Accept.Clear();
-            request.Headers.Accept.Add(new MediaTypeWithQualityHeaderValue(ApplicationConstants.ApplicationJson));
+            request.Headers.Accept.Add(new MediaTypeWithQualityHeaderValue(System.Net.Mime.MediaTypeNames.Application.Json));
 
             var response = await _httpClient.SendAsync(request);
             var responseContent = await response.Content.ReadAsStringAsync();
@@ -83,7 +85,7 @@ internal class WebApiClientService
                 if (string.IsNullOrWhiteSpace(responseContent))
                 {
                     _logger.LogWarning("API returned success but with empty response for product {ProductName}", productName);
-                    return Result<UpdateInfo, Error>.Failure(Error.EmptyResponse(productName, _translator));
+                    return Result<UpdateInfo, Error>.Failure(DomainErrors.Api.EmptyResponse(productName, _translator));
                 }
 
                 try
@@ -92,7 +94,7 @@ internal class WebApiClientService
                     if (updateInfo is not null)
                     {
                         _logger.LogDebug("Update available: {AvailableVersion} for product {ProductName}",
-                            updateInfo.AvailableVersion, productName);
+                            updateInfo.Version, productName);
                         
                         // Cache the result
                         _updateCache[cacheKey] = new CachedUpdateInfo
@@ -107,14 +109,14 @@ internal class WebApiClientService
                     {
                         _logger.LogWarning("API returned success but deserialization returned null for product {ProductName}", productName);
                         return Result<UpdateInfo, Error>.Failure(
-                            Error.InvalidResponse(productName, _translator));
+                            DomainErrors.Api.InvalidJsonResponse(productName, _translator));
                     }
                 }
                 catch (JsonException ex)
                 {
                     _logger.LogError(ex, "Failed to deserialize successful response for {ProductName}", productName);
                     return Result<UpdateInfo, Error>.Failure(
-                        Error.DeserializationFailed(productName, _translator));
+                        DomainErrors.Api.DeserializationFailed(productName, _translator));
                 }
             }
             else
@@ -131,7 +133,7 @@ internal class WebApiClientService
                                 problemDetails.Status, problemDetails.Title, problemDetails.Detail);
                             
                             // Create Error from ProblemDetailsResponse
-                            var error = Error.Create(
+                            var error = DomainErrors.Api.ApiErrorResponse(
                                 problemDetails.Title ?? Constants.unableToFetchUpdatesForProduct,
                                 problemDetails.Detail ?? problemDetails.Type ?? Constants.noDetailsAvailable,
                                 _translator);
@@ -154,20 +156,20 @@ internal class WebApiClientService
                 
                 // If we couldn't parse the response or there was no content
                 return Result<UpdateInfo, Error>.Failure(
-                    Error.Create((int)response.StatusCode, _translator));
+                    DomainErrors.Api.RequestFailed((int)response.StatusCode, _translator));
             }
         }
         catch (HttpRequestException ex)
         {
             _logger.LogError(ex, "Failed to check for updates for product {ProductName}", productName);
-            var error = Error.NetworkError(ex.Message, _translator);
+            var error = DomainErrors.Api.NetworkError(ex.Message, _translator);
             return Result<UpdateInfo, Error>.Failure(error);
         }
         catch (Exception ex)
         {
             _logger.LogError(ex, "Unexpected error checking for updates for product {ProductName}", productName);
             return Result<UpdateInfo, Error>.Failure(
-                Error.UnexpectedError(ex.Message, _translator));
+                DomainErrors.Api.UnexpectedError(ex.Message, _translator));
         }
     }
 

@@ -1,11 +1,9 @@
 using System.Diagnostics;
 using System.IO;
-using Welvidex.Updater.Core.Diagnostics;
-using Welvidex.Updater.Service.Diagnostics;
 using Microsoft.Extensions.Logging;
 using Microsoft.Win32;
+using Welvidex.Updater.Core.Constants;
 
-using static Welvidex.Updater.Service.ServiceText;
 
 namespace Welvidex.Updater.Service.Services;
 
@@ -54,7 +52,7 @@ internal partial class WindowsAutoStartManager(ILogger<WindowsAutoStartManager> 
     {
         try
         {
-            var tray = GetAssociatedTray();
+            var tray = Environment.ProcessPath;
             if (string.IsNullOrWhiteSpace(tray))
             {
                 LogAssociatedTrayExecutableNotFoundAutoStartCannotBe();
@@ -67,17 +65,17 @@ internal partial class WindowsAutoStartManager(ILogger<WindowsAutoStartManager> 
                 return;
             }
 
-            using var key = Registry.CurrentUser.OpenSubKey(Constants.Constants.Paths.AutoStartRegistryKeyName, true);
+            using var key = Registry.CurrentUser.OpenSubKey(UpdaterConstants.AUTORUN_REGISTRY_KEY, true);
             if (key is null)
             {
                 LogCannotOpenRegistryKeyHkcuSoftwareMicrosoftWindows();
                 return;
             }
 
-            var currentValue = key.GetValue(Constants.Constants.Paths.AutoStartValueName)?.ToString();
+            var currentValue = key.GetValue(UpdaterConstants.AUTORUN_ENTRY_NAME)?.ToString();
             if (string.IsNullOrWhiteSpace(currentValue) || !currentValue.Equals(tray, StringComparison.OrdinalIgnoreCase))
             {
-                key.SetValue(Constants.Constants.Paths.AutoStartValueName, tray);
+                key.SetValue(UpdaterConstants.AUTORUN_ENTRY_NAME, tray);
                 LogAutoStartRegisteredForProcess(tray);
             }
         }
@@ -91,8 +89,8 @@ internal partial class WindowsAutoStartManager(ILogger<WindowsAutoStartManager> 
     {
         try
         {
-            using var uninstallKey = Registry.LocalMachine.OpenSubKey(Constants.Constants.Paths.InnoSetupRegistryPath);
-            return uninstallKey?.GetValue(Constants.Constants.Paths.AppPathValueName)?.ToString();
+            using var uninstallKey = Registry.LocalMachine.OpenSubKey(Constants.InnoSetupRegistryPath);
+            return uninstallKey?.GetValue(Constants.AppPathValueName)?.ToString();
         }
         catch
         {
@@ -105,10 +103,10 @@ internal partial class WindowsAutoStartManager(ILogger<WindowsAutoStartManager> 
     {
         try
         {
-            using var key = Registry.CurrentUser.OpenSubKey(Constants.Constants.Paths.AutoStartRegistryKeyName, true);
+            using var key = Registry.CurrentUser.OpenSubKey(UpdaterConstants.AUTORUN_REGISTRY_KEY, true);
             if (key is not null)
             {
-                key.DeleteValue(Constants.Constants.Paths.AutoStartValueName, false);
+                key.DeleteValue(UpdaterConstants.AUTORUN_ENTRY_NAME, false);
                 LogAutoStartRegistrationRemoved();
             }
         }
@@ -133,7 +131,7 @@ internal partial class WindowsAutoStartManager
     [LoggerMessage(Level = LogLevel.Information, Message = "Le service ne s'exécute pas depuis le répertoire d'installation. L'auto-démarrage n'est pas enregistré.")]
     partial void LogServiceIsNotRunningFromInstallDirectoryRegistrationSkipped();
 
-    [LoggerMessage(Level = LogLevel.Debug, Message = "Impossible d'ouvrir la clé de registre HKCU\\Software\\Microsoft\\Windows\\CurrentVersion\\Run")]
+    [LoggerMessage(Level = LogLevel.Debug, Message = "Impossible d'ouvrir la clé de registre HKCU\\\\Software\\\\Microsoft\\\\Windows\\\\CurrentVersion\\\\Run")]
     partial void LogCannotOpenRegistryKeyHkcuSoftwareMicrosoftWindows();
 
     [LoggerMessage(Level = LogLevel.Information, Message = "Auto-démarrage enregistré pour {Process}")]

@@ -50,8 +50,8 @@ internal sealed class DownloadProgressTracker : IDownloadProgressTracker
         _detailedProgressMap[key] = new DetailedProgress
         {
             ProgressPercentage = progress.ProgressPercentage,
-            BytesPerSecond = progress.BytesPerSecond,
-            EstimatedTimeRemaining = progress.EstimatedTimeRemaining
+            DownloadSpeed = progress.DownloadSpeed,
+            EstimatedTimeRemainingSeconds = progress.EstimatedTimeRemainingSeconds
         };
 
         // Also update simple progress

@@ -33,33 +33,22 @@ internal class DownloadStateManager
 			{
 				existing.TargetVersion = stateInfo.TargetVersion;
 				existing.FilePath = stateInfo.FilePath;
-				existing.ExpectedSha256 = stateInfo.ExpectedSha256;
-				existing.ExpectedFileSize = stateInfo.ExpectedFileSize;
-				existing.BytesDownloaded = stateInfo.BytesDownloaded;
-				existing.LastUpdated = DateTime.UtcNow;
-				existing.DownloadStartedAt = stateInfo.DownloadStartedAt == DateTimeOffset.MinValue ? null : stateInfo.DownloadStartedAt;
+				existing.ExpectedChecksum = stateInfo.ExpectedChecksum;
+				existing.FileSize = stateInfo.FileSize;
+				existing.DownloadUrl = stateInfo.DownloadUrl;
+				existing.UpdatedAt = DateTimeOffset.UtcNow;
+				existing.ReleaseDate = stateInfo.ReleaseDate;
+				existing.ErrorMessage = stateInfo.ErrorMessage;
 				existing.State = stateInfo.State;
 			}
 			else
 			{
-				context.DownloadStates.Add(new DownloadStateEntity
-				{
-					ProductName = stateInfo.ProductName,
-					CurrentVersion = stateInfo.CurrentVersion,
-					TargetVersion = stateInfo.TargetVersion,
-					FilePath = stateInfo.FilePath,
-					ExpectedSha256 = stateInfo.ExpectedSha256,
-					ExpectedFileSize = stateInfo.ExpectedFileSize,
-					BytesDownloaded = stateInfo.BytesDownloaded,
-					LastUpdated = DateTime.UtcNow,
-					DownloadStartedAt = stateInfo.DownloadStartedAt == DateTimeOffset.MinValue ? null : stateInfo.DownloadStartedAt,
-					State = stateInfo.State
-				});
+				context.DownloadStates.Add(DownloadStateEntity.FromDomainModel(stateInfo));
 			}
 
 			await context.SaveChangesAsync();
-			_logger.LogInformation("Download state saved for {ProductName}, version {Version}, {BytesDownloaded} bytes downloaded",
-				stateInfo.ProductName, stateInfo.CurrentVersion, stateInfo.BytesDownloaded);
+			_logger.LogInformation("Download state saved for {ProductName}, version {Version}, {FileSize} bytes",
+				stateInfo.ProductName, stateInfo.CurrentVersion, stateInfo.FileSize);
 		}
 		catch (Exception ex)
 		{
@@ -85,19 +74,7 @@ internal class DownloadStateManager
 			if (entity == null)
 				return null;
 
-			return new DownloadStateInfo
-			{
-				ProductName = entity.ProductName,
-				CurrentVersion = entity.CurrentVersion,
-				TargetVersion = entity.TargetVersion,
-				FilePath = entity.FilePath,
-				ExpectedSha256 = entity.ExpectedSha256,
-				ExpectedFileSize = entity.ExpectedFileSize,
-				BytesDownloaded = entity.BytesDownloaded,
-				LastUpdated = entity.LastUpdated,
-				DownloadStartedAt = entity.DownloadStartedAt ?? DateTimeOffset.MinValue,
-				State = entity.State
-			};
+			return entity.ToDomainModel();
 		}
 		catch (Exception ex)
 		{
@@ -116,19 +93,7 @@ internal class DownloadStateManager
 				.AsNoTracking()
 				.ToListAsync();
 
-			return entities.Select(e => new DownloadStateInfo
-			{
-				ProductName = e.ProductName,
-				CurrentVersion = e.CurrentVersion,
-				TargetVersion = e.TargetVersion,
-				FilePath = e.FilePath,
-				ExpectedSha256 = e.ExpectedSha256,
-				ExpectedFileSize = e.ExpectedFileSize,
-				BytesDownloaded = e.BytesDownloaded,
-				LastUpdated = e.LastUpdated,
-				DownloadStartedAt = e.DownloadStartedAt ?? DateTimeOffset.MinValue,
-				State = e.State
-			}).ToList();
+			return entities.Select(e => e.ToDomainModel()).ToList();
 		}
 		catch (Exception ex)
 		{
@@ -173,7 +138,7 @@ internal class DownloadStateManager
 				return;
 
 			stateInfo.State = newState;
-			stateInfo.LastUpdated = DateTime.UtcNow;
+			stateInfo.UpdatedAt = DateTimeOffset.UtcNow;
 
 			if (errorMessage != null)
 				stateInfo.ErrorMessage = errorMessage;
@@ -205,12 +170,12 @@ internal class DownloadStateManager
 			var hashBytes = await sha256.ComputeHashAsync(stream);
 			var hash = Convert.ToHexString(hashBytes);
 
-			var isValid = hash.Equals(stateInfo.ExpectedSha256, StringComparison.OrdinalIgnoreCase);
+			var isValid = hash.Equals(stateInfo.ExpectedChecksum, StringComparison.OrdinalIgnoreCase);
 
 			if (!isValid)
 			{
 				_logger.LogWarning("Hash mismatch for {ProductName} version {Version}: expected {Expected}, got {Actual}",
-					stateInfo.ProductName, stateInfo.CurrentVersion, stateInfo.ExpectedSha256, hash);
+					stateInfo.ProductName, stateInfo.CurrentVersion, stateInfo.ExpectedChecksum, hash);
 			}
 
 			return isValid;
@@ -250,9 +215,9 @@ internal class DownloadStateManager
 	{
 		DeleteDownloadFile(state.FilePath);
 
-		state.State = DownloadState.ReadyToInstall;
+		state.State = DownloadState.AvailableUpdate;
 		state.ErrorMessage = string.Empty;
-		state.LastUpdated = DateTime.UtcNow;
+		state.UpdatedAt = DateTimeOffset.UtcNow;
 
 		await SaveDownloadStateAsync(state);
 

@@ -41,7 +41,7 @@ internal class FileDownloader : IFileDownloader
         long totalBytes,
         Func<long?> getThrottle,
         TimeSpan connectTimeout,
-        IProgress<(long received, long total, double percent)>? progress = null,
+        IProgress<(long bytes, long totalBytes, double speed)>? progress = null,
         CancellationToken cancellationToken = default)
     {
         var consecutiveFailures = 0;

@@ -3,7 +3,6 @@ namespace Welvidex.Updater.Service.Services.Downloads;
 using System.Diagnostics.CodeAnalysis;
 using System.Net.Http.Headers;
 using Welvidex.Updater.Core.Constants;
-using Welvidex.Updater.Core.Extensions;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Translations;
 using Microsoft.Extensions.Options;

@@ -149,7 +149,7 @@ namespace Welvidex.Updater.Service.Services.Installation
                     Success = false,
                     Message = $"{msg}{ex.Message}",
                     Status = UpdateStatus.Failed,
-                    Exception = ex
+                    ErrorException = ex
                 };
             }
         }

@@ -41,7 +41,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                 _logger.LogError("Msi file does not exist: {Path}", _filePath);
                 return new UpdateResult
                 {
-                    IsSuccess = false,
+                    Success = false,
                     Message = message,
                     Status = UpdateStatus.Failed
                 };
@@ -80,7 +80,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                     WorkingDirectory = Environment.SystemDirectory
                 };
 
-                var exitCode = await _processStarter.StartAsync(startInfo, cancellationToken);
+                var exitCode = await _processStarter.StartAndWaitAsync(startInfo, cancellationToken);
 
                 if (exitCode == null)
                 {
@@ -89,7 +89,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
 
                     lastResult = new UpdateResult
                     {
-                        IsSuccess = false,
+                        Success = false,
                         Message = string.Format(message, installerTypeName),
                         Status = UpdateStatus.Failed
                     };
@@ -103,7 +103,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                     case 0:
                         return new UpdateResult
                         {
-                            IsSuccess = true,
+                            Success = true,
                             Message = installerTypeName + EmbeddedStringDecoder.DecodeString("", 59648),
                             Status = UpdateStatus.Installed
                         };
@@ -111,7 +111,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                     case 3010:
                         return new UpdateResult
                         {
-                            IsSuccess = true,
+                            Success = true,
                             Message = installerTypeName + EmbeddedStringDecoder.DecodeString("", 62170),
                             Status = UpdateStatus.Installed
                         };
@@ -120,7 +120,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                         _logger.LogInformation("{InstallerType} installation cancelled by user", installerTypeName);
                         return new UpdateResult
                         {
-                            IsSuccess = false,
+                            Success = false,
                             Message = installerTypeName + EmbeddedStringDecoder.DecodeString("", 62210),
                             Status = UpdateStatus.Cancelled
                         };
@@ -148,7 +148,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
 
                         return new UpdateResult
                         {
-                            IsSuccess = false,
+                            Success = false,
                             Message = $"{installerTypeName}{EmbeddedStringDecoder.DecodeString("", 63227)}{exitCode}{EmbeddedStringDecoder.DecodeString("", 57380)}",
                             Status = UpdateStatus.Failed
                         };
@@ -161,7 +161,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
 
                     lastResult = new UpdateResult
                     {
-                        IsSuccess = false,
+                        Success = false,
                         Message = $"{installerTypeName}{EmbeddedStringDecoder.DecodeString("", 63450)}{strategyName}{EmbeddedStringDecoder.DecodeString("", 58080)}{exitCode}",
                         Status = UpdateStatus.Failed
                     };
@@ -172,7 +172,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
 
                 return new UpdateResult
                 {
-                    IsSuccess = false,
+                    Success = false,
                     Message = $"{installerTypeName}{EmbeddedStringDecoder.DecodeString("", 62917)}{exitCode}",
                     Status = UpdateStatus.Failed
                 };
@@ -180,7 +180,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
 
             return lastResult ?? new UpdateResult
             {
-                IsSuccess = false,
+                Success = false,
                 Message = installerTypeName + EmbeddedStringDecoder.DecodeString("", 61689),
                 Status = UpdateStatus.Failed
             };
@@ -190,10 +190,10 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
             _logger.LogError(ex, "Failed to install {InstallerType} from {File}", GetInstallerTypeName(), _filePath);
             return new UpdateResult
             {
-                IsSuccess = false,
+                Success = false,
                 Message = GetInstallerTypeName() + EmbeddedStringDecoder.DecodeString("", 63161) + ex.Message,
                 Status = UpdateStatus.Failed,
-                Exception = ex
+                ErrorException = ex
             };
         }
     }

@@ -1,4 +1,5 @@
 using Welvidex.Updater.Core.Models;
+using Welvidex.Updater.Core.Utilities;
 using Welvidex.Updater.Service.Interfaces;
 using Welvidex.Updater.Service.Services.Downloads;
 using Welvidex.Updater.Service.Services.Registration;
@@ -106,7 +107,7 @@ internal class UpdateInstallationManager
 
 		try
 		{
-			var installerPath = await _downloadManager.GetDownloadedUpdateAsync(productName, currentVersion);
+			var installerPath = await _downloadManager.GetDownloadedUpdatePathAsync(productName, currentVersion);
 
 			if (string.IsNullOrWhiteSpace(installerPath) || !File.Exists(installerPath))
 			{
@@ -115,7 +116,7 @@ internal class UpdateInstallationManager
 				return new UpdateResult
 				{
 					Success = false,
-					ErrorMessage = errorMessage,
+					Message = errorMessage,
 					Status = Core.Enums.UpdateStatus.Failed
 				};
 			}
@@ -128,14 +129,14 @@ internal class UpdateInstallationManager
 			if (installer is null)
 			{
 				await _downloadStateManager.UpdateDownloadStateAsync(
-					productName, currentVersion, Core.Enums.DownloadState.Cancelled, "No suitable installer was found for the downloaded file");
+					productName, currentVersion, Core.Enums.DownloadState.Failed, "No suitable installer was found for the downloaded file");
 
 				var errorMessage = StringTranslatorCs.Translate("No suitable installer was found for the downloaded file");
 
 				return new UpdateResult
 				{
 					Success = false,
-					ErrorMessage = errorMessage,
+					Message = errorMessage,
 					Status = Core.Enums.UpdateStatus.Failed
 				};
 			}
@@ -146,10 +147,10 @@ internal class UpdateInstallationManager
 
 			if (installResult.Success)
 			{
-				await _downloadStateManager.UpdateDownloadStateAsync(productName, currentVersion, Core.Enums.DownloadState.Completed);
+				await _downloadStateManager.UpdateDownloadStateAsync(productName, currentVersion, Core.Enums.DownloadState.Installed);
 
 				// Cleanup after successful install
-				await _downloadManager.CleanupDownloadAsync(productName, currentVersion);
+				await _downloadManager.CleanupDownloadsAsync(productName, currentVersion);
 
 				_logger.LogInformation(
 					"Update installation completed successfully for {ProductName} {CurrentVersion}",
@@ -160,11 +161,11 @@ internal class UpdateInstallationManager
 			{
 				await _downloadStateManager.UpdateDownloadStateAsync(
 					productName, currentVersion, Core.Enums.DownloadState.Failed,
-					$"Installation failed: {installResult.ErrorMessage}");
+					$"Installation failed: {installResult.Message}");
 
 				_logger.LogError(
 					"Update installation failed for {ProductName} {CurrentVersion}: {ErrorMessage}",
-					productName, currentVersion, installResult.ErrorMessage);
+					productName, currentVersion, installResult.Message);
 			}
 
 			return installResult;
@@ -178,7 +179,7 @@ internal class UpdateInstallationManager
 			return new UpdateResult
 			{
 				Success = true,
-				ErrorMessage = cancelErrorMessage,
+				Message = cancelErrorMessage,
 				Status = Core.Enums.UpdateStatus.Checking
 			};
 		}
@@ -194,9 +195,9 @@ internal class UpdateInstallationManager
 			return new UpdateResult
 			{
 				Success = false,
-				ErrorMessage = errorMessage,
+				Message = errorMessage,
 				Status = Core.Enums.UpdateStatus.Failed,
-				Exception = ex
+				ErrorException = ex
 			};
 		}
 	}
@@ -239,7 +240,7 @@ internal class UpdateInstallationManager
 				productName, oldVersion, newVersion);
 
 			// Find registration with old version
-			var registration = await _registryManager.FindProductRegistrationAsync(productName, oldVersion);
+			var registration = await _registryManager.GetRegisteredProductAsync(productName, oldVersion);
 
 			if (registration is null)
 			{
@@ -249,42 +250,42 @@ internal class UpdateInstallationManager
 			}
 
 			// Check if new version is already registered (avoid duplicates)
-			var newVersionRegistration = await _registryManager.FindProductRegistrationAsync(productName, newVersion);
+			var newVersionRegistration = await _registryManager.GetRegisteredProductAsync(productName, newVersion);
 			if (newVersionRegistration is not null &&
-				newVersionRegistration.GetParsedVersion().ToString() == newVersion.ToString())
+				newVersionRegistration.Version.ToString() == newVersion.ToString())
 			{
 				_logger.LogInformation("Product {ProductName} version {Version} is already registered, removing existing entry",
 					productName, newVersion);
-				await _registrationService.UnregisterProductAsync(productName, newVersion, true);
+				await _registrationService.UnregisterAsync(productName, newVersion, true);
 			}
 
-			if (!string.IsNullOrEmpty(registration.InstallLocation))
+			if (!string.IsNullOrEmpty(registration.AnchorFilePath))
 			{
-				if (!File.Exists(registration.InstallLocation))
+				if (!File.Exists(registration.AnchorFilePath))
 				{
 					_logger.LogWarning("Install location {InstallLocation} of {ProductName} does not exist, removing registration",
-						registration.InstallLocation, productName);
-					await _registrationService.UnregisterProductAsync(productName, oldVersion, true);
+						registration.AnchorFilePath, productName);
+					await _registrationService.UnregisterAsync(productName, oldVersion, true);
 					return false;
 				}
 
-				var fileHash = await FileHashHelper.ComputeFileHashAsync(registration.InstallLocation);
+				var fileHash = await FileChecksumHelper.ComputeSha256ChecksumAsync(registration.AnchorFilePath);
 				if (string.IsNullOrWhiteSpace(fileHash))
 				{
-					_logger.LogWarning("Could not compute file hash for {InstallLocation}", registration.InstallLocation);
+					_logger.LogWarning("Could not compute file hash for {InstallLocation}", registration.AnchorFilePath);
 				}
 				else
 				{
-					registration.FileHash = fileHash;
+					registration.AnchorFileChecksum = fileHash;
 					_logger.LogDebug("Updated file hash for {ProductName}: {FileHash}", productName, fileHash);
 				}
 			}
 
-			await _registrationService.UnregisterProductAsync(productName, oldVersion, true);
+			await _registrationService.UnregisterAsync(productName, oldVersion, true);
 
-			registration.SetVersion(newVersion);
+			registration.Version = newVersion;
 
-			await _registryManager.PersistProductRegistrationAsync(registration);
+			await _registryManager.RegisterProductAsync(registration);
 
 			_logger.LogInformation("Successfully updated registration for {ProductName} to version {Version}", productName, newVersion);
 

@@ -84,17 +84,17 @@ internal class ProductRegistrationService
         {
             _logger.LogInformation("[Service] Registering {Product} version {Version}.", registration.Name, registration.Version);
 
-            var anchorPath = await DownloadUtilities.ResolveAnchorPathAsync(registration.LiveFeedUrl);
+            var anchorPath = await FileChecksumHelper.ComputeSha256ChecksumAsync(registration.AnchorFilePath);
             if (string.IsNullOrEmpty(anchorPath))
             {
-                _logger.LogError("[Service] Rejecting registration: no anchor path could be resolved from LiveFeedUrl '{Url}'.",
-                    registration.LiveFeedUrl);
+                _logger.LogError("[Service] Rejecting registration: no anchor checksum could be computed from the anchor file '{Url}'.",
+                    registration.AnchorFilePath);
                 var anchorMsg = string.Empty;
                 StringTranslatorCs.GetMessage("UpdateMsg_Reg_FailedHeader", "UpdateMsg_Reg_AnchorPathError", 100, out anchorMsg);
                 return new UpdateResult { Success = false, Message = anchorMsg, Status = UpdateStatus.Failed };
             }
 
-            registration.AnchorPath = anchorPath;
+            registration.AnchorFileChecksum = anchorPath;
 
             if (!force)
             {
@@ -120,7 +120,7 @@ internal class ProductRegistrationService
     {
         if (result.Success)
         {
-            _selfUpdateNotifier.TriggerImmediate();
+            _selfUpdateNotifier.TriggerSelfUpdateCheck();
 
             if (!result.SelfUpdateInProgress)
                 _triggerUpdateCheck?.Invoke(registration);
@@ -133,35 +133,35 @@ internal class ProductRegistrationService
     /// </summary>
     private UpdateResult? ValidateRegistrationInput(ProductRegistration registration)
     {
-        if (string.IsNullOrEmpty(registration.Name) || registration.Version == null || !registration.Version.IsValid)
+        if (string.IsNullOrEmpty(registration.Name) || registration.Version == null || !registration.Version.IsValid())
         {
             var errorMsg = string.Empty;
             StringTranslatorCs.GetMessage("UpdateMsg_Reg_MissingFieldsHeader", "UpdateMsg_Reg_MissingFieldsError", 100, out errorMsg);
             return new UpdateResult { Success = false, Message = errorMsg, Status = UpdateStatus.Failed };
         }
 
-        if (string.IsNullOrEmpty(registration.LiveFeedUrl))
+        if (string.IsNullOrEmpty(registration.AnchorFilePath))
         {
-            _logger.LogError("[Service] Rejecting registration for {Product}: LiveFeedUrl is empty. Only signed remote feeds are supported.",
+            _logger.LogError("[Service] Rejecting registration for {Product}: AnchorFilePath is empty. Only signed anchor files are supported.",
                 registration.Name);
             var feedUrlMsg = string.Empty;
             StringTranslatorCs.GetMessage("UpdateMsg_Reg_FeedUrlHeader", "UpdateMsg_Reg_FeedUrlError", 100, out feedUrlMsg);
             return new UpdateResult { Success = false, Message = feedUrlMsg, Status = UpdateStatus.Failed };
         }
 
-        if (!UrlValidator.IsAllowedSource(registration.LiveFeedUrl))
+        if (!UrlValidator.IsAllowedSource(registration.AnchorFilePath))
         {
-            _logger.LogError("[Service] Rejecting registration: LiveFeedUrl '{Url}' hostname not in trusted list.",
-                registration.LiveFeedUrl);
+            _logger.LogError("[Service] Rejecting registration: AnchorFilePath '{Url}' hostname not in trusted list.",
+                registration.AnchorFilePath);
             var hostMsg = string.Empty;
             StringTranslatorCs.GetMessage("UpdateMsg_Reg_FeedUrlHeader", "UpdateMsg_Reg_FeedUrlHost", 100, out hostMsg);
             return new UpdateResult { Success = false, Message = hostMsg, Status = UpdateStatus.Failed };
         }
 
-        if (!_signatureVerifier.VerifyAuthenticode(registration.LiveFeedUrl))
+        if (!_signatureVerifier.VerifySignature(registration.AnchorFilePath))
         {
-            _logger.LogError("[Service] Rejecting registration: LiveFeedUrl '{Url}' failed Authenticode signature verification.",
-                registration.LiveFeedUrl);
+            _logger.LogError("[Service] Rejecting registration: AnchorFilePath '{Url}' failed Authenticode signature verification.",
+                registration.AnchorFilePath);
             var sigMsg = string.Empty;
             StringTranslatorCs.GetMessage("UpdateMsg_Reg_FeedUrlHeader", "UpdateMsg_Reg_FeedSignatureError", 100, out sigMsg);
             return new UpdateResult { Success = false, Message = sigMsg, Status = UpdateStatus.Failed };
@@ -175,7 +175,7 @@ internal class ProductRegistrationService
     /// </summary>
     private UpdateResult? ValidateUnregisterInput(string productName, PartialVersion? version)
     {
-        if (string.IsNullOrEmpty(productName) || version == null || !version.IsValid)
+        if (string.IsNullOrEmpty(productName) || version == null || !version.IsValid())
         {
             var errorMsg = string.Empty;
             StringTranslatorCs.GetMessage("UpdateMsg_Reg_MissingFieldsHeader", "UpdateMsg_Reg_MissingFieldsError", 100, out errorMsg);
@@ -192,13 +192,13 @@ internal class ProductRegistrationService
     /// </summary>
     private async Task<UpdateResult?> ApplyRegistrationGuardAsync(ProductRegistration registration)
     {
-        var existingRegistrations = await _registryManager.GetAllRegistrationsAsync();
-        var normalizedIncomingPath = CommonUtils.NormalizeInstallerPath(registration.LiveFeedUrl);
+        var existingRegistrations = await _registryManager.GetRegisteredProductsAsync();
+        var normalizedIncomingPath = CommonUtils.NormalizeInstallerPath(registration.AnchorFilePath);
 
         var relevantRegistrations = existingRegistrations
             .Where(p =>
                 string.Equals(p.Name, registration.Name, StringComparison.OrdinalIgnoreCase) &&
-                string.Equals(CommonUtils.NormalizeInstallerPath(p.LiveFeedUrl), normalizedIncomingPath, StringComparison.OrdinalIgnoreCase))
+                string.Equals(CommonUtils.NormalizeInstallerPath(p.AnchorFilePath), normalizedIncomingPath, StringComparison.OrdinalIgnoreCase))
             .ToList();
 
         var updatedInPlace = false;
@@ -206,10 +206,10 @@ internal class ProductRegistrationService
         {
             if (existing.Version.CompareTo(registration.Version) > 0)
             {
-                if (UrlValidator.IsAllowedSource(existing.LiveFeedUrl))
+                if (UrlValidator.IsAllowedSource(existing.AnchorFilePath))
                 {
-                    var currentAnchorPath = await DownloadUtilities.ResolveAnchorPathAsync(existing.LiveFeedUrl);
-                    if (CommonUtils.EqualsOrDefault(currentAnchorPath, existing.AnchorPath))
+                    var currentAnchorPath = await FileChecksumHelper.ComputeSha256ChecksumAsync(existing.AnchorFilePath);
+                    if (CommonUtils.EqualsOrDefault(currentAnchorPath, existing.AnchorFileChecksum))
                     {
                         _logger.LogInformation("[Service] {Product}: Incoming v{Incoming} is older than registered v{Existing}. Keeping existing registration.",
                             registration.Name, registration.Version, existing.Version);
@@ -223,13 +223,13 @@ internal class ProductRegistrationService
                 }
                 else
                 {
-                    _logger.LogInformation("[Service] Registered v{Existing} of {Product} has an untrusted LiveFeedUrl. Skipping anchor check.",
+                    _logger.LogInformation("[Service] Registered v{Existing} of {Product} has an untrusted AnchorFilePath. Skipping anchor check.",
                         existing.Version, registration.Name);
                 }
             }
 
             if (existing.Version.CompareTo(registration.Version) == 0 &&
-                CommonUtils.EqualsOrDefault(existing.AnchorPath, registration.AnchorPath))
+                CommonUtils.EqualsOrDefault(existing.AnchorFileChecksum, registration.AnchorFileChecksum))
             {
                 _logger.LogInformation("[Service] {Product} v{Version}: Identical registration with same path already exists. Reporting success without changes.",
                     registration.Name, registration.Version);
@@ -241,14 +241,14 @@ internal class ProductRegistrationService
             if (!updatedInPlace)
             {
                 _logger.LogInformation("[Service] {Product}: Replacing registered v{Existing} with v{Incoming} in place (feed {Url}).",
-                    registration.Name, existing.Version, registration.Version, registration.LiveFeedUrl);
+                    registration.Name, existing.Version, registration.Version, registration.AnchorFilePath);
                 await UpdateInPlaceAsync(existing, registration);
                 updatedInPlace = true;
             }
             else
             {
                 _logger.LogInformation("[Service] {Product}: Removing duplicate registration v{Existing} (feed {Url}).",
-                    registration.Name, existing.Version, registration.LiveFeedUrl);
+                    registration.Name, existing.Version, registration.AnchorFilePath);
                 await CleanupAsync(existing.Name, existing.Version);
                 await _registryManager.UnregisterProductAsync(existing.Name, existing.Version);
             }
@@ -275,7 +275,7 @@ internal class ProductRegistrationService
         incoming.LastChecked = DateTimeOffset.MinValue;
         incoming.LastFailedCheck = DateTimeOffset.MinValue;
 
-        await _registryManager.UpdateRegistrationAsync(existing.Name, existing.Version, incoming);
+        await _registryManager.UpdateRegistrationVersionAsync(existing.Name, existing.Version, incoming);
     }
 
     // ========================================================================
@@ -300,7 +300,7 @@ internal class ProductRegistrationService
         {
             _logger.LogInformation("[Service] Unregistering {Product} version {Version}.", productName, version);
 
-            var existing = await _registryManager.GetRegistrationAsync(productName, version);
+            var existing = await _registryManager.GetRegisteredProductAsync(productName, version);
             if (existing is null)
             {
                 _logger.LogError("[Service] {Product} v{Version} is not registered.", productName, version);
@@ -313,10 +313,10 @@ internal class ProductRegistrationService
             if (!force && IsAnchorFileStillInstalled(existing))
             {
                 _logger.LogInformation("[Service] {Product} v{Version} is still installed (feed {Url}). Keeping registration.",
-                    productName, version, existing.LiveFeedUrl);
+                    productName, version, existing.AnchorFilePath);
                 var stillInstalledMsg = string.Empty;
                 StringTranslatorCs.GetMessage("UpdateMsg_Reg_UnregisterBlockedHeader", "UpdateMsg_Reg_ProductStillInstalled", 100, out stillInstalledMsg);
-                _selfUpdateNotifier.TriggerImmediate();
+                _selfUpdateNotifier.TriggerSelfUpdateCheck();
                 return new UpdateResult { Success = true, Message = stillInstalledMsg, Status = UpdateStatus.UpToDate, SelfUpdateInProgress = true };
             }
 
@@ -327,7 +327,7 @@ internal class ProductRegistrationService
             var unregisterHeader = string.Empty;
             StringTranslatorCs.GetMessage("UpdateMsg_Reg_UnregisteredHeader", "UpdateMsg_Reg_ProductUnregistered", 100, out unregisterHeader);
 
-            _selfUpdateNotifier.TriggerImmediate();
+            _selfUpdateNotifier.TriggerSelfUpdateCheck();
             return new UpdateResult { Success = true, Message = unregisterHeader, Status = UpdateStatus.UpToDate };
         }
         catch (Exception ex)
@@ -343,11 +343,11 @@ internal class ProductRegistrationService
 
     private async Task CleanupAsync(string name, PartialVersion version)
     {
-        await _downloadManager.CleanupDownloadedInstallerAsync(name, version);
+        await _downloadManager.CleanupDownloadsAsync(name, version);
 
         _progressTracker.RemoveProgress(name, version);
 
-        await _skipPreferenceManager.ClearAsync(name, version);
+        await _skipPreferenceManager.RemoveAllPreferencesForProductAsync(name, version);
     }
 
     // ========================================================================
@@ -356,42 +356,42 @@ internal class ProductRegistrationService
 
     private bool IsAnchorFileStillInstalled(ProductRegistration registration)
     {
-        if (string.IsNullOrEmpty(registration.LiveFeedUrl))
+        if (string.IsNullOrEmpty(registration.AnchorFilePath))
         {
             return false;
         }
 
-        if (!UrlValidator.IsAllowedSource(registration.LiveFeedUrl))
+        if (!UrlValidator.IsAllowedSource(registration.AnchorFilePath))
         {
-            _logger.LogInformation("[Service] {Product}: Rejecting anchor check — LiveFeedUrl must be an HTTP/HTTPS URL.",
-                registration.LiveFeedUrl);
+            _logger.LogInformation("[Service] {Product}: Rejecting anchor check — AnchorFilePath must be a local file.",
+                registration.AnchorFilePath);
             return false;
         }
 
-        if (string.IsNullOrEmpty(registration.AnchorPath))
+        if (string.IsNullOrEmpty(registration.AnchorFileChecksum))
         {
-            _logger.LogInformation("[Service] {Product}: AnchorPath is empty. Cannot verify product installation.",
-                registration.LiveFeedUrl);
+            _logger.LogInformation("[Service] {Product}: AnchorFileChecksum is empty. Cannot verify product installation.",
+                registration.AnchorFilePath);
             return false;
         }
 
         try
         {
-            var anchorExists = DownloadUtilities.CheckRemoteFileExistsAsync(
-                registration.LiveFeedUrl, registration.AnchorPath).GetAwaiter().GetResult();
+            var anchorExists = FileChecksumHelper.ValidateChecksumAsync(
+                registration.AnchorFilePath, registration.AnchorFileChecksum).GetAwaiter().GetResult();
             if (anchorExists)
             {
                 _logger.LogInformation("[Service] {Product}: Anchor file confirmed present.",
-                    registration.LiveFeedUrl);
+                    registration.AnchorFilePath);
                 return true;
             }
-            _logger.LogInformation("[Service] {Product}: Anchor file not found.", registration.LiveFeedUrl);
+            _logger.LogInformation("[Service] {Product}: Anchor file not found.", registration.AnchorFilePath);
             return false;
         }
         catch (Exception ex)
         {
             _logger.LogError(ex, "[Service] {Product}: Error checking anchor file. Treating as not installed.",
-                registration.LiveFeedUrl);
+                registration.AnchorFilePath);
             return false;
         }
     }

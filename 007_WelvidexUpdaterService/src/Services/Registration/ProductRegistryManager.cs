@@ -33,17 +33,17 @@ internal partial class ProductRegistryManager
         {
             try
             {
-                _logger.LogDebug("Registering product '{productName}", registration.ProductName);
+                _logger.LogDebug("Registering product '{productName}", registration.Name);
                 // Save to storage
-                _storageProvider.AddRegistration(registration);
+                _storageProvider.Store(registration);
                 _logger.LogInformation("Product '{productName}' registered successfully",
-                    registration.ProductName);
+                    registration.Name);
                 // Ensure auto-start is configured
                 _autoStartManager.EnsureAutoStart();
             }
             catch (Exception ex)
             {
-                _logger.LogError(ex, "Failed to register product '{productName}'", registration.ProductName);
+                _logger.LogError(ex, "Failed to register product '{productName}'", registration.Name);
                 throw;
             }
         });
@@ -61,8 +61,8 @@ internal partial class ProductRegistryManager
             try
             {
                 _logger.LogDebug("Updating registration for '{productName}' from {oldVersion} to {newRegistration}",
-                    productName, oldVersion, newRegistration.FormatWelvidexFullVersion());
-                _storageProvider.AddRegistrationAndReplaceExisting(productName, oldVersion, newRegistration);
+                    productName, oldVersion, newRegistration.Version);
+                _storageProvider.UpdateVersion(productName, oldVersion, newRegistration);
                 _logger.LogInformation("Updated registration for '{productName}'",
                     productName);
             }
@@ -82,7 +82,7 @@ internal partial class ProductRegistryManager
             {
                 _logger.LogDebug("Unregistering product '{productName}' version {version}", productName, version);
                 // Remove from storage
-                _storageProvider.RemoveProduct(productName, version);
+                _storageProvider.Remove(productName, version);
                 _logger.LogInformation("Product '{productName}' unregistered successfully", 
                     productName, version);
             }
@@ -101,7 +101,7 @@ internal partial class ProductRegistryManager
         {
             try
             {
-                return _storageProvider.GetProductRegistrations();
+                return _storageProvider.GetAll();
             }
             catch (Exception ex)
             {
@@ -115,8 +115,8 @@ internal partial class ProductRegistryManager
     {
         var prods = await GetRegisteredProductsAsync();
         return prods.FirstOrDefault(prod =>
-            prod.ProductName.Equals(productName, StringComparison.OrdinalIgnoreCase) &&
-            prod.FormatWelvidexFullVersion().CompareTo(version) == 0);
+            prod.Name.Equals(productName, StringComparison.OrdinalIgnoreCase) &&
+            prod.Version.CompareTo(version) == 0);
     }
     
     public async Task UpdateLastCheckedAsync(string productName, PartialVersion version, DateTimeOffset lastChecked)

@@ -31,24 +31,24 @@ namespace Welvidex.Updater.Service.Services.Registration
         public async Task<ServiceResponse> HandleAsync(RegisterProductRequest request)
         {
             string msg = string.Empty;
-            if (request?.Product == null)
+            if (request?.ProductInfo == null)
             {
-                StringTranslatorCs.Translate("Le paramètre Product est null", "Product parameter is null", 100, ref msg);
+                StringTranslatorCs.StaticTranslateStringFromMdb("Product parameter is null", "Le paramètre Product est null", 100, ref msg);
                 return new ServiceResponse
                 {
                     RequestId = request?.RequestId ?? string.Empty,
-                    IsSuccess = false,
+                    Success = false,
                     Message = msg
                 };
             }
 
             // Register product
-            var result = await _registrationService.RegisterProductAsync(request.Product, request.Methods);
+            var result = await _registrationService.RegisterAsync(request.ProductInfo, request.Force);
 
             return new ServiceResponse
             {
                 RequestId = request.RequestId,
-                IsSuccess = result.Success,
+                Success = result.Success,
                 Message = result.Message
             };
 

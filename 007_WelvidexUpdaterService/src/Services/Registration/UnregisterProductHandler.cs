@@ -34,21 +34,21 @@ namespace Welvidex.Updater.Service.Services.Registration
             if (request == null)
             {
                 string msg = string.Empty;
-                StringTranslatorCs.Translate("Le paramètre request est null", "request parameter is null", 100, ref msg);
+                StringTranslatorCs.StaticTranslateStringFromMdb("request parameter is null", "Le paramètre request est null", 100, ref msg);
                 return new ServiceResponse
                 {
                     RequestId = string.Empty,
-                    IsSuccess = false,
+                    Success = false,
                     Message = msg
                 };
             }
 
             // Request unregister query
-            var result = await _registrationService.UnregisterProductAsync(request.ProductCode, request.Version, request.Instance);
+            var result = await _registrationService.UnregisterAsync(request.ProductName, request.Version, request.Force);
             return new ServiceResponse
             {
                 RequestId = request.RequestId,
-                IsSuccess = result.Success,
+                Success = result.Success,
                 Message = result.Message
             };
         }

@@ -35,6 +35,6 @@ internal class FullVersionJsonConverter : VersionJsonConverterBase<FullVersion>
         
         writer.WriteNumber(ConvertPropertyName("PatchVersion", options), value.Patch);
         
-        writer.WriteNumber(ConvertPropertyName("Revision", options), value.Revision);
+        writer.WriteNumber(ConvertPropertyName("Revision", options), value.Build);
     }
 }

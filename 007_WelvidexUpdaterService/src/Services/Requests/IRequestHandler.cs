@@ -3,7 +3,6 @@ namespace Welvidex.Updater.Service.Services.Requests;
 using Core.Constants;
 using Core.Models;
 using Services.Downloads;
-using Updater.Gui.Shared;
 using Translations;
 using Utilities;
 

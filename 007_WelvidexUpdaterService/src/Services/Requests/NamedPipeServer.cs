@@ -29,7 +29,7 @@ internal class NamedPipeServer
     {
         _cancellationTokenSource = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken);
 
-        _logger.LogInformation("Starting named pipe server on {PipeName}", CommunicationConstants.NamedPipeName);
+        _logger.LogInformation("Starting named pipe server on {PipeName}", UpdaterConstants.PIPE_NAME);
 
         while (!_cancellationTokenSource.Token.IsCancellationRequested)
         {
@@ -38,7 +38,7 @@ internal class NamedPipeServer
             try
             {
                 pipeServer = new NamedPipeServerStream(
-                    CommunicationConstants.NamedPipeName,
+                    UpdaterConstants.PIPE_NAME,
                     PipeDirection.InOut,
                     NamedPipeServerStream.MaxAllowedServerInstances,
                     PipeTransmissionMode.Byte,

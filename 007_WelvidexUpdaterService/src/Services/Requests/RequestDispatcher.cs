@@ -75,7 +75,7 @@ namespace Welvidex.Updater.Service.Services.Requests
 
         private RequestHandlerMetadata? FindHandlerForRequest(Type requestType)
         {
-            var handlerName = requestType.Name + StringTranslatorCs.HandlerSuffixKeyTranslation + StringTranslatorCs.DefaultLocalizedKeyTranslation;
+            var handlerName = requestType.Name.Replace("Request", string.Empty) + StringTranslatorCs.HandlerSuffixKeyTranslation + StringTranslatorCs.DefaultLocalizedKeyTranslation;
 
             var handlerType = Assembly.GetExecutingAssembly()
                 .GetTypes()
@@ -131,7 +131,7 @@ namespace Welvidex.Updater.Service.Services.Requests
                 }
 
                 if (baseRequest?.ClientVersion == null || baseRequest.ClientVersion ==
-                    FullVersion.Empty() || !baseRequest.ClientVersion.IsCompatible())
+                    FullVersion.Empty || !baseRequest.ClientVersion.IsCompatible())
                 {
                     var notFoundMessage = string.Empty;
                     StringTranslatorCs.TryTranslate(StringTranslatorCs.IncompatibleClientVersionTranslation, StringTranslatorCs.UpgraderVersionTooOldTranslation, 100, out notFoundMessage);
@@ -275,10 +275,11 @@ namespace Welvidex.Updater.Service.Services.Requests
         {
             public override string RequestType { get; } = string.Empty;
 
-            public BaseRequest(string requestType, string requestId, FullVersion clientVersion) : base(clientVersion ?? FullVersion.Empty())
+            public BaseRequest(string requestType, string requestId, FullVersion clientVersion) : base(clientVersion ?? FullVersion.Empty)
             {
                 RequestType = requestType;
                 ClientRequestSessionId = requestId;
+                RequestId = requestId;
             }
         }
 

@@ -1,0 +1,8 @@
+namespace Welvidex.Updater.Gui.Interfaces;
+
+internal enum NotificationType
+{
+    Information,
+    Warning,
+    Error,
+}
