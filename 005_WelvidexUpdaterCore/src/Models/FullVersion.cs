@@ -4,7 +4,12 @@ public partial record FullVersion : PartialVersion, IComparable<FullVersion>
 {
 	private readonly int _build;
 
-	public FullVersion(int Major, int Minor, int Revision, int Build) : base(Major, Minor, Revision)
+	public FullVersion() : this(0, 0, 0, 0)
+	{
+	}
+
+	[System.Text.Json.Serialization.JsonConstructor]
+	public FullVersion(int Major, int Minor, int Patch, int Build) : base(Major, Minor, Patch)
 	{
 		if (Build < 0)
 		{

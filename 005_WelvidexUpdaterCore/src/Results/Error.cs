@@ -50,7 +50,7 @@ public sealed class Error : IEquatable<Error>
 
 	public override string ToString()
 	{
-		return $"{Code}] {Message}";
+		return $"[{Code}] {Message}";
 	}
 
 	public static bool operator ==(Error? left, Error? right)

@@ -96,6 +96,7 @@ internal static partial class FileNameExtractor
                 if (starMatch.Success && starMatch.Groups.Count > 1)
                 {
                     var encoded = starMatch.Groups[1].Value.Trim();
+                    encoded = encoded.Substring(encoded.LastIndexOf('\'') + 1); // drop the charset'language' prefix
                     if (!string.IsNullOrWhiteSpace(encoded))
                     {
                         var decoded = Uri.UnescapeDataString(encoded);
@@ -115,9 +116,9 @@ internal static partial class FileNameExtractor
             try
             {
                 var fileMatch = FilenameRegex.Match(contentDisposition);
-                if (fileMatch.Success && fileMatch.Groups.Count > 2)
+                if (fileMatch.Success && fileMatch.Groups.Count > 1)
                 {
-                    var candidateName = fileMatch.Groups[2].Value.Trim();
+                    var candidateName = fileMatch.Groups[1].Value.Trim();
                     if (IsSafeFileName(candidateName))
                         return candidateName;
                 }

@@ -83,6 +83,6 @@ internal static class VersionHelper
 	public static FullVersion GetFullVersionFromAssembly(Assembly assembly)
 	{
 		var version = assembly.GetName().Version ?? new Version(1, 0, 0, 0);
-		return new FullVersion(version.Major, version.Minor, version.Revision, version.Build);
+		return new FullVersion(version.Major, version.Minor, version.Build, version.Revision);
 	}
 }
