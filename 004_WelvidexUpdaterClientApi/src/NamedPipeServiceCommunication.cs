@@ -13,7 +13,7 @@ namespace Welvidex.Updater.ClientApi
     /// </summary>
     internal class NamedPipeServiceCommunication : IServiceCommunication
     {
-        private const string PipeName = "WelvidexUpdaterServicePipe";
+        private const string PipeName = Core.Constants.UpdaterConstants.PIPE_NAME;
         
         private readonly ServiceExecutablePathResolver _pathResolver;
         

@@ -134,7 +134,7 @@ namespace Welvidex.Updater.ClientApi
                         return false;
                     }
 
-                    string path = key.GetValue("Path") as string;
+                    string path = key.GetValue(Core.Constants.UpdaterConstants.REGISTRY_SERVICE_PATH_VALUE) as string;
                     
                     if (!string.IsNullOrEmpty(path) && _fileSystem.FileExists(path))
                     {

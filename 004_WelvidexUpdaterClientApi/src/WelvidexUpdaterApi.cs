@@ -20,7 +20,7 @@ namespace Welvidex.Updater.ClientApi
         internal WelvidexUpdaterApi(IServiceCommunication serviceCommunication)
         {
             _serviceCommunication = serviceCommunication;
-            _clientVersion = Core.Models.FullVersion.FromAssembly(typeof(WelvidexUpdaterApi).Assembly);
+            _clientVersion = Core.Utilities.VersionHelper.GetFullVersionFromAssembly(typeof(WelvidexUpdaterApi).Assembly);
         }
         
         /// <summary>
@@ -47,7 +47,7 @@ namespace Welvidex.Updater.ClientApi
             Core.Models.FullVersion modelVersion = null;
             try
             {
-                modelVersion = (Core.Models.FullVersion)version;
+                modelVersion = version.ToCore();
             }
             catch
             {
@@ -64,8 +64,8 @@ namespace Welvidex.Updater.ClientApi
                 Name = productName,
                 DisplayName = string.IsNullOrEmpty(displayName) ? productName : displayName,
                 Version = modelVersion,
-                InstallationDate = DateTime.UtcNow,
-                UpdateStrategy = (Core.Models.UpdateStrategy)updateStrategy,
+                RegisteredAt = DateTimeOffset.UtcNow,
+                UpdateStrategy = updateStrategy.ToCore(),
                 AnchorFilePath = anchorFilePath,
                 IsComponent = isComponent
             };
@@ -93,7 +93,7 @@ namespace Welvidex.Updater.ClientApi
             Core.Models.PartialVersion modelVersion = null;
             try
             {
-                modelVersion = (Core.Models.PartialVersion)version;
+                modelVersion = version.ToCore();
             }
             catch
             {

@@ -17,4 +17,8 @@ internal class ProductRegistration
 	public DateTimeOffset LastFailedCheck { get; set; } = DateTimeOffset.MinValue;
 	public UpdateStrategy UpdateStrategy { get; set; }
 	public bool IsComponent { get; set; }
+	public string? LiveFeedUrl { get; set; }
+	public string? AnchorPath { get; set; }
+
+	public ProductRegistration Clone() => (ProductRegistration)this.MemberwiseClone();
 }
