@@ -42,6 +42,11 @@ namespace Welvidex.Updater.Core.Enums
         /// <summary>
         /// A new update is available but not yet downloaded.
         /// </summary>
-        AvailableUpdate = 7
+        AvailableUpdate = 7,
+
+        /// <summary>
+        /// The user chose to skip this update.
+        /// </summary>
+        SkippedUpdate = 8
     }
 }

@@ -75,6 +75,14 @@ public record PartialVersion : IComparable<PartialVersion>, IFormattable
 		return this.Major >= 0 && this.Minor >= 0 && this.Patch >= 0 && (this.Major > 0 || this.Minor > 0 || this.Patch > 0);
 	}
 
+	/// <summary>
+	/// A client version the service can talk to: a real Major.Minor.Patch, whatever the build.
+	/// </summary>
+	internal bool IsCompatible()
+	{
+		return this.Major > 0 || this.Minor > 0 || this.Patch > 0;
+	}
+
 	public int CompareTo(PartialVersion? other)
 	{
 		if (other is null)
