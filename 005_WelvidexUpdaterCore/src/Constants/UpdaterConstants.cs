@@ -143,6 +143,11 @@ namespace Welvidex.Updater.Core.Constants
         public const int FORCE_UPDATE_CHECK_COOLDOWN_SECONDS = 20;
 
         /// <summary>
+        /// Translation key of the manager window's title
+        /// </summary>
+        public const string CultureResolverKey = "interface_window_title";
+
+        /// <summary>
         /// Registry value name for updater environment used in API endpoints
         /// </summary>
         public const string REGISTRY_ENVIRONMENT_VALUE = "Environment";

@@ -30,6 +30,15 @@ namespace Welvidex.Updater.Core.Enums
         Failed,
 
         /// <summary>Update operation was cancelled</summary>
-        Cancelled
+        Cancelled,
+
+        /// <summary>Product is registered and up to date: nothing to do</summary>
+        UpToDate,
+
+        /// <summary>Installation lock is held by another operation</summary>
+        LockNotAcquired,
+
+        /// <summary>Update operation failed for an unexpected reason</summary>
+        UnknownError
     }
 }
