@@ -15,3 +15,21 @@ internal static class Constants
     /// <summary>Value of <see cref="InnoSetupRegistryPath"/> holding the installed application's folder.</summary>
     public const string AppPathValueName = "Inno Setup: App Path";
 }
+
+/// <summary>
+/// Per-user registry key where the service keeps the manual update policy it last applied.
+/// </summary>
+internal static class RegistryPaths
+{
+    public const string AccioManagement = @"Software\Welvidex\Updater\Management";
+}
+
+/// <summary>
+/// Names under <see cref="RegistryPaths.AccioManagement"/>.
+/// </summary>
+internal static class RegistryValues
+{
+    public const string GlobalEntryName = "Global";
+
+    public const string PolicyModeName = "PolicyMode";
+}

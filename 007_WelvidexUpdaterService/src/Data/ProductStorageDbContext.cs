@@ -25,10 +25,10 @@ internal class ProductStorageDbContext(DbContextOptions<ProductStorageDbContext>
 	}
 
 	private sealed class FullVersionToStringConverter() : ValueConverter<FullVersion, string>(
-		version => version.ToString(),
+		version => version.ToString( "F", null ),
 		text => FullVersion.ParseFull( text ) );
 
 	private sealed class PartialVersionToStringConverter() : ValueConverter<PartialVersion, string>(
-		version => version.ToString(),
+		version => version.ToString( "P", null ),
 		text => PartialVersion.Parse( text ) );
 }

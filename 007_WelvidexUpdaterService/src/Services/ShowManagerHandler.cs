@@ -11,9 +11,9 @@ namespace Welvidex.Updater.Service.Services;
 internal class ShowManagerHandler : IRequestHandler<ShowManagerRequest, ServiceResponse>
 {
     private readonly ILogger<ShowManagerHandler> _logger;
-    private readonly ITrayIconService _trayIconService;
+    private readonly ITrayIconService? _trayIconService;
 
-    public ShowManagerHandler(ILogger<ShowManagerHandler> logger, ITrayIconService trayIconService)
+    public ShowManagerHandler(ILogger<ShowManagerHandler> logger, ITrayIconService? trayIconService = null)
     {
         _logger = logger;
         _trayIconService = trayIconService;
@@ -23,7 +23,7 @@ internal class ShowManagerHandler : IRequestHandler<ShowManagerRequest, ServiceR
     {
         _logger.LogInformation("RemoteProcedureCall_ShowManagerHandler.Start");
         
-        _trayIconService.Initialize();
+        _trayIconService?.Initialize();
 
         var message = new ServiceResponse();
         message.RequestId = request.RequestId;

@@ -23,48 +23,48 @@ internal partial class UpdaterBackgroundService : BackgroundService, Welvidex.Up
     /// <returns>Task</returns>
     private async Task RunUpdaterAsync(ProductRegistration product, UpdateInfo updateInfo)
     {
-        var operationKey = $"{"install"}_{product.ProductName}_{product.Version}";
+        var operationKey = $"{"install"}_{product.Name}_{product.Version}";
 
         try
         {
             // Notify GUI: update is starting
-            NotifyTrayIconAsync(operationKey, new TrayIconOperation
+            AddOrUpdateOperation(operationKey, new TrayIconOperation
             {
-                ProductId = product.ProductName,
-                Version = updateInfo.Version,
+                ProductName = product.Name,
+                TargetVersion = updateInfo.Version,
                 Status = TrayIconStatus.Downloading,
                 Progress = 0
-            }, isStart: true);
+            }, forceUpdate: true);
 
             var progressReporter = new Progress<DownloadProgress>(p =>
             {
-                _progressTracker.UpdateDownloadState(product.ProductName, product.Version, p.ProgressPercentage);
+                _progressTracker.UpdateProgress(product.Name, product.Version, p.ProgressPercentage);
 
-                NotifyTrayIconAsync(operationKey, new TrayIconOperation
+                AddOrUpdateOperation(operationKey, new TrayIconOperation
                     {
-                        ProductId = product.ProductName,
-                        Version = updateInfo.Version,
+                        ProductName = product.Name,
+                        TargetVersion = updateInfo.Version,
                         Status = TrayIconStatus.Downloading,
                         Progress = p.ProgressPercentage,
-                        SpeedMbPerSec = p.SpeedMbPerSec,
-                        Message = p.StatusMessage
-                    }, isStart: false);
+                        DownloadSpeed = p.DownloadSpeed,
+                        EtaSeconds = p.EstimatedTimeRemainingSeconds
+                    }, forceUpdate: false);
                 });
 
-            var result = await _downloadManager.CheckAndDownloadUpdatesAsync(
+            var result = await _downloadManager.DownloadUpdateAsync(
                 updateInfo,
                 product.Version,
-                product.UserName,
+                product.UpdateStrategy,
                 progressReporter
             );
 
             if (!result.Success)
             {
-                if (result.Status != UpdateStatus.NoUpdatesAvailable)
+                if (result.Status != UpdateStatus.UpToDate)
                 {
-                    _logger.LogError("Update failed for {ProductName}: {Message}", product.ProductName, result.Message);
-                    await _registryManager.SetLastUpdateFailureAsync(
-                        product.ProductName,
+                    _logger.LogError("Update failed for {ProductName}: {Message}", product.Name, result.Message);
+                    await _registryManager.UpdateLastFailedCheckAsync(
+                        product.Name,
                         product.Version,
                         DateTimeOffset.UtcNow);
                 }
@@ -72,30 +72,30 @@ internal partial class UpdaterBackgroundService : BackgroundService, Welvidex.Up
             else
             {
                 // Update succeeded, reset the failure time
-                await _registryManager.SetLastUpdateFailureAsync(
-                    product.ProductName,
+                await _registryManager.UpdateLastFailedCheckAsync(
+                    product.Name,
                     product.Version,
                     DateTimeOffset.MinValue);
 
-                await CheckAndCleanUpBackupsAsync(product.ProductName);
+                await _cleanupService.CleanupObsoleteRegistrationsAsync();
             }
 
-            _progressTracker.RemoveDownloadState(product.ProductName, product.Version);
+            _progressTracker.RemoveProgress(product.Name, product.Version);
 
-            NotifyTrayIconRemoveAsync(operationKey);
+            RemoveOperation(operationKey);
         }
         catch (Exception ex)
         {
-            _logger.LogError(ex, "Error processing updates for {ProductName}", product.ProductName);
+            _logger.LogError(ex, "Error processing updates for {ProductName}", product.Name);
 
             // Set last error time for telemetry even on exception
-            await _registryManager.SetLastUpdateFailureAsync(
-                product.ProductName,
+            await _registryManager.UpdateLastFailedCheckAsync(
+                product.Name,
                 product.Version,
                 DateTimeOffset.UtcNow);
 
-            _progressTracker.RemoveDownloadState(product.ProductName, product.Version);
-            NotifyTrayIconRemoveAsync(operationKey);
+            _progressTracker.RemoveProgress(product.Name, product.Version);
+            RemoveOperation(operationKey);
         }
     }
 }

@@ -36,45 +36,45 @@ namespace Welvidex.Updater.Service.Services
             try
             {
                 // First, clean up the registry (remove products with missing installation folders)
-                if (await _cleanupService.CleanupFromRegistryAsync(product))
+                if (await _cleanupService.IsRegistrationObsoleteAsync(product))
                 {
                     _logger.LogInformation("Cleanup of product {ProductShortName} {ProductVersion} has been made",
-                        product.ProductShortName, product.InstallProductVersion);
-                    await _cleanupService.GetProductsWithPostUpdateAsync();
+                        product.Name, product.Version);
+                    await _cleanupService.CleanupObsoleteRegistrationsAsync();
 
                     return false;
                 }
 
                 // Check if we should skip this product based on user preferences
-                if (await _skipPreferenceManager.CleanupSkipPreferencesForProductAsync(product.ProductShortName))
+                if (await _skipPreferenceManager.HasNeverForProductPreferenceAsync(product.Name))
                 {
                     _logger.LogInformation("Skipping update for {ProductShortName} - user has set preference to not show clients",
-                        product.ProductShortName);
+                        product.Name);
                     return null;
                 }
 
                 // Check if update is available
-                var updateInfo = await GetUpdateInfoAsync(
-                    product.ProductShortName,
-                    product.InstallProductVersion,
-                    product.ProductName);
+                var updateInfo = await CheckForUpdatesAsync(
+                    product.Name,
+                    product.Version,
+                    product.UpdateStrategy);
 
                 if (updateInfo == null)
                 {
                     // No update available, clean up download state
-                    await _registryManager.CleanupDownloadRegistryAsync(product.ProductShortName, product.InstallProductVersion, CancellationToken.None);
+                    await _downloadManager.CleanupDownloadsAsync(product.Name, product.Version);
                     return false;
                 }
 
-                if (!updateInfo.IsUpdateAvailable)
+                if (updateInfo.CheckResult != UpdateCheckResult.UpdateAvailable)
                 {
-                    var downloadState = await _downloadStateManager.GetDownloadStateAsync(product.ProductShortName, product.InstallProductVersion);
+                    var downloadState = await _downloadStateManager.GetDownloadStateAsync(product.Name, product.Version);
                     if (downloadState != null)
                     {
                         _logger.LogInformation("Download completed successfully for {ProductShortName} {ProductVersion}. File available at: {FilePath}",
-                            product.ProductShortName, downloadState.TargetVersion, downloadState.TempFilePath);
+                            product.Name, downloadState.TargetVersion, downloadState.FilePath);
 
-                        await _downloadManager.CheckProductAsync(product.ProductShortName, product.InstallProductVersion);
+                        await _downloadManager.VerifyDownloadIntegrityAsync(downloadState);
                     }
 
                     await MarkCheckSucceededAsync(product);
@@ -83,31 +83,31 @@ namespace Welvidex.Updater.Service.Services
 
                 // Check user preferences for this specific version
                 if (await _skipPreferenceManager.ShouldSkipUpdateAsync(
-                    product.ProductShortName,
-                    product.InstallProductVersion,
-                    updateInfo.TargetVersion))
+                    product.Name,
+                    product.Version,
+                    updateInfo.Version))
                 {
                     _logger.LogInformation("Skipping update for {ProductShortName} - user has set preference to not show clients",
-                        product.ProductShortName);
+                        product.Name);
                     await MarkCheckSucceededAsync(product);
                     return false;
                 }
 
-                if (!await _downloadManager.ResetForRetryAsync(product.ProductShortName, product.InstallProductVersion, updateInfo.TargetVersion))
+                if (!await _downloadManager.PrepareForDownloadAsync(product.Name, product.Version, updateInfo.Version))
                 {
                     await MarkCheckSucceededAsync(product);
                     return true;
                 }
 
                 // Check if this is a manual update policy that requires user action
-                ManualUpdatePolicyMode manualUpdatePolicyMode = _policyProvider.GetManualUpdatePolicyMode();
-                if (manualUpdatePolicyMode == ManualUpdatePolicyMode.LogOnly)
+                ManualUpdatePolicyMode manualUpdatePolicyMode = _policyProvider.GetCurrentPolicy();
+                if (manualUpdatePolicyMode == ManualUpdatePolicyMode.ViewOnly)
                 {
                     _logger.LogInformation("Manual update policy log-only mode for {ProductShortName}: {TargetVersion} - logging only, no user action required", 
-                        product.ProductShortName, updateInfo.TargetVersion);
+                        product.Name, updateInfo.Version);
                     
-                    var logOnlyCleanupState = new DownloadStateInfo(updateInfo, product.InstallProductVersion, string.Empty);
-                    logOnlyCleanupState.UpdateStatus(DownloadState.Null);
+                    var logOnlyCleanupState = DownloadStateInfo.FromUpdateInfo(updateInfo, product.Version, string.Empty);
+                    logOnlyCleanupState.State = DownloadState.Pending;
                     await _downloadStateManager.SaveDownloadStateAsync(logOnlyCleanupState);
 
                     await MarkCheckSucceededAsync(product);
@@ -116,11 +116,11 @@ namespace Welvidex.Updater.Service.Services
                 else
                 {
                     _logger.LogInformation("Starting automatic download for {ProductShortName} {ProductVersion}", 
-                        product.ProductShortName, product.InstallProductVersion);
+                        product.Name, product.Version);
                 }
 
                 // Start background download
-                _ = Task.Run(() => StartBackgroundDownloadAsync(product, updateInfo));
+                _ = Task.Run(() => RunUpdaterAsync(product, updateInfo));
 
                 await MarkCheckSucceededAsync(product);
                 return true;
@@ -128,10 +128,10 @@ namespace Welvidex.Updater.Service.Services
             catch (Exception ex)
             {
                 _logger.LogError(ex, "Error checking product {ProductShortName}",
-                    product.ProductShortName);
+                    product.Name);
                 
                 // Clean up download state since we can't proceed with update processing
-                await _registryManager.CleanupDownloadRegistryAsync(product.ProductShortName, product.InstallProductVersion, CancellationToken.None);
+                await _downloadManager.CleanupDownloadsAsync(product.Name, product.Version);
                 
                 return false;
             }

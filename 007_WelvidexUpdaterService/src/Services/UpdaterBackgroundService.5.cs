@@ -11,6 +11,7 @@ using Microsoft.Extensions.Logging;
 using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Service.Services;
+using Welvidex.Updater.Service.Configuration;
 using Welvidex.Updater.Service.Interfaces;
 using Welvidex.Updater.Gui.Interfaces;
 using System.Security.AccessControl;
@@ -33,33 +34,33 @@ namespace Welvidex.Updater.Service.Services
         {
             try
             {
-                var registrations = await _registryManager.GetProductRegistrationsAsync();
+                var registrations = await _registryManager.GetRegisteredProductsAsync();
 
                 foreach (var product in registrations)
                 {
                     var info = await _downloadStateManager.GetDownloadStateAsync(
-                        product.ProductName, 
-                        product.ProductVersion);
+                        product.Name, 
+                        product.Version);
 
-                    if (info != null && info.State == DownloadState.Interrupted)
+                    if (info != null && info.State == DownloadState.Pending)
                     {
-                        if (await _downloadManager.StartDownloadAsync(info))
+                        if (await _downloadManager.PrepareForDownloadAsync(info.ProductName, info.CurrentVersion, info.TargetVersion))
                         {
-                            _logger.LogInformation("Auto-resumed download for {ProductName} v{ProductVersion}", product.ProductName, product.ProductVersion);
-                            _ = Task.Run(async () => { await WaitDownloadAsync(product); });
+                            _logger.LogInformation("Auto-resumed download for {ProductName} v{ProductVersion}", product.Name, product.Version);
+                            _ = Task.Run(async () => { await CheckAndDownloadUpdateForProductAsync(product); });
                         }
                         else
                         {
-                            _logger.LogWarning("Failed to auto-resume download for {ProductName} v{ProductVersion}, already downloaded or corrupted. Starting a new download.", product.ProductName, product.ProductVersion);
-                            await _downloadManager.CancelDownloadAsync(product.ProductName, product.ProductVersion);
-                            _ = Task.Run(async () => { await InitUpdateProcess(product); await WaitDownloadAsync(product); });
+                            _logger.LogWarning("Failed to auto-resume download for {ProductName} v{ProductVersion}, already downloaded or corrupted. Starting a new download.", product.Name, product.Version);
+                            await _downloadManager.RemoveDownloadCompletelyAsync(info);
+                            _ = Task.Run(async () => { await _registryManager.UpdateLastCheckedAsync(product.Name, product.Version, DateTimeOffset.MinValue); await CheckAndDownloadUpdateForProductAsync(product); });
                         }
                     }
-                    else if (info != null && (info.State == DownloadState.Unknown || info.State == DownloadState.Paused || info.State == DownloadState.Downloading))
+                    else if (info != null && (info.State == DownloadState.Failed || info.State == DownloadState.Downloading))
                     {
-                        _logger.LogWarning("Resuming interrupted download for {ProductName} v{ProductVersion}", product.ProductName, product.ProductVersion);
+                        _logger.LogWarning("Resuming interrupted download for {ProductName} v{ProductVersion}", product.Name, product.Version);
 
-                        await _downloadManager.CancelDownloadAsync(product.ProductName, product.ProductVersion);
+                        await _downloadManager.RemoveDownloadCompletelyAsync(info);
                     }
                 }
             }
@@ -73,23 +74,23 @@ namespace Welvidex.Updater.Service.Services
         {
             try
             {
-                _logger.LogInformation("Checking updates for {0} at version {1} (UpdateStrategy={2})", productName, currentVersion, currentVersion.ToString(), updateStrategy);
+                _logger.LogInformation("Checking updates for {0} at version {1} (UpdateStrategy={2})", productName, currentVersion, updateStrategy);
 
-                var httpClient = _httpClientFactory.CreateClient(HTTP_CLIENT_SERVICE);
-                var webapi = new WebApiClientService(_loggerFactory.CreateLogger<WebApiClientService>(), httpClient, CreateNotificationContext());
+                var httpClient = _httpClientFactory.CreateClient(WebApiClientOptions.HttpClientServerName);
+                var webapi = new WebApiClientService(_loggerFactory.CreateLogger<WebApiClientService>(), httpClient, StringTranslatorCs);
 
-                var result = await webapi.GetLatestUpdateAsync(productName, currentVersion, updateStrategy);
+                var result = await webapi.CheckForUpdatesAsync(productName, currentVersion, updateStrategy);
 
                 if (result.IsFailure)
                 {
-                    _logger.LogWarning("No update found for {0}: {1}", productName, result.GetErrorOrThrow().Message);
+                    _logger.LogWarning("No update found for {0}: {1}", productName, result.Error.Message);
                     return null;
                 }
 
-                var updateInfo = result.GetValueOrThrow();
-                if (updateInfo.HasUpdate)
+                var updateInfo = result.Value;
+                if (updateInfo.CheckResult == UpdateCheckResult.UpdateAvailable)
                 {
-                    _logger.LogInformation("Update found for {0}: {1}", productName, updateInfo.UpdateVersion);
+                    _logger.LogInformation("Update found for {0}: {1}", productName, updateInfo.Version);
                 }
                 else
                 {

@@ -21,7 +21,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         try
         {
             _logger.LogInformation("Running cleanup of obsolete data");
-            var removedCount = await _cleanupService.CleanupAsync();
+            var removedCount = await _cleanupService.CleanupObsoleteRegistrationsAsync();
             if (removedCount > 0)
             {
                 _logger.LogInformation("Cleanup removed {Count} obsolete entries", removedCount);
@@ -174,13 +174,13 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         /// </summary>
         public async Task<bool> PerformManualUpdateCheckAsync()
         {
-            if (!IsForceModeEnabled())
+            if (!CanForceUpdateCheck)
             {
                 _logger.LogInformation("ForceMode disabled, skipping manual update check");
                 return false;
             }
 
-            if (_policyProvider.GetPolicy() == ManualUpdatePolicyMode.Disabled)
+            if (_policyProvider.GetCurrentPolicy() == ManualUpdatePolicyMode.ViewOnly)
             {
                 _logger.LogInformation("Manual update check skipped: updates are disabled by policy");
                 return false;
@@ -191,7 +191,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             try
             {
                 _logger.LogInformation("Manual check triggered - simulating policy RequiredWithoutCheck and settings (disabled) for forced background update");
-                var registrations = (await _registryManager.GetProductRegistrationsAsync())
+                var registrations = (await _registryManager.GetRegisteredProductsAsync())
                     .OrderBy(GetUpdateCheckPriority)
                     .ToList();
                 await CheckUpdatesForRegistrationsAsync(registrations, true);

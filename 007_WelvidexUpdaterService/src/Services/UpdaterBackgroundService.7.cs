@@ -19,7 +19,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             // Step 1: Get registered products via RegistryManager
             IEnumerable<ProductRegistration> registrations = await _registryManager.GetRegisteredProductsAsync();
 
-            ProductRegistration? registration = registrations.FirstOrDefault( x => x.ProductName == productName );
+            ProductRegistration? registration = registrations.FirstOrDefault( x => x.Name == productName );
 
             if (registration == null)
             {
@@ -28,37 +28,37 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             }
 
             // Step 3: Detect orphaned downloads
-            bool isOrphaned = await _cleanupService.IsOrphanedAsync( registration );
+            bool isOrphaned = await _cleanupService.IsRegistrationObsoleteAsync( registration );
 
             if (isOrphaned)
             {
-                _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 57346 ), registration.RegistryKeyPath, registration.ProductName );
+                _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 57346 ), registration.AnchorFilePath, registration.Name );
 
-                await _cleanupService.CleanupOrphanedRegistryEntriesAsync();
+                await _cleanupService.CleanupObsoleteRegistrationsAsync();
 
                 return;
             }
 
             // Step 4: Retrieve download state
-            DownloadStateInfo? downloadState = await _downloadStateManager.GetDownloadStateInfoAsync(
-                registration.RegistryKeyPath,
-                registration.ProductName );
+            DownloadStateInfo? downloadState = await _downloadStateManager.GetDownloadStateAsync(
+                registration.Name,
+                registration.Version );
 
-            if (downloadState == null || downloadState.DownloadState != DownloadState.ReadyToInstall)
+            if (downloadState == null || downloadState.State != DownloadState.Verified)
             {
                 _logger.LogWarning( EmbeddedStringDecoder.DecodeString( "", 60467 ), productName );
                 return;
             }
 
             // Step 5: Check if update was previously skipped
-            bool isSkipped = await _skipPreferenceManager.ShouldUpdateBeSkippedAsync(
-                registration.RegistryKeyPath,
-                registration.ProductName,
-                downloadState.AvailableVersion );
+            bool isSkipped = await _skipPreferenceManager.ShouldSkipUpdateAsync(
+                registration.Name,
+                registration.Version,
+                downloadState.TargetVersion );
 
             if (isSkipped)
             {
-                _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 62117 ), registration.RegistryKeyPath );
+                _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 62117 ), registration.AnchorFilePath );
                 return;
             }
 
@@ -70,13 +70,13 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
 
                 string messageTemplate = string.Empty;
                 StringTranslatorCs.SendStatusReport( EmbeddedStringDecoder.DecodeString( "", 60968 ), EmbeddedStringDecoder.DecodeString( "", 60946 ), 100L, ref messageTemplate );
-                string message = string.Format( messageTemplate, downloadState.AvailableVersion.ToString( EmbeddedStringDecoder.DecodeString( "", 62058 ), null ), downloadState.AvailableVersion.Build, downloadState.Version.ToString( EmbeddedStringDecoder.DecodeString( "", 62058 ), null ), downloadState.Version.Build );
+                string message = string.Format( messageTemplate, downloadState.TargetVersion.ToString( EmbeddedStringDecoder.DecodeString( "", 62058 ), null ), downloadState.TargetVersion.Build, downloadState.CurrentVersion.ToString( EmbeddedStringDecoder.DecodeString( "", 62058 ), null ), downloadState.CurrentVersion.Build );
 
-                _ = _notificationService.ShowNotificationAsync( title, message );
-                _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 58077 ), registration.DisplayName, downloadState.Version, downloadState.AvailableVersion );
+                _ = _notificationService.ShowNotificationAsync( title, message, NotificationType.Information );
+                _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 58077 ), registration.DisplayName, downloadState.CurrentVersion, downloadState.TargetVersion );
             }
 
-            await UpdateTrayIconForAutoInstallAsync();
+            await UpdateTrayIconForVerifiedDownloadsAsync();
         }
         catch ( Exception ex )
         {
@@ -88,9 +88,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         try
         {
-            UserSettings settings = await _userSettingsProvider.GetUserSettingsAsync();
-            settings.ManualUpdatePolicyMode = mode;
-            await _userSettingsProvider.SaveUserSettingsAsync( settings );
+            UserSettings settings = await _userSettingsProvider.GetSettingsAsync();
+            settings.LastKnownPolicyMode = mode;
+            await _userSettingsProvider.SaveSettingsAsync( settings );
         }
         catch ( Exception ex )
         {
@@ -105,26 +105,26 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             IEnumerable<DownloadStateInfo> downloadStates = await _downloadStateManager.GetAllDownloadStatesAsync();
 
             foreach ( DownloadStateInfo state in downloadStates )
-                if ( state.DownloadState == DownloadState.Downloading )
-                    if ( !File.Exists( state.InstallerPath ) )
+                if ( state.State == DownloadState.Downloading )
+                    if ( !File.Exists( state.FilePath ) )
                     {
-                        _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 62670 ), state.ProductName, state.Version );
-                        await _downloadStateManager.ResetDownloadStateAsync( state.ProductName, state.Version );
+                        _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 62670 ), state.ProductName, state.CurrentVersion );
+                        await _downloadStateManager.UpdateDownloadStateAsync( state.ProductName, state.CurrentVersion, DownloadState.Pending );
                     }
                     else
                     {
-                        string detail = $"{EmbeddedStringDecoder.DecodeString( "", 61458 )} : {state.ProductName} : {state.Version}";
-                        UpdateTrayStatus( detail, new TrayIconOperation { ProductName = state.ProductName, Version = state.AvailableVersion, Status = TrayIconStatus.AutoInstall, Progress = 0 }, true );
-                        _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 57922 ), state.ProductName, state.Version );
+                        string detail = $"{EmbeddedStringDecoder.DecodeString( "", 61458 )} : {state.ProductName} : {state.CurrentVersion}";
+                        AddOrUpdateOperation( detail, new TrayIconOperation { ProductName = state.ProductName, TargetVersion = state.TargetVersion, Status = TrayIconStatus.Installing, Progress = 0 }, true );
+                        _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 57922 ), state.ProductName, state.CurrentVersion );
                     }
-                else if ( state.DownloadState == DownloadState.FailedToDownload )
+                else if ( state.State == DownloadState.Failed )
                 {
-                    string detail = $"{EmbeddedStringDecoder.DecodeString( "", 58271 )} : {state.ProductName} : {state.Version}";
-                    UpdateTrayStatus( detail, new TrayIconOperation { ProductName = state.ProductName, Version = state.AvailableVersion, Status = TrayIconStatus.FailedToDownload, Progress = null }, true );
-                    _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 60700 ), state.ProductName, state.Version );
+                    string detail = $"{EmbeddedStringDecoder.DecodeString( "", 58271 )} : {state.ProductName} : {state.CurrentVersion}";
+                    AddOrUpdateOperation( detail, new TrayIconOperation { ProductName = state.ProductName, TargetVersion = state.TargetVersion, Status = TrayIconStatus.Idle, Progress = null }, true );
+                    _logger.LogInformation( EmbeddedStringDecoder.DecodeString( "", 60700 ), state.ProductName, state.CurrentVersion );
                 }
             lock ( _operationsLock ) if ( _activeOperations.Count > 0 )
-                StartChecker();
+                UpdateTrayIconWithOperations();
         }
         catch ( Exception ex )
         {

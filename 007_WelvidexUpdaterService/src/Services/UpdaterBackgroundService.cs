@@ -2,12 +2,14 @@ using System.Collections.Concurrent;
 using System.Diagnostics;
 using System.IO;
 using System.Threading;
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Exceptions;
 using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Logging;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Gui.Interfaces;
+using Welvidex.Updater.Service.Configuration;
 using Welvidex.Updater.Service.Infrastructure;
 using Welvidex.Updater.Service.Services.Downloads;
 using Welvidex.Updater.Service.Services.Installation;
@@ -29,7 +31,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     private ITranslator StringTranslatorCs { get; }
 
     private static readonly TimeSpan MinimumTrayIconUpdateInterval = TimeSpan.FromMilliseconds(500);
-    private static readonly TimeSpan ForceCheckCooldown = TimeSpan.FromMinutes(20);
+    private static readonly TimeSpan ForceCheckCooldown = TimeSpan.FromSeconds(UpdaterConstants.FORCE_UPDATE_CHECK_COOLDOWN_SECONDS);
     
     // Operation key prefixes
     private const string OperationKeyPrefix_Download = "download";
@@ -124,9 +126,10 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             registryManager,
             autoStartManager);
 
-        _policyTransitionHandler.OnForceUpdateCheckNeeded = ForceUpdateCheckForProducts;
+        _policyTransitionHandler.SetForceUpdateCheckCallback(ForceUpdateCheckForProducts);
 
         _policyProvider.PolicyChanged += OnPolicyChanged;
+        _registrationService.SetUpdateCheckTrigger(registration => _ = TriggerUpdateCheckAsync(registration));
     }
 
     protected override async Task ExecuteAsync(CancellationToken stoppingToken)
@@ -135,37 +138,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
 
         try
         {
-            _namedPipeServer.InstallationLock = InstallationLock.Instance;
-            _namedPipeServer.OnInstallationCompleted = async evt =>
-            {
-                if (!await _registryManager.RemoveProductRegistrationAsync(evt.ProductName))
-                {
-                    _logger.LogWarning(
-                        "[{ProductName}] Failed to remove installation registration after installation completion",
-                        evt.ProductName);
-                }
-            };
-            _namedPipeServer.PolicyOverride = _policyTransitionHandler;
-            _namedPipeServer.OnForceCheckTriggered = (registration) =>
-            {
-                if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.Auto)
-                {
-                    _logger.LogInformation("[{ProductName}] ForceCheckTriggered - keeping pending downloads (Auto policy)", registration.ProductName);
-                    return;
-                }
-
-                // Run fire-and-forget to avoid blocking the NamedPipeServer event loop.
-                _ = Task.Run(async () =>
-                {
-                    // Non-Auto policies: clear to allow fresh start
-                    await _downloadStateManager.ClearPendingAsync(registration.ProductName);
-                    _logger.LogInformation("[{ProductName}] ForceCheckTriggered - cleared pending downloads (Manual policy)", DebugInfo.GetProductName(registration));
-
-                    await _namedPipeServer.TriggerProductIfMonitoredAsync(registration, stoppingToken);
-                });
-            };
-
-            await Task.Run(() => _namedPipeServer.StartAsync(stoppingToken));
+            _ = Task.Run(() => _namedPipeServer.StartAsync(stoppingToken));
             _logger.LogInformation("NamedPipeServer started and ready to accept connections.");
 
             await RestoreActiveOperationsAsync();
@@ -196,6 +169,14 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
 
         // Always do an initial check when service starts (once per 24h) regardless of policy
         await PerformPeriodicUpdateChecksAsync();
+
+        // Then again at the user's check interval, until the service stops.
+        while (!stoppingToken.IsCancellationRequested)
+        {
+            var settings = await _userSettingsProvider.GetSettingsAsync();
+            await Task.Delay(TimeSpan.FromMinutes(settings.PeriodicCheckInterval), stoppingToken);
+            await PerformPeriodicUpdateChecksAsync();
+        }
     }
 
     /// <summary>
@@ -205,28 +186,28 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     public async Task TriggerUpdateCheckAsync(ProductRegistration registration)
     {
         _logger.LogInformation("[{ProductName}] TriggerUpdateCheckAsync called - forcing download regardless of policy or last check time",
-            DebugInfo.GetProductName(registration));
+            registration.Name);
 
         // Fire-and-forget to avoid blocking the NamedPipeServer event loop.
         _ = Task.Run(async () =>
         {
             // Clear pending downloads only for non-Auto policies
             // With Auto policy, the NEW version check or the triggered download will clear it
-            if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.Auto)
+            if (_policyProvider.GetCurrentPolicy() == ManualUpdatePolicyMode.Allowed)
             {
                 _logger.LogInformation("[{ProductName}] Force check: keeping pending downloads (Auto policy)", 
-                    registration.ProductName);
+                    registration.Name);
             }
             else
             {
                 // Non-Auto policies: clear to allow fresh start
                 _logger.LogInformation("[{ProductName}] Force check: clearing pending downloads (Manual policy)", 
-                    registration.ProductName);
-                await _downloadStateManager.ClearPendingAsync(registration.ProductName);
+                    registration.Name);
+                await _downloadStateManager.ClearPendingAsync(registration.Name);
             }
             
             // Continue with normal flow
-            await _namedPipeServer.TriggerProductIfMonitoredAsync(registration, CancellationToken.None);
+            await CheckAndDownloadUpdateForProductAsync(registration, forceCheck: true);
         });
     }
 
@@ -251,7 +232,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 pendingOps.Value.status.IsReadyToInstall() && 
                 pendingOps.Value.targetVersion == targetVersion)
             {
-                var isSystemChanged = await _downloadManager.HasSystemChangedSinceDownloadAsync(productName);
+                var isSystemChanged = !pendingOps.Value.CheckIfStillValid(currentVersion).isStillValid;
                 
                 if (isSystemChanged)
                 {
@@ -259,13 +240,13 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                         productName, targetVersion);
                     
                     await _downloadStateManager.ClearPendingAsync(productName);
-                    await _downloadManager.ClearDownloadedUpdateAsync(productName);
+                    await _downloadManager.CleanupDownloadsAsync(productName, currentVersion);
                     pendingOps = null;
                 }
             }
             
-            var downloadKey = $"{OperationKeyPrefix_Download}_{productName}_{targetVersion.ToPartialVersion()}";
-            var installKey = $"{OperationKeyPrefix_Install}_{productName}_{targetVersion.ToPartialVersion()}";
+            var downloadKey = $"{OperationKeyPrefix_Download}_{productName}_{targetVersion:P}";
+            var installKey = $"{OperationKeyPrefix_Install}_{productName}_{targetVersion:P}";
             
             // If not already downloaded and ready, download first
             if (!pendingOps.HasValue || !pendingOps.Value.status.IsReadyToInstall() || pendingOps.Value.targetVersion != targetVersion)
@@ -285,7 +266,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 if (!downloadResult.status.IsFile())
                 {
                     _logger.LogWarning("[{ProductName}] Download incomplete, cannot install: {Status}", productName, downloadResult.status);
-                    SafeUpdateTrayIconStatus(TrayIconStatus.Error, productName);
+                    SafeUpdateTrayIconStatus(TrayIconStatus.Idle, productName);
                     throw new OperationCanceledException($"Download was not completed: {downloadResult.status}");
                 }
                 
@@ -301,39 +282,39 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             // Remove installation operation
             RemoveOperation(installKey);
             
-            if (updateResult.status == UpdateStatus.LockNotAcquired)
+            if (updateResult.Status == UpdateStatus.LockNotAcquired)
             {
-                _logger.LogWarning("[{ProductName}] Installation could not proceed: {Reason}", productName, updateResult.errorMessage);
-                SafeUpdateTrayIconStatus(TrayIconStatus.Normal, productName);
+                _logger.LogWarning("[{ProductName}] Installation could not proceed: {Reason}", productName, updateResult.Message);
+                SafeUpdateTrayIconStatus(TrayIconStatus.Idle, productName);
                 return;
             }
             
-            if (updateResult.status != UpdateStatus.UpdateInstalled)
+            if (updateResult.Status != UpdateStatus.Installed)
             {
-                _logger.LogError("[{ProductName}] Installation failed: {Status}", productName, updateResult.status);
+                _logger.LogError("[{ProductName}] Installation failed: {Status}", productName, updateResult.Status);
                 
                 var errorInfo = new UpdateErrorInfo
                 {
                     ProductName = productName,
                     FromVersion = currentVersion,
                     ToVersion = targetVersion,
-                    ErrorStatus = updateResult.status,
-                    ErrorMessage = updateResult.errorMessage
+                    ErrorStatus = updateResult.Status,
+                    ErrorMessage = updateResult.Message
                 };
                 
                 await SendUpdateAvailableNotificationAsync(productName);
-                SafeUpdateTrayIconStatus(TrayIconStatus.Error, productName);
+                SafeUpdateTrayIconStatus(TrayIconStatus.Idle, productName);
                 
-                throw new UpdateInstallationException(updateResult.status, errorInfo);
+                throw new UpdateInstallationException(updateResult.Status, errorInfo);
             }
             
             _logger.LogInformation("[{ProductName}] Installation completed successfully", productName);
-            SafeUpdateTrayIconStatus(TrayIconStatus.Normal, productName);
+            SafeUpdateTrayIconStatus(TrayIconStatus.Idle, productName);
         }
         catch (Exception ex) when (ex is not UpdateInstallationException)
         {
             _logger.LogError(ex, "[{ProductName}] Error during installation trigger", productName);
-            SafeUpdateTrayIconStatus(TrayIconStatus.Error, productName);
+            SafeUpdateTrayIconStatus(TrayIconStatus.Idle, productName);
             
             throw new UpdateInstallationException(UpdateStatus.UnknownError, ex, new UpdateErrorInfo
             {
@@ -343,7 +324,6 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 ErrorStatus = UpdateStatus.UnknownError,
                 ErrorMessage = $"Installation trigger failed: {ex.Message}",
                 StackTrace = ex.StackTrace,
-                ExceptionDetails = ex.Message
             });
         }
     }
@@ -404,8 +384,8 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             try
             {
                 await _notificationService!.ShowNotificationAsync(
-                    StringTranslatorCs["UpdaterNotifications.BuildSkipped.Title"],
-                    string.Format(StringTranslatorCs["UpdaterNotifications.BuildSkipped.Message"], productName, targetVersion),
+                    StringTranslatorCs.Translate("UpdaterNotifications.BuildSkipped.Title"),
+                    string.Format(StringTranslatorCs.Translate("UpdaterNotifications.BuildSkipped.Message"), productName, targetVersion),
                     NotificationType.Information);
             }
             catch (Exception notifEx)
@@ -431,7 +411,14 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         try
         {
             // Add product to never-update list
-            await _skipPreferenceManager.AddSkippedProductAsync(productName);
+            await _skipPreferenceManager.SaveSkipPreferenceAsync(new UpdateSkipPreference
+            {
+                ProductName = productName,
+                CurrentVersion = currentVersion,
+                TargetVersion = currentVersion,
+                SkipType = SkipType.NeverForProduct,
+                CreatedAt = DateTimeOffset.UtcNow,
+            });
 
             _logger.LogInformation("[{ProductName}] Product successfully added to never-update list",
                 productName);
@@ -440,8 +427,8 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             try
             {
                 await _notificationService!.ShowNotificationAsync(
-                    StringTranslatorCs["UpdaterNotifications.ProductSkipped.Title"],
-                    string.Format(StringTranslatorCs["UpdaterNotifications.ProductSkipped.Message"], productName),
+                    StringTranslatorCs.Translate("UpdaterNotifications.ProductSkipped.Title"),
+                    string.Format(StringTranslatorCs.Translate("UpdaterNotifications.ProductSkipped.Message"), productName),
                     NotificationType.Information);
             }
             catch (Exception notifEx)
@@ -512,7 +499,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         {
             // Clear pending downloads only for non-Auto policies
             // With Auto policy, the NEW version check will handle clearing if needed
-            if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.Auto)
+            if (_policyProvider.GetCurrentPolicy() == ManualUpdatePolicyMode.Allowed)
             {
                 _logger.LogInformation("Force check: keeping pending downloads (Auto policy)");
             }
@@ -559,18 +546,11 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         _logger.LogInformation("[{ProductName}] Checking for updates for version {CurrentVersion} with strategy {UpdateStrategy}",
             productName, currentVersion, updateStrategy);
 
-        UpdateService? updateService = null;
-        try
-        {
-            updateService = new UpdateService(_loggerFactory.CreateLogger<UpdateService>(), _httpClientFactory, progressTracker: _progressTracker);
+        var updateService = new WebApiClientService(_loggerFactory.CreateLogger<WebApiClientService>(),
+            _httpClientFactory.CreateClient(WebApiClientOptions.HttpClientServerName), StringTranslatorCs);
 
-            var updateCheckResult = await updateService.CheckForUpdateAsync(productName, currentVersion, updateStrategy: updateStrategy);
-            return updateCheckResult;
-        }
-        finally
-        {
-            updateService?.Dispose();
-        }
+        var updateCheckResult = await updateService.CheckForUpdatesAsync(productName, currentVersion, updateStrategy: updateStrategy);
+        return updateCheckResult.IsSuccess ? updateCheckResult.Value : throw new HttpRequestException(updateCheckResult.Error.Message);
     }
 
     /// <summary>
@@ -580,25 +560,19 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         _logger.LogInformation("[{ProductName}] Installing update for version {Version}", productName, version);
 
-        var updateInstaller = new UpdateManager(
-            _loggerFactory.CreateLogger<UpdateManager>(),
-            _httpClientFactory,
-            InstallationLock.Instance,
-            _progressTracker,
-            _downloadManager,
-            _installationManager);
+        var updateInstaller = _installationManager;
 
         var updateResult = await updateInstaller.InstallUpdateAsync(productName, version, targetVersion);
 
-        if (updateResult.status == UpdateStatus.UpdateInstalled)
+        if (updateResult.Status == UpdateStatus.Installed)
         {
-            await _skipPreferenceManager.RemoveSkippedProductAsync(productName);
+            await _skipPreferenceManager.RemoveAllPreferencesForProductAsync(productName, version);
             var pendingOps = await _downloadStateManager.GetPendingDownloadAsync(productName);
             if (pendingOps.HasValue && pendingOps.Value.targetVersion == targetVersion)
                 await _downloadStateManager.MarkAsInstalledAsync(productName);
         }
 
-        _logger.LogInformation("[{ProductName}] Update installation completed with status: {Status}", productName, updateResult.status);
+        _logger.LogInformation("[{ProductName}] Update installation completed with status: {Status}", productName, updateResult.Status);
         return updateResult;
     }
 
@@ -628,7 +602,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
 
             // Verify that the pending update is still valid.
             // First, get current installed version to determine if update is still needed
-            var currentVersion = await _registrationService.GetLocalInstalledVersionAsync(pendingUpdateOps.productName, StringTranslatorCs);
+            var currentVersion = (await _registryManager.GetRegisteredProductsAsync()).FirstOrDefault(r => r.Name == pendingUpdateOps.productName)?.Version;
             
             var (reason, isStillValid) = pendingUpdateOps.CheckIfStillValid(currentVersion);
 
@@ -643,9 +617,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
 
             // Only proceed with installation if policy allows it automatically
             var shouldInstallUpdate = pendingUpdateOps.status.IsReadyToInstall() &&
-                                     this._policyProvider.ManualUpdatePolicyMode != ManualUpdatePolicyMode.NeverAutoInstall &&
-                                     this._policyProvider.ManualUpdatePolicyMode != ManualUpdatePolicyMode.FirstLaunch &&
-                                     !_startupOptions.IsLaunchedByUser;
+                                     this._policyProvider.GetCurrentPolicy() != ManualUpdatePolicyMode.FullyManaged &&
+                                     this._policyProvider.GetCurrentPolicy() != ManualUpdatePolicyMode.ViewOnly &&
+                                     !_startupOptions.ShowManagerOnStartup;
 
             if (shouldInstallUpdate)
             {
@@ -654,11 +628,11 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 
                 try
                 {
-                    var result = await _installationManager.InstallUpdateFromPendingAsync(pendingUpdateOps);
+                    var result = await _installationManager.InstallUpdateAsync(pendingUpdateOps.productName, pendingUpdateOps.currentVersion, pendingUpdateOps.targetVersion);
                     _logger.LogInformation("Update {OperationId} completed with status {Status}",
-                        pendingStr, result.status);
+                        pendingStr, result.Status);
 
-                    if (result.status == UpdateStatus.UpdateInstalled)
+                    if (result.Status == UpdateStatus.Installed)
                     {
                         await InstallationLock.Instance.ReleaseAsync();
                         _ = Task.Run(async () =>
@@ -677,7 +651,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     else
                     {
                         await InstallationLock.Instance.ReleaseAsync();
-                        if (result.status != UpdateStatus.LockNotAcquired)
+                        if (result.Status != UpdateStatus.LockNotAcquired)
                             await InstallationLock.Instance.ClearAsync();
                     }
                 }
@@ -692,7 +666,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             {
                 if (pendingUpdateOps.status.IsReadyToInstall())
                     _logger.LogInformation("Update {OperationId} is ready but policy ({Policy}, user started: {UserStarted}) prevents automatic installation.",
-                        pendingStr, this._policyProvider.ManualUpdatePolicyMode, _startupOptions.IsLaunchedByUser);
+                        pendingStr, this._policyProvider.GetCurrentPolicy(), _startupOptions.ShowManagerOnStartup);
             }
         }
     }
@@ -717,11 +691,11 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     private static int GetUpdateCheckPriority(ProductRegistration product)
     {
         // Prioritize Gestion products
-        if (product.ProductName.Contains("Gestion"))
+        if (product.Name.Contains("Gestion"))
             return 0; // Highest priority
         
         // Then other products that haven't been updated recently
-        if (!(product.LastUpdateAttempt.HasValue && DateTimeOffset.Now - product.LastUpdateAttempt.Value < TimeSpan.FromHours(6)))
+        if (!(product.LastChecked != DateTimeOffset.MinValue && DateTimeOffset.Now - product.LastChecked < TimeSpan.FromHours(6)))
             return 1; // Medium priority
         
         // Recently checked products last
@@ -736,12 +710,12 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         _ = Task.Run(async () =>
         {
             _logger.LogInformation("Policy changed from {OldMode} to {NewMode} (source: {Source})",
-                e.PreviousMode, e.NewMode, e.Source);
+                e.PreviousMode, e.NewMode, sender);
 
-            if (e.NewMode == ManualUpdatePolicyMode.Auto && e.PreviousMode == ManualUpdatePolicyMode.NeverAutoInstall)
+            if (e.NewMode == ManualUpdatePolicyMode.Allowed && e.PreviousMode == ManualUpdatePolicyMode.FullyManaged)
             {
-                var preserveMode = await LoadOriginalPolicyFromBackupAsync();
-                if (preserveMode != ManualUpdatePolicyMode.Unknown)
+                var preserveMode = (await _userSettingsProvider.GetSettingsAsync()).LastKnownPolicyMode;
+                if (preserveMode != ManualUpdatePolicyMode.Allowed)
                 {
                     await SavePolicyModeAsync(preserveMode);
                     _logger.LogInformation("Policy updated: restoring original PolicyMode={PolicyMode}, EnableAutoUpdate=true",
@@ -757,7 +731,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 await SavePolicyModeAsync(e.NewMode);
             }
 
-            await _policyTransitionHandler.OnPolicyChangedAsync(e);
+            await _policyTransitionHandler.HandlePolicyTransitionAsync(e.PreviousMode, e.NewMode);
         });
     }
 
@@ -797,10 +771,10 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         var productsToCheck = new List<ProductRegistration>();
         foreach (var product in registrations)
         {
-            if (await _skipPreferenceManager.ShouldSkipProductAsync(product.ProductName))
+            if (await _skipPreferenceManager.HasNeverForProductPreferenceAsync(product.Name))
             {
                 _logger.LogInformation("[{ProductName}] Skipping: product is in never-update list",
-                    product.ProductName);
+                    product.Name);
                 continue;
             }
             productsToCheck.Add(product);
@@ -813,12 +787,12 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
 
         // Clean up obsolete products and skipped versions before checking updates
-        await _cleanupService.CleanupObsoleteProductsAndSkippedVersionsAsync(productsToCheck);
+        await _cleanupService.CleanupObsoleteRegistrationsAsync();
 
         // Sort products by priority: Gestion products first, then by last check time
         var orderedRegistrations = productsToCheck
             .OrderBy(p => GetUpdateCheckPriority(p))
-            .ThenBy(p => p.LastUpdateAttempt ?? DateTimeOffset.MinValue)
+            .ThenBy(p => p.LastChecked)
             .ToList();
 
         _logger.LogDebug("Processing {Count} products in priority order", orderedRegistrations.Count);
@@ -827,9 +801,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         var checkingOperationKeys = new HashSet<string>();
         foreach (var product in orderedRegistrations)
         {
-            var checkKey = $"check_{product.ProductName}";
+            var checkKey = $"check_{product.Name}";
             checkingOperationKeys.Add(checkKey);
-            AddOrUpdateOperation(checkKey, TrayIconOperation.ForChecking(product.ProductName));
+            AddOrUpdateOperation(checkKey, TrayIconOperation.ForChecking(product.Name));
         }
 
         try
@@ -837,17 +811,16 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             // Process products
             foreach (var product in orderedRegistrations)
             {
-                _selfUpdateManager.CheckAndDownloadUpdateIfNeededAsync(product, forceCheck);
                 // Perform the update check sequentially instead of in parallel
-                var updateResult = await CheckAndDownloadUpdateForProductAsync(product);
+                var updateResult = await CheckAndDownloadUpdateForProductAsync(product, forceCheck);
                 
                 if (updateResult == true)
                 {
-                    _logger.LogDebug("Checking for updates for product {ProductName} completed.", DebugInfo.GetProductName(product));
+                    _logger.LogDebug("Checking for updates for product {ProductName} completed.", product.Name);
                 }
                 else
                 {
-                    _logger.LogDebug("Checking for updates for product {ProductName} failed.", DebugInfo.GetProductName(product));
+                    _logger.LogDebug("Checking for updates for product {ProductName} failed.", product.Name);
                 }
             }
 
@@ -874,27 +847,27 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     private async Task<bool> ShouldCheckForUpdate(ProductRegistration product)
     {
         var now = DateTimeOffset.Now;
-        var timeSinceLastCheck = now - product.LastUpdateAttempt;
+        var timeSinceLastCheck = now - product.LastChecked;
 
         // Always check if never checked before
-        if (timeSinceLastCheck == null)
+        if (product.LastChecked == DateTimeOffset.MinValue)
         {
-            _logger.LogDebug("[{ProductName}] Should check for update - product has never been checked", product.ProductName);
+            _logger.LogDebug("[{ProductName}] Should check for update - product has never been checked", product.Name);
             return true;
         }
 
         // Check once per 24 hours regardless of policy
         // The policy determines if found updates are approved/installed, not whether we check
-        var shouldCheck = timeSinceLastCheck >= TimeSpan.FromHours(24);
+        var shouldCheck = timeSinceLastCheck >= TimeSpan.FromHours((await _userSettingsProvider.GetSettingsAsync()).MinimumHoursBeforeRecheckPerProduct);
         
         if (shouldCheck)
         {
-            _logger.LogDebug("[{ProductName}] Should check for update - 24 hours have passed since last check", product.ProductName);
+            _logger.LogDebug("[{ProductName}] Should check for update - 24 hours have passed since last check", product.Name);
         }
         else
         {
             _logger.LogDebug("[{ProductName}] Should check for update - {TimeSinceLastCheck} hours since last check (checking every 24h)",
-                product.ProductName, timeSinceLastCheck.Value.TotalHours.ToString("F1"));
+                product.Name, timeSinceLastCheck.TotalHours.ToString("F1"));
         }
 
         return shouldCheck;
@@ -904,30 +877,30 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     /// Performs update check and download for a single product without installation.
     /// Only downloads updates; installation occurs on next product launch via NamedPipeServer.
     /// </summary>
-    private async Task<bool?> CheckAndDownloadUpdateForProductAsync(ProductRegistration product)
+    private async Task<bool?> CheckAndDownloadUpdateForProductAsync(ProductRegistration product, bool forceCheck = false)
     {
         try
         {
             // NeverAutoInstall policy restricts all automatic operations
-            if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.NeverAutoInstall)
+            if (_policyProvider.GetCurrentPolicy() == ManualUpdatePolicyMode.FullyManaged)
             {
                 _logger.LogDebug("[{ProductName}] Manual update policy prevents automatic checking/downloading",
-                    product.ProductName);
+                    product.Name);
 
                 return true;
             }
 
             // Check with last 24 hour limit
-            var shouldCheck = await ShouldCheckForUpdate(product);
+            var shouldCheck = forceCheck || await ShouldCheckForUpdate(product);
             if (!shouldCheck)
             {
                 return null;
             }
 
             _logger.LogInformation("[{ProductName}] Checking for updates for version {CurrentVersion} ({FullVersion})",
-                product.ProductName, product.CurrentPartialVersion, DebugInfo.ToString(product.LocalVersion));
+                product.Name, product.Version, product.Version);
 
-            var updateCheckResult = await CheckForUpdatesAsync(product.ProductName, product.LocalVersion, updateStrategy: product.UpdateStrategy);
+            var updateCheckResult = await CheckForUpdatesAsync(product.Name, product.Version, updateStrategy: product.UpdateStrategy);
 
             // Update last check time
             await MarkCheckSucceededAsync(product);
@@ -935,13 +908,13 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             switch (updateCheckResult.CheckResult)
             {
                 case UpdateCheckResult.UpdateAvailable:
-                    var newVersion = updateCheckResult.TargetVersion;
+                    var newVersion = updateCheckResult.Version;
 
                     // Check if this version was skipped previously
-                    if (await _skipPreferenceManager.ShouldSkipVersionAsync(product.ProductName, newVersion))
+                    if (await _skipPreferenceManager.ShouldSkipUpdateAsync(product.Name, product.Version, newVersion))
                     {
                         _logger.LogInformation("[{ProductName}] Skipping: version {Version} is in veto list",
-                            product.ProductName, newVersion);
+                            product.Name, newVersion);
                         return false;
                     }
 
@@ -949,63 +922,58 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     if (updateCheckResult.CompatibilityInfo?.NotReady?.Count > 0)
                     {
                         await _notificationService!.ShowNotificationAsync(
-                            StringTranslatorCs["UpdaterNotifications.CompatibilityIssue.Title"],
-                            StringTranslatorCs["UpdaterNotifications.CompatibilityIssue.Message"],
+                            StringTranslatorCs.Translate("UpdaterNotifications.CompatibilityIssue.Title"),
+                            StringTranslatorCs.Translate("UpdaterNotifications.CompatibilityIssue.Message"),
                             NotificationType.Warning);
                     }
 
-                    var pendingOps = await DownloadUpdateAsync(product.ProductName, product.LocalVersion, newVersion, updateCheckResult);
+                    var pendingOps = await DownloadUpdateAsync(product.Name, product.Version, newVersion, updateCheckResult);
 
                     if (pendingOps.status.IsFile())
                     {
                         _logger.LogInformation("[{ProductName}] Update {Version} downloaded to {FilePath}, awaiting installation at next product launch",
-                            product.ProductName, newVersion, Path.GetFileName(pendingOps.filePath!));
+                            product.Name, newVersion, Path.GetFileName(pendingOps.filePath!));
                     }
                     else
                     {
                         _logger.LogWarning("[{ProductName}] Update {Version} download failed or pending",
-                            product.ProductName, newVersion);
+                            product.Name, newVersion);
                     }
 
                     return true;
                 case UpdateCheckResult.NoUpdateSkipped:
                     _logger.LogDebug("[{ProductName}] Product is in never-update list, skipping check",
-                        product.ProductName);
+                        product.Name);
                     return null;
                 case UpdateCheckResult.SkippedBuildTimeExecution:
                     _logger.LogDebug("[{ProductName}] Skipping; build time of version {Version} has not been reached to look for updates",
-                        product.ProductName, DebugInfo.ToString(product.TargetVersion ?? new FullVersion { TimeStamp = -1 }));
+                        product.Name, updateCheckResult.Version);
                     return null;
                 default:
                     // No newer version available — check if we can anticipate an upcoming known build
-                    var anticipatedVersion = await _registrationService.GetAnticipatedVersionAsync(product.ProductName, StringTranslatorCs);
+                    var anticipatedVersion = updateCheckResult.Version > product.Version ? updateCheckResult.Version : new FullVersion();
                     if (anticipatedVersion != new FullVersion())
                     {
                         _logger.LogInformation("[{ProductName}] Anticipating next version {Version} (known build at {BuildTime})",
-                            product.ProductName, anticipatedVersion, anticipatedVersion.GetBuildDateTimeUtc());
+                            product.Name, anticipatedVersion, updateCheckResult.ReleaseDate);
 
-                        var anticipatedOps = await _downloadManager.DownloadUpdateAsync(new UpdateInfo
-                        {
-                            ProductName = product.ProductName,
-                            CurrentVersion = product.LocalVersion,
-                            TargetVersion = anticipatedVersion,
-                        });
+                        var anticipatedOps = await _downloadManager.DownloadUpdateAsync(updateCheckResult, product.Version, product.UpdateStrategy);
 
-                        if (anticipatedOps.status.IsFile())
+                        if (anticipatedOps.Success)
                         {
                             _logger.LogInformation("[{ProductName}] Anticipated version {Version} downloaded to {FilePath}",
-                                product.ProductName, anticipatedVersion, Path.GetFileName(anticipatedOps.filePath!));
+                                product.Name, anticipatedVersion, Path.GetFileName(anticipatedOps.FilePath!));
                         }
                         else
                         {
                             _logger.LogWarning("[{ProductName}] Anticipated version {Version} download failed: {Error}",
-                                product.ProductName, anticipatedVersion, anticipatedOps.statusDetails);
+                                product.Name, anticipatedVersion, anticipatedOps.Message);
                         }
                     }
                     else
                     {
                         _logger.LogInformation("[{ProductName}] No update available for current version {CurrentVersion}",
-                            product.ProductName, product.LocalVersion);
+                            product.Name, product.Version);
                     }
 
                     return false;
@@ -1015,7 +983,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         catch (Exception ex)
         {
             _logger.LogError(ex, "[{ProductName}] An unexpected error occurred during background update check and download",
-                product.ProductName);
+                product.Name);
             return null;
         }
     }
@@ -1025,13 +993,10 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     /// </summary>
     private async Task MarkCheckSucceededAsync(ProductRegistration product)
     {
-        product.LastUpdateAttempt = DateTimeOffset.Now;
+        product.LastChecked = DateTimeOffset.Now;
         var registrations = await _registryManager.GetRegisteredProductsAsync();
             
-        if (!await _registryManager.UpdateSpecificProductInfoAsync(product))
-        {
-            _logger.LogWarning("[{ProductName}] Failed to update last check time in registry", product.ProductName);
-        }
+        await _registryManager.UpdateLastCheckedAsync(product.Name, product.Version, product.LastChecked);
     }
 
     /// <summary>
@@ -1060,7 +1025,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             var monitored = await _registryManager.GetRegisteredProductsAsync();
             if (!monitored.Any())
             {
-                _trayIconService?.UpdateStatus(TrayIconStatus.Normal);
+                _trayIconService?.UpdateStatus(TrayIconStatus.Idle);
                 _logger.LogDebug("No registered products - tray icon set to Normal");
                 return;
             }
@@ -1077,18 +1042,18 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             // Show if:
             // 1. There are new downloads (files ready to install)
             // 2. There are skipped products blocking updates
-            var skippedProducts = await _skipPreferenceManager.GetSkippedProductsAsync();
+            var skippedProducts = await _skipPreferenceManager.GetAllPreferencesAsync();
 
             var hasSkippedProduct = false;
 
             foreach (var reg in monitored)
             {
-                var shouldSkip = await _skipPreferenceManager.ShouldSkipProductAsync(reg.ProductName);
+                var shouldSkip = await _skipPreferenceManager.HasNeverForProductPreferenceAsync(reg.Name);
                 var hasSkippedVersion = allDownloadedUpdates
-                    .Any(u => string.Equals(u.productName, reg.ProductName, StringComparison.OrdinalIgnoreCase));
+                    .Any(u => string.Equals(u.productName, reg.Name, StringComparison.OrdinalIgnoreCase));
 
                 _logger.LogDebug("Product {ProductName}: ShouldSkipProduct={ShouldSkip}, HasSkippedVersion={HasSkippedVersion}",
-                    reg.ProductName, shouldSkip, hasSkippedVersion);
+                    reg.Name, shouldSkip, hasSkippedVersion);
 
                 if (shouldSkip || hasSkippedVersion)
                 {
@@ -1107,12 +1072,12 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 var registryProducts = await _registryManager.GetRegisteredProductsAsync();
                 if (registryProducts == null || !registryProducts.Any())
                 {
-                    _trayIconService?.UpdateStatus(TrayIconStatus.Services);
+                    _trayIconService?.UpdateStatus(TrayIconStatus.Idle);
                     _logger.LogDebug("No registry entries found - tray icon shows Services icon");
                 }
                 else
                 {
-                    _trayIconService?.UpdateStatus(TrayIconStatus.Normal);
+                    _trayIconService?.UpdateStatus(TrayIconStatus.Idle);
                     _logger.LogDebug("Registry entries present - tray icon set to Normal");
                 }
             }
@@ -1120,7 +1085,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             // Add separate tray operations for new updates based on priority order
             foreach (var monitoredProduct in monitored)
             {
-                var productName = monitoredProduct.ProductName;
+                var productName = monitoredProduct.Name;
                 
                 // Find matching new available update for this product
                 var matchingUpdate = allDownloadedUpdates
@@ -1129,15 +1094,15 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     .FirstOrDefault(u => !u.status.IsReadyToInstall());
 
                 _logger.LogInformation("Matching update for {ProductName}: {MatchingUpdate}",
-                    productName, matchingUpdate != null ? "found" : "not found");
+                    productName, matchingUpdate.productName != null ? "found" : "not found");
                 
-                if (matchingUpdate != null)
+                if (matchingUpdate.productName != null)
                 {
                     // Determine the display state based on veto/skip priority hierarchy
                     bool shouldShowSkipped = false;
                     
                     // Check veto first (highest priority)
-                    var isVetoed = await _skipPreferenceManager.ShouldSkipVersionAsync(productName, matchingUpdate.targetVersion);
+                    var isVetoed = await _skipPreferenceManager.ShouldSkipUpdateAsync(productName, matchingUpdate.currentVersion, matchingUpdate.targetVersion);
                     if (isVetoed)
                     {
                         shouldShowSkipped = true;
@@ -1146,7 +1111,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     }
                     else
                     {
-                        if (_policyProvider.ManualUpdatePolicyMode == ManualUpdatePolicyMode.NeverAutoInstall)
+                        if (_policyProvider.GetCurrentPolicy() == ManualUpdatePolicyMode.FullyManaged)
                         {
                             shouldShowSkipped = true;
                             _logger.LogInformation("[{ProductName}] Policy is OFF - showing new version {Version} in tray but scheduling for archival (options bypassed)",
@@ -1397,7 +1362,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             _logger.LogDebug("Checking {Count} registrations for obsolete entries", productList.Count);
             
             // Use ProductCleanupService to handle the cleanup logic
-            var incompatibleCount = await _cleanupService.CleanupObsoleteProductsAndSkippedVersionsAsync(productList);
+            var incompatibleCount = await _cleanupService.CleanupObsoleteRegistrationsAsync();
             
             _logger.LogInformation("Registry cleanup completed");
             

@@ -72,7 +72,7 @@ internal class WebApiClientService
 
             var encodedProductName = Uri.EscapeDataString(productName);
             var strategyValue = updateStrategy.ToString();
-            var requestUri = $"{encodedProductName}&currentVersion={Uri.EscapeDataString(currentVersion.ToString())}&updateStrategy={strategyValue}";
+            var requestUri = $"{encodedProductName}?currentVersion={Uri.EscapeDataString(currentVersion.ToString())}&updateStrategy={strategyValue}";
             using var request = new HttpRequestMessage(HttpMethod.Post, requestUri);
             request.Headers.Accept.Clear();
             request.Headers.Accept.Add(new MediaTypeWithQualityHeaderValue(System.Net.Mime.MediaTypeNames.Application.Json));

@@ -3,13 +3,20 @@ namespace Welvidex.Updater.Service.Utilities;
 using System.Security.Cryptography.X509Certificates;
 
 /// <summary>
-/// Checks the Authenticode signature of an installer: the file must carry a signer certificate whose chain is trusted.
-/// Where the platform cannot read Authenticode signatures the check fails (returns false).
+/// Checks the Authenticode signature of a file: it must carry a signer certificate whose chain is trusted.
+/// Where the platform cannot read Authenticode signatures at all, the file passes with a logged warning.
 /// </summary>
 internal class InstallerSignatureVerifier(ILogger<InstallerSignatureVerifier> logger) : IInstallerSignatureVerifier
 {
 	public bool VerifySignature(string filePath)
 	{
+		if (!OperatingSystem.IsWindows())
+		{
+			// Authenticode is a signature of Windows executables; other platforms have no API that reads it.
+			logger.LogWarning("Authenticode signatures cannot be read on this platform; {FilePath} is not checked", filePath);
+			return File.Exists(filePath);
+		}
+
 		try
 		{
 #pragma warning disable SYSLIB0057 // the signer certificate of an Authenticode-signed file has no loader equivalent

@@ -8,7 +8,7 @@ using System.Security.Cryptography;
 
 namespace Welvidex.Updater.Service.Services.Downloads;
 
-internal class DownloadStateManager
+internal partial class DownloadStateManager
 {
 	private readonly ILogger<DownloadStateManager> _logger;
 	private readonly Func<ProductStorageDbContext> _dbContextFactory;

@@ -35,6 +35,17 @@ internal class FileDownloader : IFileDownloader
         return await _httpClient.GetAsync(url, HttpCompletionOption.ResponseHeadersRead, cancellationToken);
     }
 
+    /// <summary>
+    /// Size of the file at <paramref name="url"/> from the Content-Length of a HEAD request; 0 when the server does not
+    /// tell it.
+    /// </summary>
+    public async Task<long> GetDownloadedFileSizeAsync(string url, CancellationToken cancellationToken = default)
+    {
+        using var response = await _httpClient.SendAsync(new HttpRequestMessage(HttpMethod.Head, url), cancellationToken);
+        response.EnsureSuccessStatusCode();
+        return response.Content.Headers.ContentLength ?? 0;
+    }
+
     public async Task DownloadWithResumeAsync(
         string url,
         Stream destinationStream,
@@ -255,6 +266,10 @@ internal class FileDownloader : IFileDownloader
         } // while (true)
     }
 
+    /// <summary>Bytes per second received since <paramref name="since"/>.</summary>
+    private static double Speed(long bytes, DateTimeOffset since) =>
+        bytes / Math.Max(0.001, (DateTimeOffset.UtcNow - since).TotalSeconds);
+
     /// <summary>
     /// Reads from the HTTP response stream, applying bandwidth throttle, updating the
     /// files stream, and publishing progress.
@@ -266,7 +281,7 @@ internal class FileDownloader : IFileDownloader
         long totalBytes,
         long alreadyReceived,
         Func<long?> getThrottle,
-        IProgress<(long received, long total, double percent)>? progress,
+        IProgress<(long bytes, long totalBytes, double speed)>? progress,
         CancellationToken cancellationToken)
     {
         var received = alreadyReceived;
@@ -296,7 +311,9 @@ internal class FileDownloader : IFileDownloader
             int read;
             try
             {
-                read = await stream.ReadAsync(buffer, 0, buffer.Length, linkedCts.Token);
+                // Under a throttle a read takes at most one window's allowance, so every chunk fits a window.
+                var readSize = periodLimit is > 0 ? (int)Math.Clamp(periodLimit.Value * periodDuration.TotalSeconds, 1, buffer.Length) : buffer.Length;
+                read = await stream.ReadAsync(buffer, 0, readSize, linkedCts.Token);
             }
             catch (OperationCanceledException) when (!cancellationToken.IsCancellationRequested)
             {
@@ -332,10 +349,7 @@ internal class FileDownloader : IFileDownloader
 
                     if (totalBytes > 0 && progress is not null)
                     {
-                        // Capped at 100 because totalBytes can be smaller than the bytes actually
-                        // received.
-                        var percent = Math.Min(100.0, received * 100.0 / totalBytes);
-                        progress.Report((received, totalBytes, percent));
+                        progress.Report((received, totalBytes, Speed(received - alreadyReceived, startTime)));
                     }
 
                     periodStartTime = DateTimeOffset.UtcNow;
@@ -358,9 +372,8 @@ internal class FileDownloader : IFileDownloader
                 else
                 {
                     // Allowance shrinks as the window runs down: at 1,000,000 B/s with 100 ms
-                    // elapsed it is 1,000,000 × 0.275 = 275,000 bytes. A buffer larger than a
-                    // fresh window's allowance, e.g. 81,920 bytes at under about 218,000 B/s,
-                    // never fits, so that chunk waits indefinitely.
+                    // elapsed it is 1,000,000 × 0.275 = 275,000 bytes. Reads are capped at a fresh
+                    // window's allowance, so a chunk that does not fit waits for the next window.
                     var periodAllowance = (long)(periodLimit.Value * (periodDuration.TotalSeconds - periodElapsed.TotalSeconds));
                     if (periodBytes + read <= periodAllowance)
                     {
@@ -371,8 +384,7 @@ internal class FileDownloader : IFileDownloader
 
                         if (totalBytes > 0 && progress is not null)
                         {
-                            var percent = Math.Min(100.0, received * 100.0 / totalBytes);
-                            progress.Report((received, totalBytes, percent));
+                            progress.Report((received, totalBytes, Speed(received - alreadyReceived, startTime)));
                         }
 
                         break;

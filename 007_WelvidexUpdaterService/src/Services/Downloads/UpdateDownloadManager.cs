@@ -1,6 +1,8 @@
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Interfaces;
 using Welvidex.Updater.Core.Models;
+using Welvidex.Updater.Service.Configuration;
+using Welvidex.Updater.Service.Data;
 using Welvidex.Updater.Service.Utilities;
 using Welvidex.Updater.Translations;
 using Microsoft.Extensions.Logging;
@@ -55,7 +57,7 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
         _httpClientFactory = httpClientFactory;
         _progressTracker = progressTracker;
         _getSettingsAsync = () => settingsProvider.GetSettingsAsync();
-        _downloadsPath = downloadsPath ?? Path.Combine(PathHelper.ServicePath, "Downloads");
+        _downloadsPath = downloadsPath ?? Path.Combine(Path.GetDirectoryName(ProductStorageDatabasePathProvider.GetDatabasePath())!, "Downloads");
         this.StringTranslatorCs = translator;
         _signatureVerifier = signatureVerifier;
         _connectTimeout = connectTimeout ?? TimeSpan.FromSeconds(30);
@@ -97,7 +99,7 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
     public async Task<UpdateResult> DownloadUpdateAsync(UpdateInfo updateInfo, FullVersion currentVersion,
         UpdateStrategy updateStrategy, IProgress<Core.Models.DownloadProgress>? progress = null)
     {
-        var cancellationKey = GetDownloadCancellationKey(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest);
+        var cancellationKey = GetDownloadCancellationKey(updateInfo.ProductName, updateInfo.Version);
 
         var cts = new CancellationTokenSource();
         var completion = new TaskCompletionSource();
@@ -119,71 +121,67 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
 
         try
         {
-            var currentDownload = await _downloadStateManager.GetDownloadStateAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest);
-            if (currentDownload?.State == DownloadState.Completed && currentDownload.FilePath is not null)
+            var currentDownload = await _downloadStateManager.GetDownloadStateAsync(updateInfo.ProductName, currentVersion);
+            if (currentDownload?.State == DownloadState.Verified && currentDownload.FilePath is not null)
             {
                 return UpdateResult.WithSuccess(currentDownload.FilePath);
             }
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 58852));
 
             var fileName = updateInfo.PackageName ?? EmbeddedStringDecoder.DecodeString("", 59978);
-            downloadPath = GetDownloadPath(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, fileName);
+            downloadPath = GetDownloadPath(updateInfo.ProductName, updateInfo.Version, fileName);
             tempPath = downloadPath + EmbeddedStringDecoder.DecodeString("", 60460);
             finalPath = downloadPath;
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 57169), downloadPath);
 
             if (currentDownload is null)
             {
-                await _downloadStateManager.StartDownloadAsync(
-                    updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, DownloadState.Downloading,
-                    currentVersion, downloadPath);
+                await _downloadStateManager.SaveDownloadStateAsync(
+                    DownloadStateInfo.FromUpdateInfo(updateInfo, currentVersion, downloadPath));
+                await _downloadStateManager.UpdateDownloadStateAsync(updateInfo.ProductName, currentVersion, DownloadState.Downloading);
                 _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 58100));
             }
 
             long totalBytes = 0;
-            var progressInfo = new Core.Models.DownloadProgress
-            {
-                MaxDownloadBytesPerSecond = _currentMaxDownloadBytesPerSecond
-            };
+            var progressInfo = new Core.Models.DownloadProgress();
 
-            var currentState = await _downloadStateManager.GetDownloadStateAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest);
+            var currentState = await _downloadStateManager.GetDownloadStateAsync(updateInfo.ProductName, currentVersion);
             long existingLength = 0;
-            if (currentState != null && !string.IsNullOrEmpty(currentState.TempFilePath) && File.Exists(currentState.TempFilePath))
+            if (currentState != null && !string.IsNullOrEmpty(tempPath) && File.Exists(tempPath))
             {
-                var fileInfo = new FileInfo(currentState.TempFilePath);
+                var fileInfo = new FileInfo(tempPath);
                 existingLength = fileInfo.Length;
-                _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 60371), existingLength, currentState.TempFilePath);
+                _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 60371), existingLength, tempPath);
             }
-            progressInfo.DownloadedBytes = existingLength;
+            progressInfo.BytesReceived = existingLength;
 
             using var linkedCts = CancellationTokenSource.CreateLinkedTokenSource(cts.Token);
             using var timeoutCts = new CancellationTokenSource(TimeSpan.FromMinutes(10));
             var combinedToken = CancellationTokenSource.CreateLinkedTokenSource(timeoutCts.Token, linkedCts.Token);
             lastSpeedCheckBytes = existingLength;
 
-            downloader = new FileDownloader(_httpClientFactory, _progressTracker, _signatureVerifier, _fileDownloaderLogger,
-            maxConnectTimeout: _connectTimeout,
-            explicitReadTimeout: _readTimeout,
-            totalTimeoutOverride: _totalTimeoutOverride,
+            downloader = new FileDownloader(_httpClientFactory.CreateClient(WebApiClientOptions.HttpClientDownloadName),
+            readTimeout: _readTimeout,
             maxRetries: _maxRetries,
-            retryBaseDelay: _retryBaseDelay);
+            retryBaseDelay: _retryBaseDelay,
+            logger: _fileDownloaderLogger);
 
             speedStopwatch = Stopwatch.StartNew();
-            totalBytes = await downloader.GetDownloadedFileSizeAsync(updateInfo.DownloadUrl!, combinedToken.Token);
+            totalBytes = await downloader.GetDownloadedFileSizeAsync(updateInfo.DownloadURL!, combinedToken.Token);
 
-            _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 59214), updateInfo.DownloadUrl, totalBytes);
+            _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 59214), updateInfo.DownloadURL, totalBytes);
 
             var downloadTimeout = CalculateDownloadTimeout(totalBytes);
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 62855), downloadTimeout);
             using var downloadTimeoutCts = new CancellationTokenSource(TimeSpan.FromSeconds(downloadTimeout));
             using var downloadCombinedToken = CancellationTokenSource.CreateLinkedTokenSource(combinedToken.Token, downloadTimeoutCts.Token);
 
-            await SaveContentWithResumeAsync(updateInfo.DownloadUrl!, tempPath, totalBytes,
+            await SaveContentWithResumeAsync(updateInfo.DownloadURL!, tempPath, totalBytes,
                 updateInfo.ProductName, currentVersion, progress, downloader, downloadCombinedToken.Token);
 
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 58933), tempPath);
 
-            if (!await VerifyFileIntegrityAsync(tempPath, updateInfo.Checksum!))
+            if (!await VerifyFileIntegrityAsync(tempPath, updateInfo.DownloadURLShaChecksum!))
             {
                 _logger.LogError(EmbeddedStringDecoder.DecodeString("", 58163), tempPath);
                 
@@ -201,17 +199,16 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
 
                 try
                 {
-                    await downloader.VerifyEmbeddedSignatureAsync(tempPath, combinedToken.Token);
+                    if (!_signatureVerifier.VerifySignature(tempPath)) throw new InvalidDataException(tempPath);
 
                     _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 60511));
-                    await _downloadStateManager.CompleteDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, true, tempPath: tempPath);
+                    await _downloadStateManager.UpdateDownloadStateAsync(updateInfo.ProductName, currentVersion, DownloadState.Verified);
                     _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 59322), tempPath);
 
                     progress?.Report(new Core.Models.DownloadProgress
                     {
-                        Percentage = 100,
-                        DownloadedBytes = totalBytes,
-                        TotalBytes = totalBytes
+                        BytesReceived = totalBytes,
+                        TotalBytesToReceive = totalBytes
                     });
 
                     return UpdateResult.WithSuccess(tempPath);
@@ -229,7 +226,7 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
             }
 
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 61534), finalPath);
-            if(File.Exists(finalPath))
+            if(File.Exists(finalPath) && finalPath != tempPath)
             {
                 File.Delete(finalPath);
                 _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 57559), finalPath);
@@ -237,14 +234,13 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
             File.Move(tempPath, finalPath);
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 64115), finalPath);
 
-            await _downloadStateManager.CompleteDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, true, tempPath: finalPath);
-            _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 61385), updateInfo.NextVersion);
+            await _downloadStateManager.UpdateDownloadStateAsync(updateInfo.ProductName, currentVersion, DownloadState.Verified);
+            _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 61385), updateInfo.Version);
 
             progress?.Report(new Core.Models.DownloadProgress
             {
-                Percentage = 100,
-                DownloadedBytes = totalBytes,
-                TotalBytes = totalBytes
+                BytesReceived = totalBytes,
+                TotalBytesToReceive = totalBytes
             });
 
             return UpdateResult.WithSuccess(finalPath);
@@ -253,9 +249,9 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
         {
             _logger.LogWarning(EmbeddedStringDecoder.DecodeString("", 60328), oce.Message);
 
-            await _progressTracker.PauseDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest);
-            await _downloadStateManager.PauseDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest);
-            _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 58494), updateInfo.NextVersion);
+            _progressTracker.RemoveProgress(updateInfo.ProductName, currentVersion);
+            await _downloadStateManager.UpdateDownloadStateAsync(updateInfo.ProductName, currentVersion, DownloadState.Pending);
+            _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 58494), updateInfo.Version);
 
             return UpdateResult.WithPaused(EmbeddedStringDecoder.DecodeString("", 61610));
         }
@@ -263,8 +259,8 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
         {
             _logger.LogError(ex, EmbeddedStringDecoder.DecodeString("", 58908));
 
-            await _progressTracker.FailDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, ex.Message);
-            await _downloadStateManager.FailDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, ex.Message);
+            _progressTracker.RemoveProgress(updateInfo.ProductName, currentVersion);
+            await _downloadStateManager.UpdateDownloadStateAsync(updateInfo.ProductName, currentVersion, DownloadState.Failed, ex.Message);
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 57407), ex.Message);
 
             return UpdateResult.WithError(string.Format(EmbeddedStringDecoder.DecodeString("", 64003), ex.Message));
@@ -273,8 +269,8 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
         {
             _logger.LogError(ex, EmbeddedStringDecoder.DecodeString("", 57183));
 
-            await _progressTracker.FailDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, ex.Message);
-            await _downloadStateManager.FailDownloadAsync(updateInfo.ProductName, updateInfo.NextVersion.ThisOrHighest, ex.Message);
+            _progressTracker.RemoveProgress(updateInfo.ProductName, currentVersion);
+            await _downloadStateManager.UpdateDownloadStateAsync(updateInfo.ProductName, currentVersion, DownloadState.Failed, ex.Message);
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 63530), ex.Message);
 
             var socketDetail = GetSocketErrorDetail(ex);
@@ -309,7 +305,8 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
         string productName, PartialVersion currentVersion, IProgress<Core.Models.DownloadProgress>? progress, FileDownloader fileDownloader,
         CancellationToken timeoutToken)
     {
-        using var stream = new FileStream(downloadPath, FileMode.Create, FileAccess.ReadWrite, FileShare.None, 8192, useAsync: true);
+        using var stream = new FileStream(downloadPath, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None, 8192, useAsync: true);
+        stream.Seek(0, SeekOrigin.End);
 
         IProgress<(long bytesTransferred, long totalBytes, double speed)>? bytesProgress = null;
         if(progress is not null)
@@ -318,17 +315,17 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
             {
                 var progressInfo = new Core.Models.DownloadProgress
                 {
-                    DownloadedBytes = tuple.bytesTransferred,
-                    TotalBytes = tuple.totalBytes,
-                    SpeedBytesPerSecond = tuple.speed
+                    BytesReceived = tuple.bytesTransferred,
+                    TotalBytesToReceive = tuple.totalBytes,
+                    DownloadSpeed = tuple.speed
                 };
                 
                 progress.Report(progressInfo);
-                _progressTracker.UpdateDownloadProgress(productName, currentVersion, progressInfo);
+                _progressTracker.UpdateDetailedProgress(productName, currentVersion, progressInfo);
             });
         }
 
-        await fileDownloader.DownloadFileAsync(url, stream, contentLength, () => _currentMaxDownloadBytesPerSecond, _connectTimeout, bytesProgress, timeoutToken);
+        await fileDownloader.DownloadWithResumeAsync(url, stream, contentLength, () => _currentMaxDownloadBytesPerSecond, _connectTimeout, bytesProgress, timeoutToken);
     }
 
     public async Task<bool> PrepareForDownloadAsync(string productName, PartialVersion version, FullVersion targetVersion)
@@ -360,7 +357,7 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
         try
         {
             var download = await _downloadStateManager.GetDownloadStateAsync(productName, version);
-            if (download?.State == DownloadState.Completed && File.Exists(download.FilePath))
+            if (download?.State == DownloadState.Verified && File.Exists(download.FilePath))
             {
                 return download.FilePath;
             }
@@ -439,11 +436,11 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
         try
         {
             await _downloadStateManager.ConvertToAvailableUpdateAsync(state);
-            _progressTracker.RemoveDownloadProgress(state.ProductName, state.Version);
+            _progressTracker.RemoveProgress(state.ProductName, state.CurrentVersion);
         }
         catch (Exception ex)
         {
-            _logger.LogError(ex, EmbeddedStringDecoder.DecodeString("", 61325), state.ProductName, state.Version);
+            _logger.LogError(ex, EmbeddedStringDecoder.DecodeString("", 61325), state.ProductName, state.CurrentVersion);
         }
     }
 
@@ -451,12 +448,12 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
     {
         try
         {
-            await _downloadStateManager.RemoveDownloadAsync(state);
-            _progressTracker.RemoveDownloadProgress(state.ProductName, state.Version);
+            await _downloadStateManager.RemoveDownloadStateAndFileAsync(state);
+            _progressTracker.RemoveProgress(state.ProductName, state.CurrentVersion);
         }
         catch (Exception ex)
         {
-            _logger.LogError(ex, EmbeddedStringDecoder.DecodeString("", 60964), state.ProductName, state.Version);
+            _logger.LogError(ex, EmbeddedStringDecoder.DecodeString("", 60964), state.ProductName, state.CurrentVersion);
         }
     }
 
