@@ -46,7 +46,7 @@ internal class Program
                     return 1;
                 }
 
-                var builder = Host.CreateApplicationBuilder(args);
+                var builder = Host.CreateApplicationBuilder(new HostApplicationBuilderSettings { Args = args, ContentRootPath = AppContext.BaseDirectory });
                 builder.Services.AddSingleton(new StartupOptions(args));
 
                 ConfigureServices(builder);
