@@ -6,3 +6,4 @@ cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build Welvidex.sln -nologo -v q
 dotnet test tests/Welvidex.Tests --no-build -nologo
+XDG_DATA_HOME="$(mktemp -d)" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/RallaFen.Tests/bin/Debug/net48/RallaFen.Tests.dll

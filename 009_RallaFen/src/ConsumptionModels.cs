@@ -66,7 +66,7 @@ namespace RallaFen
 			return sb.ToString();
 		}
 
-		private static string JsonString(string s)
+		internal static string JsonString(string s)
 		{
 			if (s == null)
 			{
@@ -195,7 +195,7 @@ namespace RallaFen
 		/// Returns the index of the brace that closes the one at openIdx, or -1 if the string ends
 		/// first.
 		/// </summary>
-		private static int FindMatchingBrace(string s, int openIdx)
+		internal static int FindMatchingBrace(string s, int openIdx)
 		{
 			int depth = 0;
 			for (int i = openIdx; i < s.Length; i++)

@@ -79,7 +79,7 @@ namespace RallaFen
         public bool InternalUse { get { return internalUse; } set { internalUse = value; } }
         public string AllSerials { get { return allSerials; } set { allSerials = value; } }
         public bool Trial { get { return trial; } set { trial = value; } }
-        public string DemoASRPath { get { return demoASRPath; } set { demoASRPath = value; } }
+        public string DemoASRPath { get { return demoASRPath; } set { demoASRPath = value; trialId = GetTrialId(); } }
 
         private List<ITelemetryEvent> currentlyRunningCommands = new List<ITelemetryEvent>();
 
@@ -111,7 +111,6 @@ namespace RallaFen
             // Checked only once, at construction. Later sends rely on this value and do not
             // re-check connectivity.
             internetActive = CheckInternetConnectivity();
-            trialId = GetTrialId();
 
             // Initialize the batch timer
             batchTimer = new System.Threading.Timer(BatchTimerCallback, null, Timeout.Infinite, Timeout.Infinite);
@@ -128,7 +127,7 @@ namespace RallaFen
         public void InitGA4HttpClient(string measurementId, string apiSecretKey)
         {
             this.measurementId = measurementId;
-            gaCollectUrl = "https://www.google-analytics.com/mp/collect?api_secret=" + apiSecretKey + "&measurement_id=" + measurementId;
+            gaCollectUrl = Setting("RallaFen.GA4CollectUrl", "https://www.google-analytics.com/mp/collect") + "?api_secret=" + apiSecretKey + "&measurement_id=" + measurementId;
             ga4HttpClient = new HttpClient();
             ga4HttpClient.BaseAddress = new Uri(gaCollectUrl);
         }
@@ -721,7 +720,7 @@ namespace RallaFen
                                 // Duration in milliseconds between the start and end timestamps.
                                 // For example, a start at 10:00:00.000 and an end at 10:00:01.250
                                 // give "1250".
-                                telemetryEvent.SetParameter("execution_time", (endEventTime - startEventTime).TotalMilliseconds.ToString());
+                                telemetryEvent.SetParameter("execution_time", (endEventTime - startEventTime).TotalMilliseconds.ToString(CultureInfo.InvariantCulture));
                                 // Moves the end event's engagement time back to the command's
                                 // start, so time spent running the command is left out.
                                 telemetryEvent.SetEngagementTime(startEventTime);
@@ -1331,7 +1330,7 @@ namespace RallaFen
                                 if (!isFirstKvp)
                                     json += ",";
 
-                                json += $"\"{kvp.Key}\":\"{kvp.Value}\"";
+                                json += ConsumptionRequest.JsonString(kvp.Key) + ":" + ConsumptionRequest.JsonString(kvp.Value);
                                 isFirstKvp = false;
                             }
                         }
@@ -1342,7 +1341,7 @@ namespace RallaFen
                         // Every scalar value is written as a JSON string, and a null value becomes
                         // "".
                         string value = pi.GetValue(obj)?.ToString() ?? string.Empty;
-                        json += "\"" + value + "\"";
+                        json += ConsumptionRequest.JsonString(value);
                     }
 
                     isFirstProp= false;
@@ -1375,7 +1374,13 @@ namespace RallaFen
         }
 
         private static bool CheckInternetConnectivity()
-            => Ping("8.8.8.8") || Ping("www.google.com");
+            => Ping(Setting("RallaFen.PingAddress", "8.8.8.8")) || Ping(Setting("RallaFen.PingHost", "www.google.com"));
+
+        /// <summary>
+        /// An appSettings entry of the host program's config file, or the built-in value.
+        /// </summary>
+        private static string Setting(string name, string builtIn)
+            => System.Configuration.ConfigurationManager.AppSettings[name] ?? builtIn;
 
         private static bool Ping(string address)
         {
