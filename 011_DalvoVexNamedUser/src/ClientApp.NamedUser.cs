@@ -221,7 +221,7 @@ namespace DalvoVex.NamedUser
 
                     if (!response.IsSuccessStatusCode)
                     {
-                        if (response.StatusCode == System.Net.HttpStatusCode.Unauthorized && ++retryIdx <= maxRetryCount)
+                        if (response.StatusCode == System.Net.HttpStatusCode.Unauthorized && ++retryIdx <= maxRetryCount && (tokenHandler?.RefreshToken() ?? false))
                         {
                             return await GetLicensesAsync(retryIdx: retryIdx);
                         }
@@ -230,12 +230,12 @@ namespace DalvoVex.NamedUser
 
                     string content = await response.Content.ReadAsStringAsync();
                     var licensesResponse = Newtonsoft.Json.JsonConvert.DeserializeObject<LicensesResponse>(content);
-                    if (licensesResponse != null && licensesResponse.Success && licensesResponse.Licenses != null)
+                    if (licensesResponse != null && licensesResponse.Success && licensesResponse.Result != null)
                     {
-                        return licensesResponse.Licenses.Select(r => new LicenseData
+                        return licensesResponse.Result.Select(r => new LicenseData
                         {
-                            activationId = r.LicenseKey,
-                            serialNumber = r.Notes
+                            activationId = r.ActivationKey,
+                            serialNumber = r.SerialNumber
                         }).ToList();
                     }
                     else
@@ -253,10 +253,10 @@ namespace DalvoVex.NamedUser
         public bool GetSessionTiming(ref int sessionTimeout, ref int heartbeat)
         {
             SessionTimingResponse sessionTimingResponse = Get<SessionTimingResponse>("session/timing");
-            if (sessionTimingResponse != null && sessionTimingResponse.Success && sessionTimingResponse.data != null)
+            if (sessionTimingResponse != null && sessionTimingResponse.Success && sessionTimingResponse.Result != null)
             {
-                sessionTimeout = sessionTimingResponse.data.sessionTimeout;
-                heartbeat = sessionTimingResponse.data.heartbeat;
+                sessionTimeout = sessionTimingResponse.Result.SessionTimeoutInSeconds;
+                heartbeat = sessionTimingResponse.Result.HeartbeatIntervalInSeconds;
                 return true;
             }
             return false;
@@ -275,7 +275,7 @@ namespace DalvoVex.NamedUser
         public bool CheckSession(string activationKey)
         {
             var response = Get<CheckSessionResponse>("session/check", FilterByUmnAndKey(activationKey));
-            return (response != null && response.Success) ? (response?.data ?? false) : false;
+            return (response != null && response.Success) ? (response?.Result ?? false) : false;
         }
 
         public Response SignInDevice()
@@ -296,7 +296,7 @@ namespace DalvoVex.NamedUser
         public bool IsLicenseActivatedOnServer(string activationKey)
         {
             var response = Get<IsLicenseActivatedResponse>("devices/license/activated", FilterByUmnAndKey(activationKey));
-            return (response != null && response.Success) ? (response?.data ?? false) : false;
+            return (response != null && response.Success) ? (response?.Result ?? false) : false;
         }
 
         /// <summary>
@@ -307,7 +307,7 @@ namespace DalvoVex.NamedUser
         public bool GetMaxNumberOfDevices(ref int maxNumberOfDevices)
         {
             var response = Get<MaxNumberOfDevicesResponse>("devices/maxnumbers");
-            maxNumberOfDevices = response?.data ?? 0;
+            maxNumberOfDevices = response?.Result ?? 0;
             return response != null && response.Success && maxNumberOfDevices > 0;
         }
 
@@ -319,7 +319,7 @@ namespace DalvoVex.NamedUser
         public bool GetFlushDevicesInterval(ref int deviceFlushInterval)
         {
             var response = Get<DevicesFlushIntervalResponse>("devices/flushinterval");
-            deviceFlushInterval = response?.data ?? 0;
+            deviceFlushInterval = response?.Result ?? 0;
             return response != null && response.Success;
         }
 
@@ -359,7 +359,7 @@ namespace DalvoVex.NamedUser
         public bool CanFlushDevices()
         {
             var response = Get<CanFlushDevicesResponse>("devices/canflush");
-            return (response != null && response.Success) ? (response?.data ?? false) : false;
+            return (response != null && response.Success) ? (response?.Result ?? false) : false;
         }
         #endregion
 
@@ -467,9 +467,9 @@ namespace DalvoVex.NamedUser
                                         response = new Response
                                         {
                                             success = httpResponse.IsSuccessStatusCode && cloudResponse != null,
-                                            errorCode = cloudResponse?.error?.code ?? 0,
-                                            errorMessage = cloudResponse?.error?.message ?? string.Empty,
-                                            data = cloudResponse?.error?.data
+                                            errorCode = cloudResponse?.Error?.Code ?? 0,
+                                            errorMessage = cloudResponse?.Error?.Message ?? string.Empty,
+                                            data = cloudResponse?.Error?.Data
                                         };
                                         break;
                                     }
@@ -591,7 +591,7 @@ namespace DalvoVex.NamedUser
 
         private static bool IsWatcherRunning()
         {
-            return SendToWatcherPipe("localhost");
+            return SendToWatcherPipe("Ping");
         }
 
         /// <summary>
@@ -603,7 +603,7 @@ namespace DalvoVex.NamedUser
             if (StartWatcherInternal())
                 return true;
 
-            return SendToWatcherPipe("restart");
+            return SendToWatcherPipe("Init");
         }
 
         /// <summary>
@@ -612,13 +612,13 @@ namespace DalvoVex.NamedUser
         public static void ForceWatcherSync()
         {
             if (!StartWatcherInternal())
-                SendToWatcherPipe("forcesync");
+                SendToWatcherPipe("Sync");
         }
 
         public void RegisterProcessId()
         {
             if (processIdRegistered) return;
-            if (SendToWatcherPipe($"register:{processId}"))
+            if (SendToWatcherPipe($"NamedUserProcessId={processId}"))
             {
                 processIdRegistered = true;
             }
@@ -638,8 +638,8 @@ namespace DalvoVex.NamedUser
                 try
                 {
                     using (var client = new NamedPipeClientStream(
-                        "localhost",
-                        "WelvidexLicensingPipe_" + Assembly.GetExecutingAssembly().GetName().Version,
+                        ".",
+                        "WelvidexLicensingPipe_" + Process.GetCurrentProcess().SessionId,
                         PipeDirection.InOut))
                     {
                         client.Connect(5000);
