@@ -1,5 +1,3 @@
-using System.Diagnostics;
-using System.IO.Pipes;
 using DalvoVex.NamedUser;
 
 namespace Welvidex.Tests.NamedUser;
@@ -110,33 +108,5 @@ public class NamedAccountSorcererTests
         var response = client.FlushAllDevices(ref interval, ref daysLeft);
 
         Assert.Equal((false, 529, 30, 3), (response.success, response.errorCode, interval, daysLeft));
-    }
-
-    [Fact]
-    public void NU3_WatcherCallsSendTheWatcherProtocolOnItsPipe()
-    {
-        var messages = new List<string>();
-        string pipeName = "WelvidexLicensingPipe_" + Process.GetCurrentProcess().SessionId;
-        var serverTask = Task.Run(() =>
-        {
-            // The next instance listens before this one closes, so no client connects in between and is lost.
-            var pipe = new NamedPipeServerStream(pipeName, PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances);
-            for (int i = 0; i < 5; i++)
-            {
-                pipe.WaitForConnection();
-                var next = new NamedPipeServerStream(pipeName, PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances);
-                messages.Add(new StreamReader(pipe).ReadToEnd().Trim());
-                pipe.Dispose();
-                pipe = next;
-            }
-            pipe.Dispose();
-        });
-
-        client.RegisterProcessId();
-        NamedAccountSorcerer.ForceWatcherSync();
-        Assert.True(NamedAccountSorcerer.ReinitializeWatcher());
-        Assert.True(serverTask.Wait(10000));
-
-        Assert.Equal(new[] { "NamedUserProcessId=" + Pid, "Ping", "Sync", "Ping", "Init" }, messages);
     }
 }

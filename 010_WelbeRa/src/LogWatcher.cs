@@ -1,0 +1,9 @@
+namespace WelbeRa;
+
+internal static class LogWatcher
+{
+    public static void Trace(string message)
+    {
+        System.Diagnostics.Trace.WriteLine($"{DateTime.Now:u} WelbeRa{message}");
+    }
+}
