@@ -581,7 +581,7 @@ namespace DalvoVex.NamedUser
 
             if (!Environment.Is64BitProcess)
             {
-                commonFilesPath = commonFilesPath.Replace("x86Shared", string.Empty);
+                commonFilesPath = commonFilesPath.Replace(" (x86)", string.Empty);
             }
 
             string watcherPath = Path.Combine(commonFilesPath, "Welvidex\\Licensing_Client\\" + watcherName, watcherName + ".exe");
