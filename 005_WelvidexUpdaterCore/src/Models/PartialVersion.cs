@@ -100,6 +100,11 @@ public record PartialVersion : IComparable<PartialVersion>, IFormattable
 		return minor != 0 ? minor : this.Patch.CompareTo(other.Patch);
 	}
 
+	/// <summary>
+	/// "Major.Minor.Patch" (FullVersion: "Major.Minor.Patch.Build"), as in file names, keys and log text.
+	/// </summary>
+	public sealed override string ToString() => this.ToString(null, null);
+
 	public virtual string ToString(string? format, IFormatProvider? formatProvider)
 	{
 		var trimmedFormat = format?.Trim();

@@ -12,4 +12,14 @@ internal class UpdateResult
 	public UpdateStatus Status { get; set; }
 	public Exception? ErrorException { get; set; }
 	public bool SelfUpdateInProgress { get; set; }
+	public string? FilePath { get; set; }
+
+	public static UpdateResult WithSuccess(string filePath) =>
+		new() { Success = true, Status = UpdateStatus.Downloaded, FilePath = filePath };
+
+	public static UpdateResult WithError(string message) =>
+		new() { Success = false, Status = UpdateStatus.Failed, Message = message };
+
+	public static UpdateResult WithPaused(string message) =>
+		new() { Success = false, Status = UpdateStatus.Cancelled, Message = message };
 }

@@ -16,6 +16,7 @@ public class CoreTests
         var version = FullVersion.ParseFull("1.2.3.4");
         Assert.Equal(new FullVersion(1, 2, 3, 4), version);
         Assert.Equal("1.2.3.4", version.ToString("F", null));
+        Assert.Equal("1.2.3.4", version.ToString());
         Assert.Equal("1.2.3", new PartialVersion(1, 2, 3).ToString(null, null));
         Assert.Equal(FullVersion.Parse("1.2.3", "77"), new FullVersion(1, 2, 3, 77));
         Assert.True(new FullVersion(1, 2, 3, 4) < new FullVersion(1, 2, 3, 10));
