@@ -17,7 +17,7 @@ public static class TranslationDatabasePathProvider
 
     private static string GetDatabasePath(string databaseFileName)
     {
-        string path = Path.Combine(Path.GetDirectoryName(Environment.ProcessPath)!, databaseFileName);
+        string path = Path.Combine(AppContext.BaseDirectory, databaseFileName);
         ArgumentException.ThrowIfNullOrEmpty(path);
 
         return path;

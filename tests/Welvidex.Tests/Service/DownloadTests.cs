@@ -1,0 +1,135 @@
+using System.Diagnostics;
+using System.Security.Cryptography;
+using Microsoft.Extensions.Logging.Abstractions;
+using Welvidex.Updater.Core.Enums;
+using Welvidex.Updater.Core.Models;
+using Welvidex.Updater.Service.Data;
+using Welvidex.Updater.Service.Services;
+using Welvidex.Updater.Service.Services.Downloads;
+using Welvidex.Updater.Service.Utilities;
+using Welvidex.Updater.Translations;
+
+namespace Welvidex.Tests.Service;
+
+/// <summary>
+/// The update web API stand-in alone (127.0.0.1:5530), serving one package, and a private product database for the
+/// download manager run in this process.
+/// </summary>
+public sealed class DownloadServerFixture : IDisposable
+{
+    private readonly Process _server;
+
+    public string Root { get; } = Directory.CreateTempSubdirectory("svc-downloads").FullName;
+
+    public byte[] Package { get; } = RandomNumberGenerator.GetBytes(250_000);
+
+    public string PackageUrl => "http://127.0.0.1:5530/packages/Pkg/1.0.0.2/Pkg.msi";
+
+    public DownloadServerFixture()
+    {
+        var folder = Directory.CreateDirectory(Path.Combine(Root, "packages", "Pkg", "1.0.0.2")).FullName;
+        File.WriteAllBytes(Path.Combine(folder, "Pkg.msi"), Package);
+        var info = new ProcessStartInfo("dotnet") { RedirectStandardOutput = true, RedirectStandardError = true };
+        foreach (var argument in new[] { ServiceFixture.UpdateServerPath, "--packages", Path.Combine(Root, "packages"), "--urls", "http://127.0.0.1:5530" })
+            info.ArgumentList.Add(argument);
+        _server = Process.Start(info)!;
+        if (!ServiceFixture.Eventually(() => Reachable()))
+            throw new InvalidOperationException("The update web API stand-in did not start.");
+
+        // The service's database lives under the local application data folder of this process.
+        var data = Directory.CreateDirectory(Path.Combine(Root, "data")).FullName;
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", data);
+        using var context = new ProductStorageDbContextFactory().CreateDbContext([]);
+        context.Database.EnsureCreated();
+    }
+
+    private bool Reachable()
+    {
+        try
+        {
+            using var client = new HttpClient();
+            return client.Send(new HttpRequestMessage(HttpMethod.Head, PackageUrl)).IsSuccessStatusCode;
+        }
+        catch (HttpRequestException)
+        {
+            return false;
+        }
+    }
+
+    public void Dispose()
+    {
+        _server.Kill(entireProcessTree: true);
+        _server.WaitForExit(10_000);
+        _server.Dispose();
+        try { Directory.Delete(Root, recursive: true); } catch (IOException) { }
+    }
+}
+
+/// <summary>SV5's rules: resume, 416 and the checksum check.</summary>
+public class DownloadTests(DownloadServerFixture server) : IClassFixture<DownloadServerFixture>
+{
+    private sealed class DefaultTextTranslator : ITranslator
+    {
+        public void StaticTranslateString(string defaultTranslation, ref string translatedString) => translatedString = defaultTranslation;
+
+        public void StaticTranslateStringFromMdb(string defaultTranslation, string automationString, long translatorId, ref string translatedString) =>
+            translatedString = defaultTranslation;
+    }
+
+    private sealed class PlainHttpClientFactory : IHttpClientFactory
+    {
+        public HttpClient CreateClient(string name) => new();
+    }
+
+    [Fact]
+    public async Task SV5_AnInterruptedDownloadResumesFromWhatIsOnDisk()
+    {
+        using var file = new MemoryStream();
+        file.Write(server.Package, 0, 100_000);
+        var reported = new List<long>();
+
+        await new FileDownloader(new HttpClient()).DownloadWithResumeAsync(server.PackageUrl, file, server.Package.Length,
+            () => null, TimeSpan.FromSeconds(10), new SynchronousProgress(p => reported.Add(p.bytes)));
+
+        Assert.Equal(server.Package, file.ToArray());
+        Assert.True(reported[0] > 100_000);
+    }
+
+    [Fact]
+    public async Task SV5_ACompleteFileGets416()
+    {
+        using var file = new MemoryStream(server.Package.ToArray());
+
+        await Assert.ThrowsAsync<InvalidOperationException>(() => new FileDownloader(new HttpClient()).DownloadWithResumeAsync(
+            server.PackageUrl, file, server.Package.Length, () => null, TimeSpan.FromSeconds(10)));
+    }
+
+    [Fact]
+    public async Task SV5_APackageWithTheWrongChecksumIsRejected()
+    {
+        var factory = new ProductStorageDbContextFactory();
+        var states = new DownloadStateManager(NullLogger<DownloadStateManager>.Instance, factory);
+        var manager = new UpdateDownloadManager(NullLogger<UpdateDownloadManager>.Instance, states, new PlainHttpClientFactory(),
+            new DownloadProgressTracker(), new UserSettingsProvider(NullLogger<UserSettingsProvider>.Instance, factory),
+            new DefaultTextTranslator(), new InstallerSignatureVerifier(NullLogger<InstallerSignatureVerifier>.Instance),
+            downloadsPath: Path.Combine(server.Root, "downloads"));
+        var current = new FullVersion(1, 0, 0, 1);
+        var update = new UpdateInfo
+        {
+            ProductName = "Pkg", Version = new FullVersion(1, 0, 0, 2), FileSize = server.Package.Length, PackageName = "Pkg.msi",
+            DownloadURL = server.PackageUrl, DownloadURLShaChecksum = new string('0', 64),
+        };
+
+        var result = await manager.DownloadUpdateAsync(update, current, UpdateStrategy.Major);
+
+        Assert.False(result.Success);
+        Assert.Equal(DownloadState.Failed, (await states.GetDownloadStateAsync("Pkg", current))!.State);
+        Assert.Empty(Directory.GetFiles(Path.Combine(server.Root, "downloads")));
+    }
+
+    private sealed class SynchronousProgress(Action<(long bytes, long totalBytes, double speed)> report)
+        : IProgress<(long bytes, long totalBytes, double speed)>
+    {
+        public void Report((long bytes, long totalBytes, double speed) value) => report(value);
+    }
+}
