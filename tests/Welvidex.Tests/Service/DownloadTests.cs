@@ -1,11 +1,16 @@
 using System.Diagnostics;
 using System.Security.Cryptography;
+using Microsoft.Extensions.DependencyInjection;
+using Microsoft.Extensions.Hosting;
 using Microsoft.Extensions.Logging.Abstractions;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Service.Data;
+using Welvidex.Updater.Service.Extensions;
+using Welvidex.Updater.Service.Infrastructure;
 using Welvidex.Updater.Service.Services;
 using Welvidex.Updater.Service.Services.Downloads;
+using Welvidex.Updater.Service.Services.Registration;
 using Welvidex.Updater.Service.Utilities;
 using Welvidex.Updater.Translations;
 
@@ -125,6 +130,31 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
         Assert.False(result.Success);
         Assert.Equal(DownloadState.Failed, (await states.GetDownloadStateAsync("Pkg", current))!.State);
         Assert.Empty(Directory.GetFiles(Path.Combine(server.Root, "downloads")));
+    }
+
+    [Fact]
+    public async Task SV4_AForcedCheckPassesTheDailyGateOnceInItsCooldown()
+    {
+        var builder = Host.CreateApplicationBuilder();
+        builder.Configuration["WebApiClient:BaseUrl"] = "http://127.0.0.1:5530/api/updates/";
+        builder.Services.AddSingleton(new StartupOptions([]));
+        builder.Services.AddUpdaterDatabases();
+        builder.Services.AddUpdaterServices(builder.Configuration);
+        using var host = builder.Build();
+        var anchor = Path.Combine(server.Root, "Pkg.exe");
+        File.WriteAllText(anchor, "installed");
+        await host.Services.GetRequiredService<ProductRegistryManager>().RegisterProductAsync(new ProductRegistration
+        {
+            Name = "Pkg", Version = new FullVersion(1, 0, 0, 0), AnchorFilePath = anchor, LastChecked = DateTimeOffset.Now,
+        });
+        var updater = host.Services.GetRequiredService<UpdaterBackgroundService>();
+
+        Assert.True(await updater.ForceUpdateCheckAsync());
+        Assert.False(await updater.ForceUpdateCheckAsync());
+
+        var state = await host.Services.GetRequiredService<DownloadStateManager>().GetDownloadStateAsync("Pkg", new FullVersion(1, 0, 0, 0));
+        Assert.Equal(DownloadState.Verified, state!.State);
+        Assert.Equal(server.Package, File.ReadAllBytes(state.FilePath));
     }
 
     private sealed class SynchronousProgress(Action<(long bytes, long totalBytes, double speed)> report)
