@@ -23,6 +23,7 @@ namespace Welvidex.Tests.Service;
 public sealed class DownloadServerFixture : IDisposable
 {
     private readonly Process _server;
+    private readonly string? _dataHome = Environment.GetEnvironmentVariable("XDG_DATA_HOME");
 
     public string Root { get; } = Directory.CreateTempSubdirectory("svc-downloads").FullName;
 
@@ -63,6 +64,7 @@ public sealed class DownloadServerFixture : IDisposable
 
     public void Dispose()
     {
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", _dataHome);
         _server.Kill(entireProcessTree: true);
         _server.WaitForExit(10_000);
         _server.Dispose();
