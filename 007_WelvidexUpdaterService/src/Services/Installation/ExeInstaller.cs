@@ -76,7 +76,7 @@ namespace Welvidex.Updater.Service.Services.Installation
                     var (arguments, description) = strategies[strategy];
 
                     _logger.LogInformation("Attempting EXE installation using strategy {Strategy}: {Description} (File: {FilePath})",
-                        description, _filePath);
+                        strategy, description, _filePath);
 
                     var startInfo = new ProcessStartInfo
                     {
@@ -116,7 +116,7 @@ namespace Welvidex.Updater.Service.Services.Installation
                     }
 
                     _logger.LogWarning("Installation process exited with code {ExitCode} for strategy {Strategy}",
-                        description, exitCode);
+                        exitCode, description);
 
                     var reason = string.Empty;
                     StringTranslatorCs.Translate("Service.Installation.ExeInstaller.InstallerExitCodeError", "Installer reported error code {0} with method {1}", 100, out reason);
@@ -124,7 +124,7 @@ namespace Welvidex.Updater.Service.Services.Installation
                     result = new UpdateResult
                     {
                         Success = false,
-                        Message = string.Format(reason, description, exitCode),
+                        Message = string.Format(reason, exitCode, description),
                         Status = UpdateStatus.Failed
                     };
                 }

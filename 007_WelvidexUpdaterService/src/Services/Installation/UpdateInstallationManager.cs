@@ -178,9 +178,9 @@ internal class UpdateInstallationManager
 
 			return new UpdateResult
 			{
-				Success = true,
+				Success = false,
 				Message = cancelErrorMessage,
-				Status = Core.Enums.UpdateStatus.Checking
+				Status = Core.Enums.UpdateStatus.Cancelled
 			};
 		}
 		catch (Exception ex)
