@@ -103,6 +103,20 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
     }
 
     [Fact]
+    public async Task SV5_AThrottledDownloadKeepsToItsRate()
+    {
+        using var file = new MemoryStream();
+        using var timeout = new CancellationTokenSource(TimeSpan.FromSeconds(20));
+        var clock = Stopwatch.StartNew();
+
+        await new FileDownloader(new HttpClient()).DownloadWithResumeAsync(server.PackageUrl, file, server.Package.Length,
+            () => 100_000, TimeSpan.FromSeconds(10), cancellationToken: timeout.Token);
+
+        Assert.Equal(server.Package, file.ToArray());
+        Assert.InRange(clock.Elapsed.TotalSeconds, 1.5, 20);
+    }
+
+    [Fact]
     public async Task SV5_ACompleteFileGets416()
     {
         using var file = new MemoryStream(server.Package.ToArray());

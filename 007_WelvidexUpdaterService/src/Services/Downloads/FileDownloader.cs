@@ -311,8 +311,9 @@ internal class FileDownloader : IFileDownloader
             int read;
             try
             {
-                // Under a throttle a read takes at most one window's allowance, so every chunk fits a window.
-                var readSize = periodLimit is > 0 ? (int)Math.Clamp(periodLimit.Value * periodDuration.TotalSeconds, 1, buffer.Length) : buffer.Length;
+                // Under a throttle a read takes at most an eighth of a window's allowance, so chunks fit the
+                // allowance that shrinks as the window runs down.
+                var readSize = periodLimit is > 0 ? (int)Math.Clamp(periodLimit.Value * periodDuration.TotalSeconds / 8, 1, buffer.Length) : buffer.Length;
                 read = await stream.ReadAsync(buffer, 0, readSize, linkedCts.Token);
             }
             catch (OperationCanceledException) when (!cancellationToken.IsCancellationRequested)
@@ -372,7 +373,7 @@ internal class FileDownloader : IFileDownloader
                 else
                 {
                     // Allowance shrinks as the window runs down: at 1,000,000 B/s with 100 ms
-                    // elapsed it is 1,000,000 × 0.275 = 275,000 bytes. Reads are capped at a fresh
+                    // elapsed it is 1,000,000 × 0.275 = 275,000 bytes. Reads are capped below a fresh
                     // window's allowance, so a chunk that does not fit waits for the next window.
                     var periodAllowance = (long)(periodLimit.Value * (periodDuration.TotalSeconds - periodElapsed.TotalSeconds));
                     if (periodBytes + read <= periodAllowance)
