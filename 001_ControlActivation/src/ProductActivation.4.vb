@@ -62,7 +62,7 @@ Partial Public Class ProductActivation
         Timer1.Enabled = True
 
         ' Clear out any messages set by the ErrorProvider control
-        For Each iCtrl In tblPanel1.Controls
+        For Each iCtrl In New ArrayList(tblPanel1.Controls)
             ErrorProvider1.SetError(iCtrl, "")
         Next
 
