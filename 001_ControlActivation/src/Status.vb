@@ -52,6 +52,7 @@ Public Class Status
         txtPassword.Text = password
         chkSaveAuthentication.Checked = username <> ""
         chkUseProxy_CheckedChanged(chkUseProxy, EventArgs.Empty)
+        Me.ActiveControl = chkUseProxy
     End Sub
 
     Private Function StatusText(ByVal licenseStatus As String) As String
