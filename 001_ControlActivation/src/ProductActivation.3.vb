@@ -8,7 +8,7 @@ Imports System.Threading
 Partial Public Class ProductActivation
     Inherits System.Windows.Forms.Form
 
-    Public ds As DataSet
+    Public ds As New DataSet
     Private ScreenPurpose As String
     Private ScreenMode As Short
     Private blnUnlockCode As Boolean
@@ -57,6 +57,7 @@ Partial Public Class ProductActivation
 
             If lRetCode <> 0 Then
                 ScreenMode = 3
+                ScreenSetup()
                 Exit Sub
             End If
 

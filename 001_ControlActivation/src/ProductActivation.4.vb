@@ -716,6 +716,7 @@ Partial Public Class ProductActivation
         ' Verify if the function succeeded
         If result <> 0 Then
             ScreenMode = Mode.UnsuccessfulActivation
+            ScreenSetup()
         Else
             ' License renewed successfully
             ScreenMode = Mode.SuccessfulActivation

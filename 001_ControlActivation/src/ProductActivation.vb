@@ -57,7 +57,7 @@ Partial Public Class ProductActivation
   ''' fills the trial or lease progress bar, then applies any saved proxy settings. Any exception
   ''' shows a message and calls CloseDown.
   ''' </summary>
-  Private Sub ProductActivation_Load(ByVal sender As Object, ByVal e As EventArgs)
+  Private Sub ProductActivation_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
     Try
       Dim Result As Integer
       Dim LicensePeriod As Integer
@@ -70,6 +70,7 @@ Partial Public Class ProductActivation
 
       If oProductActivation.ValidateNalperionLibrary() = False Then
         CloseDown()
+        Exit Sub
       End If
 
       VersionConfigure()
@@ -88,6 +89,7 @@ Partial Public Class ProductActivation
       If LicenseError <> "" Then
         MessageBox.Show(My.Application.SplashScreen, LicenseError, My.Settings.CA_Information)
         CloseDown()
+        Exit Sub
       End If
 
       ' Activated and lease-activated copies are offered deactivation. Statuses matching none of
@@ -229,6 +231,7 @@ Partial Public Class ProductActivation
     Catch ex As Exception
       MessageBox.Show(My.Application.SplashScreen, ex.Message, My.Settings.Application_Name, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
       CloseDown()
+      Exit Sub
     End Try
 
     ' Brings the dialog to the front once loading has finished.
