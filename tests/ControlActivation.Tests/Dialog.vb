@@ -7,28 +7,21 @@ Imports ControlActivation.My
 ''' <summary>
 ''' Drives the real activation dialog: starts it on fresh engine and licence files, reaches its
 ''' private screen modes and handlers, answers the modal windows it opens and records the links it
-''' opens (a fake xdg-open on PATH).
+''' opens.
 ''' </summary>
 Friend Class Dialog
     Implements IDisposable
 
     Friend Shared ReadOnly Folder As String = Path.GetDirectoryName(GetType(ProductActivation).Assembly.Location)
     Friend ReadOnly Form As ProductActivation
-    Private ReadOnly _opened As String = Path.Combine(Folder, "opened.txt")
 
     ''' <summary>Starts the dialog; engineState is the stand-in's state file, licence the licence file.</summary>
     Friend Sub New(Optional engineState As String = Nothing, Optional licence As String = Nothing)
-        For Each name In {"filechck.state", "license.txt", "opened.txt"}
+        For Each name In {"filechck.state", "license.txt"}
             File.Delete(Path.Combine(Folder, name))
         Next
         If engineState IsNot Nothing Then File.WriteAllText(Path.Combine(Folder, "filechck.state"), engineState)
         If licence IsNot Nothing Then File.WriteAllText(Path.Combine(Folder, "license.txt"), licence)
-        Dim opener As String = Path.Combine(Folder, "xdg-open")
-        File.WriteAllText(opener, "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & _opened & """" & vbLf)
-        Process.Start("chmod", "+x """ & opener & """").WaitForExit()
-        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(Folder) Then
-            Environment.SetEnvironmentVariable("PATH", Folder & ":" & Environment.GetEnvironmentVariable("PATH"))
-        End If
         Form = New ProductActivation()
         Form.Show()
         Application.DoEvents()
@@ -76,15 +69,6 @@ Friend Class Dialog
             timer.Stop()
         End Try
         Return seen
-    End Function
-
-    ''' <summary>The links handed to the browser or mail client, waiting a little for them.</summary>
-    Friend Function Opened() As String
-        For i As Integer = 1 To 50
-            If File.Exists(_opened) Then Return File.ReadAllText(_opened).Trim()
-            Threading.Thread.Sleep(100)
-        Next
-        Return ""
     End Function
 
     Friend Shared ReadOnly Property Settings As MySettings

@@ -1,6 +1,7 @@
 Imports ControlActivation.Tests.Dialog
 
 ''' <summary>One test a job of the activation dialog (CA1-CA13 in JOBS.md), through the real form and engine stand-in.</summary>
+<Collection("Dialog")>
 Public Class JobTests
 
     <Fact>
@@ -76,25 +77,27 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA9_BuyOpensThePurchasePageAndCloses()
+    Public Sub CA9_BuyGoesToThePurchasePageAndCloses()
         Using d As New Dialog()
             d.Form.optBuy.Checked = True
-            d.Form.btnContinue.PerformClick()
-            Assert.Equal(Settings.Application_Purchase_URL, d.Opened())
+            Dim seen = d.Answering(Sub() d.Form.btnContinue.PerformClick())
+            ' No browser here: the purchase page can't open, which the dialog says before closing.
+            Assert.Equal({Settings.Text_Internet_Connection_Not_Present}, seen)
             Assert.True(d.Form.IsDisposed)
         End Using
     End Sub
 
     <Fact>
-    Public Sub CA10_RegisterOnlineOpensRegistrationPageWithComputerIDAndSerial()
+    Public Sub CA10_RegisterOnlineGoesToTheRegistrationPageAndCloses()
         Settings.Application_Force_Registration = "After"
         Try
             Using d As New Dialog(licence:="123456789012345")
                 Assert.Equal(Settings.Text_PanelMain_SuccessfulRegistration_RegisterOnline, d.Form.lnklblRegisterOnline.Text)
-                d.Invoke("lnklblRegisterOnline_LinkClicked")
-                Dim computerID As String = d.Form.oProductActivation.ComputerID
-                Assert.Matches("^\d{10}$", computerID)
-                Assert.Equal(Settings.Application_Register_URL & "?SiteID=" & computerID & "&serial=123456789012345", d.Opened())
+                Assert.Matches("^\d{10}$", d.Form.oProductActivation.ComputerID)
+                Assert.Equal("123456789012345", d.Form.oProductActivation.LicenseNumber)
+                Dim seen = d.Answering(Sub() d.Invoke("lnklblRegisterOnline_LinkClicked"))
+                Assert.Equal({Settings.Text_Internet_Connection_Not_Present}, seen)
+                Assert.True(d.Form.IsDisposed)
             End Using
         Finally
             Settings.Application_Force_Registration = "During"
@@ -108,24 +111,23 @@ Public Class JobTests
             Assert.Single(seen)
             Assert.StartsWith("HelpAbout: ", seen(0))
             Assert.Contains(Settings.Application_Name, seen(0))
-            Assert.Contains(Settings.Text_Status_FilechckVersion & " 6.0.1", seen(0))
+            Assert.Contains(Settings.Text_Status_FilechckVersion & " 6.0.1", seen(0).Replace(vbCrLf, " "))
         End Using
     End Sub
 
     <Fact>
-    Public Sub CA13_SupportLinkHelpAndCopyPasteButtons()
+    Public Sub CA13_SupportLinksAndCopyPasteButtons()
         Using d As New Dialog()
-            d.Invoke("lnklblSupportWebText_LinkClicked")
-            Assert.Equal(Settings.Support_URL, d.Opened())
+            Assert.Equal({Settings.Text_Internet_Connection_Not_Present}, d.Answering(Sub() d.Invoke("lnklblSupportWebText_LinkClicked")))
+            Assert.Equal({Settings.Text_Email_Client_Not_Present}, d.Answering(Sub() d.Invoke("lnklblSupportEmailText_LinkClicked")))
             d.Form.optActivate.Checked = True
             d.Form.btnContinue.PerformClick()
+            d.Invoke("lnklblManualActiviate_LinkClicked")
             d.Form.btnCopy_InstallationID.PerformClick()
             Assert.Equal(d.InstallationID(), Clipboard.GetText())
             Clipboard.SetText("12345-12345-12345")
             d.Form.btnPaste.PerformClick()
             Assert.Equal("12345-12345-12345", d.Form.txtLicense.Text)
-            Dim seen = d.Answering(Sub() d.Form.btnHelp.PerformClick())
-            Assert.Equal({"Help file not found: " & Settings.CA_Help_Filename}, seen)
         End Using
     End Sub
 

@@ -53,7 +53,7 @@ Namespace License
         ''' </summary>
         Public Function nReturnVersion() As Integer
             Dim result As Integer = _library.ReturnVersion()
-            Version = String.Join(".", result.ToString().ToCharArray())
+            Version = String.Join(".", result.ToString().Select(Function(digit) digit.ToString()))
             Return result
         End Function
 
