@@ -4,7 +4,7 @@
 Partial Public Class ProductActivation
     Inherits System.Windows.Forms.Form
 
-    Private oCA As New LiveCA.ControlActivation
+    Friend oCA As New LiveCA.ControlActivation
 
     ''' <summary>
     ''' Reads the proxy file again before each web call, so a proxy saved in the Status form is used by
