@@ -4,9 +4,9 @@
  * It grants no licence: online activation, unlock codes, certificates, returns and exports are
  * refused with the engine's error codes (the CA_CPROT_ERROR_RETURN_CODE_n settings).
  * Installation and computer IDs are computed from this machine (/etc/machine-id and host name);
- * its state (how many times a licence was removed, the last status) is kept in the file
- * filechck.state beside this library. Removing a licence gives a proof-of-removal code and a new
- * installation ID.
+ * its state (how many times a licence was removed; whether it works with certificates) is kept
+ * in the file filechck.state beside this library. It reports no licence, or a removed one after a
+ * removal, which gives a proof-of-removal code and a new installation ID.
  */
 #define _GNU_SOURCE
 #include <dlfcn.h>
@@ -20,7 +20,7 @@ enum { ERR_MISSING_PARAMETER = 1, ERR_BAD_UNLOCK_CODE = 3, ERR_HARD_DRIVE_WRITE 
        ERR_INVALID_LICENSE_NUMBER = 20, ERR_UNKNOWN = 30, ERR_INAPPROPRIATE_CALL = 31,
        ERR_LICENSE_NOT_AUTHORIZED = 69 };
 
-typedef struct { int generation; int status; int certificate; } state_t;
+typedef struct { int generation; int certificate; } state_t;
 
 static void state_path(char *path, size_t size)
 {
@@ -31,15 +31,15 @@ static void state_path(char *path, size_t size)
     snprintf(path, size, "%s/filechck.state", dirname(self));
 }
 
-/* The state file holds "generation=N status=N certificate=N"; missing values stay 0. */
+/* The state file holds "generation=N certificate=N"; missing values stay 0. */
 static state_t load_state(void)
 {
-    state_t s = { 0, STATUS_NONE, 0 };
+    state_t s = { 0, 0 };
     char path[4200];
     state_path(path, sizeof path);
     FILE *f = fopen(path, "r");
     if (f) {
-        if (fscanf(f, "generation=%d status=%d certificate=%d", &s.generation, &s.status, &s.certificate) < 0)
+        if (fscanf(f, "generation=%d certificate=%d", &s.generation, &s.certificate) < 0)
             s.generation = 0;
         fclose(f);
     }
@@ -53,7 +53,7 @@ static int save_state(const state_t *s)
     FILE *f = fopen(path, "w");
     if (!f)
         return ERR_HARD_DRIVE_WRITE;
-    fprintf(f, "generation=%d status=%d certificate=%d\n", s->generation, s->status, s->certificate);
+    fprintf(f, "generation=%d certificate=%d\n", s->generation, s->certificate);
     return fclose(f) == 0 ? 0 : ERR_HARD_DRIVE_WRITE;
 }
 
@@ -95,9 +95,8 @@ static int is_license_number(const char *text)
 
 int AuditLicense(int *period)
 {
-    state_t s = load_state();
     *period = 0;
-    return s.status;
+    return load_state().generation > 0 ? STATUS_DEACTIVATED : STATUS_NONE;
 }
 
 int DisplayInstallationID(char *id)
@@ -153,6 +152,5 @@ int RemoveLicense(char *code)
     state_t s = load_state();
     snprintf(code, 13, "%012llu", fnv1a("removed", installation_hash(&s)) % 1000000000000ULL);
     s.generation++;
-    s.status = STATUS_DEACTIVATED;
     return save_state(&s);
 }

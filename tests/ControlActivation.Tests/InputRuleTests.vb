@@ -57,7 +57,7 @@ Public Class InputRuleTests
 
     <Fact>
     Public Sub CertificateMustBe16Or187Characters()
-        Using d As New Dialog("generation=0 status=0 certificate=1")
+        Using d As New Dialog("generation=0 certificate=1")
             d.ShowMode(ProductActivation.Mode.ImportCertificate)
             For Each certificate In {"ABCD-EFGH-IJKL-MNO", New String("A"c, 186)}
                 d.Form.txtLicenseCertificate.Text = certificate

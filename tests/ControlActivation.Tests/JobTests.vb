@@ -32,7 +32,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub CA6_CertificateImportShowsInstallationIDAndEngineRefusesTheCertificate()
-        Using d As New Dialog("generation=0 status=0 certificate=1")
+        Using d As New Dialog("generation=0 certificate=1")
             d.Form.optActivate.Checked = True
             d.Form.btnContinue.PerformClick()
             Assert.True(d.Form.lnklblImportCertificate.Visible)
