@@ -6,8 +6,7 @@ Imports ControlActivation.My
 
 ''' <summary>
 ''' Drives the real activation dialog: starts it on fresh engine and licence files, reaches its
-''' private screen modes and handlers, answers the modal windows it opens and records the links it
-''' opens.
+''' private screen modes and handlers, and answers the modal windows it opens.
 ''' </summary>
 Friend Class Dialog
     Implements IDisposable
