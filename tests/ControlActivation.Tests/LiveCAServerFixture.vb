@@ -23,7 +23,7 @@ Public Class LiveCAServerFixture
             root = root.Parent
         Loop
         Dim server As String = Path.Combine(root.FullName, "stubs", "LiveCAServer", "bin", bin.Parent.Name, "net10.0")
-        _shipped = Path.Combine(server, "data")
+        _shipped = Path.Combine(root.FullName, "stubs", "LiveCAServer", "data")
         Reset()
         Dialog.Settings("ControlActivation_LiveCA_ControlActivation") = String.Format("http://127.0.0.1:{0}/ECOSYSTEM/ControlActivation.asmx", Port)
         _server = New Process()
