@@ -3,6 +3,11 @@ Imports ControlActivation.Tests.Dialog
 ''' <summary>One test a job of the activation dialog (CA1-CA13 in JOBS.md), through the real form and engine stand-in.</summary>
 <Collection("Dialog")>
 Public Class JobTests
+    Implements IClassFixture(Of LiveCAServerFixture)
+
+    ''' <summary>Online activation asks the web service first: its stand-in runs for these tests.</summary>
+    Public Sub New(service As LiveCAServerFixture)
+    End Sub
 
     <Fact>
     Public Sub CA1_StartShowsActivationChoicesForAnUnlicensedComputer()
@@ -10,6 +15,19 @@ Public Class JobTests
             Assert.Equal("None", d.Form.oProductActivation.LicenseStatus)
             Assert.Equal(Settings.Text_Title_ActivationRequired, d.Form.lblScreenTitle.Text)
             Assert.True(d.Form.pnlActivationRequired.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CA2_WellFormedLicenseNumberReachesTheEngineWhichRefusesIt()
+        Using d As New Dialog()
+            d.Form.optActivate.Checked = True
+            d.Form.btnContinue.PerformClick()
+            d.Form.txtLicense.Text = "98765-43210-98765"
+            Dim seen = d.Answering(Sub() d.Form.btnActivate.PerformClick())
+            Assert.Equal({Settings.CA_Activating_Error & " 69: " & Settings.CA_CPROT_ERROR_RETURN_CODE_69}, seen)
+            Assert.Equal(ProductActivation.Mode.ActivateApplication, d.Mode)
+            Assert.False(IO.File.Exists(IO.Path.Combine(Folder, "license.txt")))
         End Using
     End Sub
 
