@@ -62,7 +62,7 @@ Partial Public Class ProductActivation
         Timer1.Enabled = True
 
         ' Clear out any messages set by the ErrorProvider control
-        For Each iCtrl In tblPanel1.Controls
+        For Each iCtrl In New ArrayList(tblPanel1.Controls)
             ErrorProvider1.SetError(iCtrl, "")
         Next
 
@@ -716,6 +716,7 @@ Partial Public Class ProductActivation
         ' Verify if the function succeeded
         If result <> 0 Then
             ScreenMode = Mode.UnsuccessfulActivation
+            ScreenSetup()
         Else
             ' License renewed successfully
             ScreenMode = Mode.SuccessfulActivation
