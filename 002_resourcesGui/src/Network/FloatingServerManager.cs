@@ -4,8 +4,6 @@ using System.Linq;
 using System.Windows;
 using System.Windows.Input;
 
-using resourcesGui.Directory;
-
 namespace resourcesGui.Network
 {
     /// <summary>

@@ -1,5 +1,3 @@
-using resourcesGui.Directory;
-
 namespace resourcesGui.Network
 {
     /// <summary>

@@ -1,8 +1,6 @@
 using System.Collections.Generic;
 using System.Linq;
 
-using resourcesGui.Directory;
-
 namespace resourcesGui.Network
 {
     /// <summary>

@@ -4,8 +4,6 @@ using System.Linq;
 using System.Text;
 using System.Windows;
 
-using resourcesGui.Directory;
-
 namespace resourcesGui.Network
 {
     /// <summary>

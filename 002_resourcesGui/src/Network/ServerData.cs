@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 
-using resourcesGui.Directory;
-
 namespace resourcesGui.Network
 {
     /// <summary>

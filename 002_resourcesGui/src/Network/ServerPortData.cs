@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 
-using resourcesGui.Directory;
-
 namespace resourcesGui.Network
 {
     public class ServerPortData : ServerData
@@ -34,7 +32,7 @@ namespace resourcesGui.Network
             // Only blank input and a semicolon are rejected; non-numeric ports pass.
             if (string.IsNullOrWhiteSpace(port) || port.IndexOfAny(InvalidServerCharacters) >= 0)
             {
-                errorMessages.Add(translator.Translate(TranslatableStringIds.InvalidServerAddress, "Invalid Port number."));
+                errorMessages.Add(translator.Translate(TranslatableStringIds.InvalidPortNumber, "Invalid Port number."));
             }
 
             return errorMessages;

@@ -5,6 +5,6 @@ namespace resourcesGui.WelvidexLicenseWizard
         /// <summary>
         /// RetryConnection is 0, so the default value means retrying the connection.
         /// </summary>
-        RetryConnection = 0, GenerateOfflineRequest = 1
+        RetryConnection = 0, GenerateOfflineRequest = 1, None = 2, CustomOptions = 3
     };
 }

@@ -12,6 +12,7 @@ namespace resourcesGui.WelvidexLicenseWizard
         Trial,
         Evaluation,
         NamedUser,
+        Unknown,
     }
 
     /// <summary>

@@ -1,8 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
-using Welvidex.License.Wizard;
 using Welvidex.License.Wizard.Services;
-using Welvidex.License.Wizard.Data;
 using System.Windows.Threading;
 
 namespace resourcesGui.WelvidexLicenseWizard

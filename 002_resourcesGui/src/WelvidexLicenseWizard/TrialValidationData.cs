@@ -5,9 +5,7 @@ using System.Windows.Threading;
 using Welvidex.License.Wizard.Services;
 using Microsoft.Win32;
 using System.Security.Cryptography;
-using Welvidex.License.Wizard.Data;
 using System.Xml.Serialization;
-using Welvidex.License.Wizard;
 
 namespace resourcesGui.WelvidexLicenseWizard
 {
