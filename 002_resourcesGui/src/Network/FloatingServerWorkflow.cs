@@ -150,7 +150,7 @@ namespace resourcesGui.Network
         /// <summary>
         /// Returns false if any single registration failed, while still attempting all the others.
         /// </summary>
-        private bool Apply(bool testCheckout, out List<string> errorMessages)
+        internal bool Apply(bool testCheckout, out List<string> errorMessages)
         {
             errorMessages = new List<string>();
 

@@ -1401,7 +1401,7 @@ namespace resourcesGui.WelvidexLicenseWizard
         public void TryActivate()
         {
             // If the server is unreachable during online activation, the retry/offline window is
-            // shown modally. Activate still runs after it closes, in both branches.
+            // shown modally; its Next retries through this method, so Activate runs only here.
             if (licenseManager != null && licenseManager.GetCryptlexServerState(true) == CryptlexServerStateCs.Unreachable && !OfflineActivation)
             {
                 currentWindow = new GenerateOfflineRequestWindow(this);
@@ -1410,9 +1410,8 @@ namespace resourcesGui.WelvidexLicenseWizard
             else
             {
                 currentWindow.Close();
+                Activate();
             }
-
-            Activate();
         }
 
         public bool Activate()
