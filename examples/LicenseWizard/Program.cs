@@ -6,8 +6,8 @@ namespace LicenseWizardExample
 {
     /// <summary>
     /// A host product starting the licence wizard: LicenseWizardExample [remaining-days] [trial|expired]
-    /// e.g. "LicenseWizardExample" (no licence: the licence type window), "LicenseWizardExample 12 trial"
-    /// (trial-activated window), "LicenseWizardExample -3 expired" (close-to-expiration window).
+    /// e.g. "LicenseWizardExample 30" (the licence type window), "LicenseWizardExample 12 trial" (trial-activated
+    /// window), "LicenseWizardExample 5" or "LicenseWizardExample -3 expired" (close-to-expiration window).
     /// </summary>
     public static class Program
     {
@@ -22,12 +22,12 @@ namespace LicenseWizardExample
             var application = new Application { ShutdownMode = ShutdownMode.OnExplicitShutdown };
 
             var licenseManager = new RefusingLicenseManager(remainingDays);
-            var wizard = new LicenseWizardData("Welvidex Example", "1.0", null, licenseManager, new InMemoryServerRepositories(),
+            var wizard = new LicenseWizardData("Welvidex Example", "1.0", null, licenseManager, new RefusingServerRepositories(),
                                                underTrial, expired);
             wizard.InitCustomImage();
             wizard.Start();
 
-            Console.WriteLine(wizard.Activated ? "Activated." : "Not activated: " + wizard.ActivationErrorMessage);
+            Console.WriteLine("Activated: " + wizard.Activated + " " + wizard.ActivationErrorMessage);
             application.Shutdown();
             return wizard.Activated ? 0 : 1;
         }
