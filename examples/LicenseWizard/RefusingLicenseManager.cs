@@ -1,3 +1,4 @@
+// Stand-in for a host product's licence manager in front of a licence server: refuses every grant.
 using System;
 using System.Collections.Generic;
 using System.Globalization;

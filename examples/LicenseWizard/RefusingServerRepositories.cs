@@ -1,3 +1,4 @@
+// Stand-in for a host product's floating-server lists: their licence servers refuse every registration.
 using System.Linq;
 using resourcesGui;
 using resourcesGui.Network;
