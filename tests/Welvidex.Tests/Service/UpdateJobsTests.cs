@@ -66,8 +66,7 @@ public class UpdateJobsTests(UpdateServiceFixture service) : IClassFixture<Updat
         Register("Recent", "4.0.0.1", "Major");
         Register("Stale", "4.0.0.1", "Major");
         Assert.True(ServiceFixture.Eventually(() => DownloadState("Recent") is [Verified, ..] && DownloadState("Stale") is [Verified, ..]));
-        foreach (var downloaded in service.Query("SELECT FilePath FROM DownloadStates WHERE ProductName IN ('Recent', 'Stale')"))
-            File.Delete((string)downloaded[0]);
+        // The rows go, the downloaded files stay: a complete file is verified again without a download (no 416).
         service.Query("DELETE FROM DownloadStates WHERE ProductName IN ('Recent', 'Stale')");
         service.Query("UPDATE Products SET LastChecked = '2020-01-01 00:00:00+00:00' WHERE Name = 'Stale'");
 

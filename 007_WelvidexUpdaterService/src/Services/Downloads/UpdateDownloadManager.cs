@@ -176,8 +176,13 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
             using var downloadTimeoutCts = new CancellationTokenSource(TimeSpan.FromSeconds(downloadTimeout));
             using var downloadCombinedToken = CancellationTokenSource.CreateLinkedTokenSource(combinedToken.Token, downloadTimeoutCts.Token);
 
-            await SaveContentWithResumeAsync(updateInfo.DownloadURL!, tempPath, totalBytes,
-                updateInfo.ProductName, currentVersion, progress, downloader, downloadCombinedToken.Token);
+            // A file already holding every byte has nothing left to fetch (the server would answer 416): it goes
+            // straight to the checksum check.
+            if (totalBytes <= 0 || existingLength < totalBytes)
+            {
+                await SaveContentWithResumeAsync(updateInfo.DownloadURL!, tempPath, totalBytes,
+                    updateInfo.ProductName, currentVersion, progress, downloader, downloadCombinedToken.Token);
+            }
 
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 58933), tempPath);
 
