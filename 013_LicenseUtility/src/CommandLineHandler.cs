@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.Linq;
+using LicenseUtility.GUI;
 using Welvidex.Protection.Managed;
 
 namespace LicenseUtility
@@ -224,12 +225,12 @@ namespace LicenseUtility
                 int activeLicenseIndex = 0;
                 foreach (var entry in activeLicenses)
                 {
-                    foreach (var licenseData in entry.Value)
+                    foreach (var activeLicenseData in entry.Value)
                     {
-                        Console.WriteLine($"{++activeLicenseIndex}. {LicenseListItem.GetProductDisplayName(licenseData, null)} - Serial Number: {licenseData.serialNumber}, Activation ID: {licenseData.key}...");
+                        Console.WriteLine($"{++activeLicenseIndex}. {LicenseListItem.GetProductDisplayName(activeLicenseData, null)} - Serial Number: {activeLicenseData.serialNumber}, Activation ID: {activeLicenseData.key}...");
 
                         string errorMessage = null;
-                        bool result = DeactivateLicense(entry.Key, licenseData, out errorMessage);
+                        bool result = DeactivateLicense(entry.Key, activeLicenseData, out errorMessage);
                         if (result)
                         {
                             ++count;

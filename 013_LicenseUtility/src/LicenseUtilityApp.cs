@@ -43,7 +43,7 @@ namespace LicenseUtility
                 licenseManagers.Cast<object>().ToList(),
                 TranslationHelp.GetInstance(licenseManagers.OfType<CryptlexLicenseUtilityManagerCs>().First()),
                 new HomePageGenerator(),
-                selectedPageMappingTitle: null
+                applicationTitle: null
             );
 
             navigatorWindow.ShowDialog();

@@ -3,7 +3,6 @@ using System.Windows.Controls;
 using resourcesGui;
 using resourcesGui.Navigator;
 using Welvidex.Protection.Managed;
-using static resourcesGui.FileIO;
 
 namespace LicenseUtility.GUI
 {

@@ -1,4 +1,3 @@
-using LicenseUtility.Properties;
 using resourcesGui;
 using resourcesGui.Navigator;
 using System.Windows;

@@ -5,6 +5,7 @@ using LicenseUtility.Utils;
 using resourcesGui;
 using resourcesGui.WelvidexLicenseWizard;
 using resourcesGui.Navigator;
+using CryptlexServerStateCs = Welvidex.Protection.Managed.CryptlexServerStateCs;
 
 namespace LicenseUtility.GUI
 {
