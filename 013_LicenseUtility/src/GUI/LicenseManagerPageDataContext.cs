@@ -181,6 +181,7 @@ namespace LicenseUtility.GUI
                 if (string.IsNullOrEmpty(mwfFilterProperties.MinYearMWFLicenses) || string.IsNullOrEmpty(mwfFilterProperties.MaxYearMWFLicenses))
                 {
                     mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrFetchErrorAdditionalMWFLicenses;
+                    mwfFilterProperties.IsSearchingForMWFLicenses = false;
                     return;
                 }
 
@@ -195,6 +196,7 @@ namespace LicenseUtility.GUI
                     if (subKey is null)
                     {
                         mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrFetchErrorAdditionalMWFLicenses;
+                        mwfFilterProperties.IsSearchingForMWFLicenses = false;
                         return;
                     }
 
@@ -204,6 +206,7 @@ namespace LicenseUtility.GUI
                 catch (Exception)
                 {
                     mwfFilterProperties.SearchLicenseInfo = mwfFilterProperties.StrFetchErrorAdditionalMWFLicenses;
+                    mwfFilterProperties.IsSearchingForMWFLicenses = false;
                     return;
                 }
 
