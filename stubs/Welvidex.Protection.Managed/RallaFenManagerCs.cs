@@ -39,7 +39,7 @@ namespace Welvidex.Protection.Managed
             return new RallaFenManagerCs(telemetry, contract, languageId);
         }
 
-        /// <summary>Sends the launch event at once; info, when given, goes with it.</summary>
+        /// <summary>Hands the launch event to RallaFen, which sends it in the background; info, when given, goes with it.</summary>
         public void SendLaunchAppEvent(string info)
         {
             var launch = new LaunchAppEvent();
@@ -49,8 +49,7 @@ namespace Welvidex.Protection.Managed
             {
                 launch.SetParameter("info", info);
             }
-            telemetry.PostEvent(launch);
-            telemetry.FlushPendingEvents();
+            telemetry.SendEvent(launch);
         }
 
         private class LaunchAppEvent : ITelemetryEvent
