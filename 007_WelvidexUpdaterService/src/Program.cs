@@ -89,8 +89,7 @@ internal class Program
     {
         try
         {
-            using var key = Registry.LocalMachine.OpenSubKey(UpdaterConstants.REGISTRY_KEY_PATH);
-            var exePath = key?.GetValue(UpdaterConstants.REGISTRY_SERVICE_PATH_VALUE) as string;
+            var exePath = SelfUpdateManager.GetInstallDirectoryServiceExePath();
             if (string.IsNullOrEmpty(exePath) || !File.Exists(exePath))
             {
                 logger.LogError(UpdaterService.InvalidInstallPath);
@@ -98,7 +97,9 @@ internal class Program
             }
 
             var pid = Environment.ProcessId;
-            var loadingExe = showManager ? $"-loading {pid} -manager" : $"-loading {pid}";
+            var loadingExe = showManager
+                ? $"{ShadowCopyLauncher.WaitPidFlag} {pid} {ShadowCopyLauncher.ShowManagerFlag}"
+                : $"{ShadowCopyLauncher.WaitPidFlag} {pid}";
 
             logger.LogInformation(UpdaterService.RestartingApp, loadingExe);
 

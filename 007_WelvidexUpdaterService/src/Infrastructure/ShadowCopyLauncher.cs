@@ -14,8 +14,8 @@ internal static class ShadowCopyLauncher
 {
     private const string ShadowDirectoryName = "shadow";
     private const string ShadowFlag          = "--shadow";
-    private const string WaitPidFlag         = "--wait-pid";
-    private const string ShowManagerFlag     = "--show-manager";
+    internal const string WaitPidFlag        = "--wait-pid";
+    internal const string ShowManagerFlag    = "--show-manager";
     private const int    ShadowStartVerifyMs = 2000;
     private const int    WaitForExitTimeoutMs = 30_000;
     private const int    StabilityCheckDelayMs = 1_000;

@@ -15,6 +15,11 @@ namespace Welvidex.Updater.Service.Services
     /// </summary>
     class SelfUpdateManager
     {
+        /// <summary>
+        /// The name under which the updater registers itself as a product.
+        /// </summary>
+        internal const string ProductName = @"Welvidex.Updater.Service";
+
         private readonly ILogger<SelfUpdateManager> _logger;
         private readonly IAutoStartManager _autoStartManager;
         private readonly ProductRegistrationService _registrationService;
@@ -95,7 +100,7 @@ namespace Welvidex.Updater.Service.Services
 
                 var registration = new ProductRegistration
                 {
-                    Name = @"Welvidex.Updater.Service",
+                    Name = ProductName,
                     DisplayName = @"service",
                     Version = localVersion,
                     AnchorFilePath = installDir,
@@ -158,7 +163,7 @@ namespace Welvidex.Updater.Service.Services
         /// Gets the service.exe path from the Install Directory registry.
         /// Returns null if Install Directory is not registered.
         /// </summary>
-        private static string? GetInstallDirectoryServiceExePath()
+        internal static string? GetInstallDirectoryServiceExePath()
         {
             try
             {

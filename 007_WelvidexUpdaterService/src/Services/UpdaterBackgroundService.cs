@@ -167,6 +167,10 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             dueTime: TimeSpan.FromHours(1),
             period: TimeSpan.FromHours(1));
 
+        // The updater is a product too: register it, and watch its install directory for a self-update
+        await _selfUpdateManager.RegisterSelfAsync();
+        _selfUpdateManager.StartInstallDirectoryMonitor();
+
         // Always do an initial check when service starts (once per 24h) regardless of policy
         await PerformPeriodicUpdateChecksAsync();
 
@@ -562,7 +566,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
 
         var updateInstaller = _installationManager;
 
-        var updateResult = await updateInstaller.InstallUpdateAsync(productName, version, targetVersion);
+        var updateResult = await updateInstaller.InstallUpdateUnderLockAsync(productName, version, targetVersion);
+        if (updateResult.Status != UpdateStatus.LockNotAcquired)
+            await InstallationLock.Instance.ReleaseAsync();
 
         if (updateResult.Status == UpdateStatus.Installed)
         {
@@ -628,7 +634,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 
                 try
                 {
-                    var result = await _installationManager.InstallUpdateAsync(pendingUpdateOps.productName, pendingUpdateOps.currentVersion, pendingUpdateOps.targetVersion);
+                    var result = await _installationManager.InstallUpdateFromPendingAsync(pendingUpdateOps);
                     _logger.LogInformation("Update {OperationId} completed with status {Status}",
                         pendingStr, result.Status);
 

@@ -2,6 +2,7 @@ using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Core.Utilities;
 using Welvidex.Updater.Service.Interfaces;
 using Welvidex.Updater.Service.Services.Downloads;
+using Welvidex.Updater.Service.Services.Operations;
 using Welvidex.Updater.Service.Services.Registration;
 using Welvidex.Updater.Translations;
 using Microsoft.Extensions.Logging;
@@ -93,6 +94,29 @@ internal class UpdateInstallationManager
 				}
 			}
 		}
+	}
+
+	public Task<UpdateResult> InstallUpdateFromPendingAsync(PendingDownload pending) =>
+		InstallUpdateUnderLockAsync(pending.productName, pending.currentVersion, pending.targetVersion);
+
+	/// <summary>
+	/// Installs a downloaded update once the shared installation lock is held; the caller releases the lock.
+	/// </summary>
+	public async Task<UpdateResult> InstallUpdateUnderLockAsync(string productName, FullVersion currentVersion, FullVersion targetVersion)
+	{
+		if (!await InstallationLock.Instance.TryAcquireAsync(productName, TimeSpan.Zero))
+		{
+			_logger.LogWarning("Installation of {ProductName} not started: another installation holds the lock ({Holder})",
+				productName, InstallationLock.Instance.Holder);
+			return new UpdateResult
+			{
+				Success = false,
+				Message = StringTranslatorCs.Translate("Another installation is in progress"),
+				Status = Core.Enums.UpdateStatus.LockNotAcquired
+			};
+		}
+
+		return await InstallUpdateAsync(productName, currentVersion, targetVersion);
 	}
 
 	private async Task<UpdateResult> InstallUpdateCoreAsync(
@@ -209,7 +233,7 @@ internal class UpdateInstallationManager
 		if (!Path.HasExtension(extension))
 			return null;
 
-		if (productName == "Updater")
+		if (productName == SelfUpdateManager.ProductName)
 		{
 			return extension switch
 			{
