@@ -1,4 +1,5 @@
 using Welvidex.Updater.Core;
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Core.Utilities;
@@ -15,11 +16,6 @@ namespace Welvidex.Updater.Service.Services
     /// </summary>
     class SelfUpdateManager
     {
-        /// <summary>
-        /// The name under which the updater registers itself as a product.
-        /// </summary>
-        internal const string ProductName = @"Welvidex.Updater.Service";
-
         private readonly ILogger<SelfUpdateManager> _logger;
         private readonly IAutoStartManager _autoStartManager;
         private readonly ProductRegistrationService _registrationService;
@@ -92,7 +88,7 @@ namespace Welvidex.Updater.Service.Services
                 var installDir = GetInstallDirectoryServiceDllPath();
                 if (string.IsNullOrEmpty(installDir) || !File.Exists(installDir))
                 {
-                    _logger.LogWarning(@"Service.exe not found in Install Directory ({exePath}) — registration skipped.");
+                    _logger.LogWarning(@"Service.exe not found in Install Directory ({exePath}) — registration skipped.", installDir);
                     return;
                 }
 
@@ -100,7 +96,7 @@ namespace Welvidex.Updater.Service.Services
 
                 var registration = new ProductRegistration
                 {
-                    Name = ProductName,
+                    Name = UpdaterConstants.SELF_UPDATER_COMPONENT_NAME,
                     DisplayName = @"service",
                     Version = localVersion,
                     AnchorFilePath = installDir,
@@ -229,7 +225,7 @@ namespace Welvidex.Updater.Service.Services
                     if (!_updateDetected)
                     {
                         _updateDetected = true;
-                        _logger.LogInformation(@"Self-update detected — new binary installed in: {path}");
+                        _logger.LogInformation(@"Self-update detected — new binary installed in: {path}", registeredDir);
                     }
                     HandlePendingUpdateAsync().GetAwaiter().GetResult();
                 }

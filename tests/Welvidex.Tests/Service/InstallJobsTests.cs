@@ -2,6 +2,7 @@ using System.Diagnostics;
 using Microsoft.EntityFrameworkCore;
 using Microsoft.Extensions.Hosting;
 using Microsoft.Extensions.Logging.Abstractions;
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Service.Data;
@@ -113,14 +114,14 @@ public sealed class InstallJobsTests : IDisposable
     public async Task SV6_TheUpdatersOwnExeStartsPassiveAndFallsBackToInteractive()
     {
         var starter = new RecordingProcessStarter(1603, 0);
-        var (manager, installer) = await DownloadedAsync(SelfUpdateManager.ProductName, "setup.exe", starter);
+        var (manager, installer) = await DownloadedAsync(UpdaterConstants.SELF_UPDATER_COMPONENT_NAME, "setup.exe", starter);
 
-        var result = await manager.InstallUpdateAsync(SelfUpdateManager.ProductName, Old, New);
+        var result = await manager.InstallUpdateAsync(UpdaterConstants.SELF_UPDATER_COMPONENT_NAME, Old, New);
 
         Assert.Equal(UpdateStatus.Installed, result.Status);
         Assert.All(starter.Started, s => Assert.Equal(installer, s.FileName));
         Assert.Equal(["/passive /norestart", ""], starter.Started.Select(s => s.Arguments));
-        Assert.Equal(New, await RegisteredVersionAsync(SelfUpdateManager.ProductName));
+        Assert.Equal(New, await RegisteredVersionAsync(UpdaterConstants.SELF_UPDATER_COMPONENT_NAME));
     }
 
     [Fact]

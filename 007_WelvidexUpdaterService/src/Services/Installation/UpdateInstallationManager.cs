@@ -1,3 +1,4 @@
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Core.Utilities;
 using Welvidex.Updater.Service.Interfaces;
@@ -233,7 +234,7 @@ internal class UpdateInstallationManager
 		if (!Path.HasExtension(extension))
 			return null;
 
-		if (productName == SelfUpdateManager.ProductName)
+		if (productName == UpdaterConstants.SELF_UPDATER_COMPONENT_NAME)
 		{
 			return extension switch
 			{
