@@ -138,6 +138,20 @@ public sealed class InstallJobsTests : IDisposable
     }
 
     [Fact]
+    public async Task SV6_ADownloadOfAnotherFileTypeGetsNoInstaller()
+    {
+        var starter = new RecordingProcessStarter();
+        var (manager, _) = await DownloadedAsync("Demo", "Demo.zip", starter);
+
+        var result = await manager.InstallUpdateAsync("Demo", Old, New);
+
+        Assert.Equal(UpdateStatus.Failed, result.Status);
+        Assert.Empty(starter.Started);
+        Assert.Equal(Old, await RegisteredVersionAsync("Demo"));
+        Assert.Equal(DownloadState.Failed, (await _states.GetDownloadStateAsync("Demo", Old))!.State);
+    }
+
+    [Fact]
     public async Task SV6_NoInstallerStartsWhileAnotherInstallationHoldsTheLock()
     {
         var starter = new RecordingProcessStarter(0);
