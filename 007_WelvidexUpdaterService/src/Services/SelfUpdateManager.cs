@@ -1,4 +1,5 @@
 using Welvidex.Updater.Core;
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Core.Enums;
 using Welvidex.Updater.Core.Models;
 using Welvidex.Updater.Core.Utilities;
@@ -87,7 +88,7 @@ namespace Welvidex.Updater.Service.Services
                 var installDir = GetInstallDirectoryServiceDllPath();
                 if (string.IsNullOrEmpty(installDir) || !File.Exists(installDir))
                 {
-                    _logger.LogWarning(@"Service.exe not found in Install Directory ({exePath}) — registration skipped.");
+                    _logger.LogWarning(@"Service.exe not found in Install Directory ({exePath}) — registration skipped.", installDir);
                     return;
                 }
 
@@ -95,7 +96,7 @@ namespace Welvidex.Updater.Service.Services
 
                 var registration = new ProductRegistration
                 {
-                    Name = @"Welvidex.Updater.Service",
+                    Name = UpdaterConstants.SELF_UPDATER_COMPONENT_NAME,
                     DisplayName = @"service",
                     Version = localVersion,
                     AnchorFilePath = installDir,
@@ -158,7 +159,7 @@ namespace Welvidex.Updater.Service.Services
         /// Gets the service.exe path from the Install Directory registry.
         /// Returns null if Install Directory is not registered.
         /// </summary>
-        private static string? GetInstallDirectoryServiceExePath()
+        internal static string? GetInstallDirectoryServiceExePath()
         {
             try
             {
@@ -224,7 +225,7 @@ namespace Welvidex.Updater.Service.Services
                     if (!_updateDetected)
                     {
                         _updateDetected = true;
-                        _logger.LogInformation(@"Self-update detected — new binary installed in: {path}");
+                        _logger.LogInformation(@"Self-update detected — new binary installed in: {path}", registeredDir);
                     }
                     HandlePendingUpdateAsync().GetAwaiter().GetResult();
                 }
