@@ -26,6 +26,11 @@ internal sealed class TrayContextMenu : IDisposable
     /// </summary>
     internal const int CmdExit = 2;
 
+    /// <summary>
+    /// Command id for the "Check for updates" menu item.
+    /// </summary>
+    internal const int CmdCheckForUpdates = 3;
+
     #endregion
 
     #region Constants — native flags
@@ -120,14 +125,15 @@ internal sealed class TrayContextMenu : IDisposable
     #region Constructor
 
     /// <summary>
-    /// Builds the two-entry menu (Open Update Manager / Exit) with the supplied captions.
+    /// Builds the menu (Open Update Manager / Check for updates / Exit) with the supplied captions.
     /// </summary>
-    public TrayContextMenu(string openManagerText, string exitText)
+    public TrayContextMenu(string openManagerText, string exitText, string checkForUpdatesText)
     {
         _messageSink = new MessageSink();
         _hMenu = CreatePopupMenu();
 
         AppendMenu(_hMenu, MF_STRING, CmdOpenManager, openManagerText);
+        AppendMenu(_hMenu, MF_STRING, CmdCheckForUpdates, checkForUpdatesText);
         AppendMenu(_hMenu, MF_STRING, CmdExit, exitText);
         ApplyDarkModePreference();
     }

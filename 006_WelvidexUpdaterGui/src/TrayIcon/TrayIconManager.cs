@@ -21,7 +21,8 @@ internal class TrayIconManager(
     Welvidex.Updater.Translations.ITranslator translator,
     Func<NavigatorWindow> managerWindowFactory, 
     Func<bool> canExit,
-    Action requestExit) : Welvidex.Updater.Gui.Interfaces.ITrayIconService, IDisposable
+    Action requestExit,
+    Action requestUpdateCheck) : Welvidex.Updater.Gui.Interfaces.ITrayIconService, IDisposable
 {
     private readonly Func<NavigatorWindow> _managerWindowFactory = managerWindowFactory;
     private readonly Func<bool> _canExit = canExit;
@@ -87,6 +88,10 @@ internal class TrayIconManager(
                     else if (cmd == 2)
                     {
                         _requestExit();
+                    }
+                    else if (cmd == TrayContextMenu.CmdCheckForUpdates)
+                    {
+                        requestUpdateCheck();
                     }
                 }
             };
@@ -368,8 +373,9 @@ internal class TrayIconManager(
         StringTranslatorCs.TryTranslateStringKey("CONST_MENU_OPEN_UPDATER", "Open Visualization Manager", 100, out openUpdater);
         string exit = string.Empty;
         StringTranslatorCs.TryTranslateStringKey("CONST_MENU_EXIT", "Exit", 100, out exit);
+        StringTranslatorCs.TryTranslateStringKey("CONST_MENU_CHECK_FOR_UPDATES", "Check for updates", 100, out string checkForUpdates);
 
-        return new TrayContextMenu(openUpdater, exit);
+        return new TrayContextMenu(openUpdater, exit, checkForUpdates);
     }
 
     /// <summary>

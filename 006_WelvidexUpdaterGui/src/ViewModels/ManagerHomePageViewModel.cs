@@ -253,7 +253,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
         _updaterService = updaterService;
         _policyProvider = policyProvider;
 
-        // Dropdown sub-buttons: install, later and never for this product
+        // Dropdown sub-buttons: install, later, skip this build and never for this product
         InstallDropdownSubButtons = [];
 
         // Install (default) - Install button triggers InstallCommand
@@ -265,6 +265,11 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
         var laterText = string.Empty;
         StringTranslatorCs.Translate("interface_cancelButtonText", "interface", 100, out laterText);
         InstallDropdownSubButtons.Add(new PageActionButton { ButtonContent = laterText, Command = LaterCommand });
+
+        // Skip This Build
+        var skipText = string.Empty;
+        StringTranslatorCs.Translate("interface_skipBuildButtonText", "interface", 100, out skipText);
+        InstallDropdownSubButtons.Add(new PageActionButton { ButtonContent = skipText, Command = SkipBuildCommand });
 
         // Never For This Product
         var neverText = string.Empty;
@@ -579,7 +584,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                         progressBarForegroundBrush = UiColors.PendingColor;
                         break;
                     case DownloadState.Downloading:
-                        downloadProgressPercent = _progressTracker.GetProgress(download.ProductName, download.TargetVersion);
+                        downloadProgressPercent = _progressTracker.GetProgress(download.ProductName, download.CurrentVersion);
                         progressBarForegroundBrush = UiColors.DownloadingColor;
                         break;
                     case DownloadState.Verified:
@@ -608,7 +613,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                     TargetVersion = download.TargetVersion,
                     State = download.State,
                     StateText = TranslateDownloadState(download.State),
-                    ProgressText = FormatProgress(download.State, download.ProductName, download.TargetVersion),
+                    ProgressText = FormatProgress(download.State, download.ProductName, download.CurrentVersion),
                     ErrorMessage = download.ErrorMessage ?? string.Empty,
                     ShowInstallButton = isApprovalRequestPending,
                     IsEnabled = isApprovalPending,

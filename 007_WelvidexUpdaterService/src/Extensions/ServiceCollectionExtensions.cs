@@ -223,10 +223,22 @@ internal static class ServiceCollectionExtensions
                     try
                     {
                         await sp.GetRequiredService<IUpdaterService>().RequestExitAsync();
+                        sp.GetRequiredService<IHostApplicationLifetime>().StopApplication();
                     }
                     catch (Exception ex)
                     {
                         sp.GetRequiredService<ILogger<TrayIconManager>>().LogError(ex, "Exit requested from the tray icon failed.");
+                    }
+                }),
+                () => _ = Task.Run(async () =>
+                {
+                    try
+                    {
+                        await sp.GetRequiredService<IUpdaterService>().ForceUpdateCheckAsync();
+                    }
+                    catch (Exception ex)
+                    {
+                        sp.GetRequiredService<ILogger<TrayIconManager>>().LogError(ex, "Update check requested from the tray icon failed.");
                     }
                 }));
         });

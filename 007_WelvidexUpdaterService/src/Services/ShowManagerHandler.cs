@@ -23,7 +23,7 @@ internal class ShowManagerHandler : IRequestHandler<ShowManagerRequest, ServiceR
     {
         _logger.LogInformation("RemoteProcedureCall_ShowManagerHandler.Start");
         
-        _trayIconService?.Initialize();
+        _trayIconService?.ShowManagerWindow();
 
         var message = new ServiceResponse();
         message.RequestId = request.RequestId;

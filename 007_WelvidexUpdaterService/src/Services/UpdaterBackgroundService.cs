@@ -153,6 +153,15 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             throw;
         }
 
+        if (_trayIconService != null)
+        {
+            // Start status monitoring: the tray icon, then its state from the operations and downloads
+            _trayIconService.Initialize();
+            await UpdateTrayIconForVerifiedDownloadsAsync();
+            if (_startupOptions.ShowManagerOnStartup)
+                _trayIconService.ShowManagerWindow();
+        }
+
         await CheckForPendingInstallationsAsync();
 
         _serviceStartTime = DateTimeOffset.Now;
@@ -919,9 +928,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     }
 
                     // Compatibility check
-                    if (updateCheckResult.CompatibilityInfo?.NotReady?.Count > 0)
+                    if (updateCheckResult.CompatibilityInfo?.NotReady?.Count > 0 && _notificationService != null)
                     {
-                        await _notificationService!.ShowNotificationAsync(
+                        await _notificationService.ShowNotificationAsync(
                             StringTranslatorCs.Translate("UpdaterNotifications.CompatibilityIssue.Title"),
                             StringTranslatorCs.Translate("UpdaterNotifications.CompatibilityIssue.Message"),
                             NotificationType.Warning);
@@ -933,6 +942,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     {
                         _logger.LogInformation("[{ProductName}] Update {Version} downloaded to {FilePath}, awaiting installation at next product launch",
                             product.Name, newVersion, Path.GetFileName(pendingOps.filePath!));
+                        await SendUpdateAvailableNotificationAsync(product.Name);
                     }
                     else
                     {
@@ -1006,6 +1016,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         try
         {
+            await PerformServiceDiscoveryScanAsync(productName);
             _logger.LogInformation("[{ProductName}] Update available notification sent to user", productName);
         }
         catch (Exception ex)
@@ -1091,7 +1102,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 var matchingUpdate = allDownloadedUpdates
                     .Where(u => u.status.IsFile() && 
                                 string.Equals(u.productName, productName, StringComparison.OrdinalIgnoreCase))
-                    .FirstOrDefault(u => !u.status.IsReadyToInstall());
+                    .FirstOrDefault(u => u.status != PendingUpdateStatus.ReadyToInstallDeferredUntilClosed);
 
                 _logger.LogInformation("Matching update for {ProductName}: {MatchingUpdate}",
                     productName, matchingUpdate.productName != null ? "found" : "not found");

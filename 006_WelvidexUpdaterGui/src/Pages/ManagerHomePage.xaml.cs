@@ -5,6 +5,10 @@ namespace Welvidex.Updater.Gui.Pages;
 /// <summary>
 /// View of the manager home page; its data context is a ManagerHomePageViewModel.
 /// </summary>
-internal class ManagerHomePage : UserControl
+internal partial class ManagerHomePage : UserControl
 {
+    public ManagerHomePage()
+    {
+        InitializeComponent();
+    }
 }
