@@ -1,3 +1,4 @@
+using Welvidex.Updater.Core.Constants;
 using Welvidex.Updater.Core.Models;
 
 namespace Welvidex.Updater.Gui.Helpers;
@@ -15,5 +16,5 @@ internal static class ProductData
 /// </summary>
 internal static class UpdaterService
 {
-    public const string PRODUCT_NAME = "Welvidex.Updater.Service";
+    public const string PRODUCT_NAME = UpdaterConstants.SELF_UPDATER_COMPONENT_NAME;
 }
