@@ -12,4 +12,13 @@ internal class DebugLogger : TextWriterTraceListener
 	public DebugLogger() : base(Path.Combine(Path.GetTempPath(), "Welvidex.Updater.log"))
 	{
 	}
+
+	/// <summary>
+	/// Writes the line through to the file, so a killed process keeps its last entries.
+	/// </summary>
+	public override void WriteLine(string? message)
+	{
+		base.WriteLine(message);
+		this.Flush();
+	}
 }
