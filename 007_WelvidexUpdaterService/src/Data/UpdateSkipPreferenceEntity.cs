@@ -40,7 +40,7 @@ internal class UpdateSkipPreferenceEntity
 	public SkipType SkipType { get; set; }
 
 	/// <summary>
-	/// Gets or sets the date until which updates are deferred (only for SkipType.Defer).
+	/// Gets or sets the date until which updates are deferred (only for SkipType.DeferUntilTime).
 	/// </summary>
 	public DateTimeOffset? DeferUntil { get; set; }
 

@@ -74,6 +74,9 @@ internal class ProductCleanupService
 			}
 		}
 
+		// Skipped versions and deferrals that no registered product version needs any more
+		await _skipPreferenceManager.CleanupObsoletePreferencesAsync(allRegistrations.Except(obsoleteProducts));
+
 		if (obsoleteProducts.Count == 0)
 		{
 			_logger.LogDebug("No obsolete product registrations found");

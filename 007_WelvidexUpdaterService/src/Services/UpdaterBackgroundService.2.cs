@@ -12,6 +12,29 @@ namespace Welvidex.Updater.Service.Services;
 /// </summary>
 internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterService
 {
+    /// <summary>
+    /// Applies the manual update policy at start-up: the transition from the mode applied at the last start,
+    /// or the current mode's start-up handling when it has not changed; then remembers the mode.
+    /// </summary>
+    private async Task ApplyManualUpdatePolicyAtStartupAsync()
+    {
+        var initialPolicy = _policyProvider.GetCurrentPolicy();
+        _lastKnownPolicy = initialPolicy;
+
+        var previousPolicy = (await _userSettingsProvider.GetSettingsAsync()).LastKnownPolicyMode;
+        if (previousPolicy != initialPolicy)
+        {
+            _logger.LogInformation("Policy changed from {OldPolicy} to {NewPolicy}", previousPolicy, initialPolicy);
+            await _policyTransitionHandler.HandlePolicyTransitionAsync(previousPolicy, initialPolicy);
+        }
+        else
+        {
+            await _policyTransitionHandler.ApplyPolicyOnStartupAsync(initialPolicy);
+        }
+
+        await LoadAndApplyManualUpdatePolicyAsync(initialPolicy);
+    }
+
 #if UBS_DUPLICATE_MEMBER // OnPolicyChanged: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
     private async void OnPolicyChanged(object? sender, PolicyChangedEventArgs e)
     {

@@ -33,21 +33,20 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
     }
 
-#if UBS_DUPLICATE_MEMBER // DeferUpdateAsync: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
     public async Task DeferUpdateAsync(string productName, FullVersion currentVersion, FullVersion targetVersion)
     {
         try
         {
             _logger.LogInformation("Deferring update for {ProductName}", productName);
-            var settings = await _userSettingsProvider.GetUserSettingsAsync();
+            var settings = await _userSettingsProvider.GetSettingsAsync();
             var now = DateTimeOffset.UtcNow;
             var preference = new UpdateSkipPreference
             {
                 ProductName = productName,
                 CurrentVersion = currentVersion,
                 TargetVersion = targetVersion,
-                SkipType = SkipType.Deferred,
-                ExpiresAt = now.AddHours(settings.DeferralHours),
+                SkipType = SkipType.DeferUntilTime,
+                DeferUntil = now.AddHours(settings.LaterDeferDuration),
                 CreatedAt = DateTimeOffset.UtcNow
             };
             await _skipPreferenceManager.SaveSkipPreferenceAsync(preference);
@@ -57,7 +56,6 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             _logger.LogError(ex, "Error deferring update for {ProductName}", productName);
         }
     }
-#endif
 
 #if UBS_DUPLICATE_MEMBER // ExecuteAsync: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build
     protected override async Task ExecuteAsync(CancellationToken stoppingToken)

@@ -160,6 +160,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         await CheckForPendingInstallationsAsync();
         await CleanupObsoleteOperationsAsync();
         await CleanupObsoleteRegistrationsAsync();
+        await ApplyManualUpdatePolicyAtStartupAsync();
 
         _cleanupTimer = new Timer(
             async state => await CleanupObsoleteOperationsAsync(),
@@ -328,6 +329,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
     }
 
+#if UBS_DUPLICATE_MEMBER // DeferUpdateAsync: the copy in UpdaterBackgroundService.6.cs is built (it defers for UserSettings.LaterDeferDuration hours); this one stays out of the build
     /// <summary>
     /// Defers an update installation to the next application launch.
     /// </summary>
@@ -355,6 +357,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 productName, targetVersion);
         }
     }
+#endif
 
     /// <summary>
     /// Marks a specific build version as skipped.
@@ -761,7 +764,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         _ = Task.Run(async () =>
         {
-            await CheckUpdatesForRegistrationsAsync(products);
+            await CheckUpdatesForRegistrationsAsync(products, forceCheck: true);
         });
     }
     
