@@ -34,7 +34,7 @@ public sealed class InProcessServiceFixture : IDisposable
 
         // The database path is fixed once per process (ProductStorageDbContextFactory): under Root unless a test
         // before has fixed it; its folder is made again and pooled connections to a deleted file are dropped.
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"));
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Directory.CreateDirectory(Path.Combine(Root, "data")).FullName);
         SqliteConnection.ClearAllPools();
         using var context = new ProductStorageDbContextFactory().CreateDbContext([]);
         Directory.CreateDirectory(Path.GetDirectoryName(context.Database.GetDbConnection().DataSource)!);
@@ -133,7 +133,9 @@ public class SkipAndPolicyTests(InProcessServiceFixture server) : IClassFixture<
             foreach (var product in new[] { "SkipIt", "LaterIt", "NeverIt" })
                 await RegisterWithUpdateAsync(first, product);
             Assert.True(await first.Services.GetRequiredService<UpdaterBackgroundService>().ForceUpdateCheckAsync());
-            Assert.Equal(DownloadState.Verified, await DownloadStateAsync(first, "SkipIt"));
+            // As under an approval policy: the update is offered, not downloaded.
+            var states = first.Services.GetRequiredService<DownloadStateManager>();
+            await states.ConvertToAvailableUpdateAsync((await states.GetDownloadStateAsync("SkipIt", Installed))!);
         }
 
         using var host = NewService();
@@ -145,7 +147,7 @@ public class SkipAndPolicyTests(InProcessServiceFixture server) : IClassFixture<
 
         Assert.True(await updater.ForceUpdateCheckAsync());
 
-        Assert.Null(await DownloadStateAsync(host, "SkipIt"));
+        Assert.Equal(DownloadState.AvailableUpdate, await DownloadStateAsync(host, "SkipIt"));
         Assert.Null(await DownloadStateAsync(host, "LaterIt"));
         Assert.Null(await DownloadStateAsync(host, "NeverIt"));
         Assert.Equal(neverChecked, await LastCheckedAsync(host, "NeverIt"));

@@ -54,7 +54,9 @@ internal partial class DownloadStateManager
 	/// <summary>Records that the user does not want <paramref name="targetVersion"/> installed automatically.</summary>
 	public async Task AddVetoedVersionAsync( string productName, FullVersion targetVersion )
 	{
-		var pending = await GetPendingDownloadAsync( productName );
+		// The update the user turns down: downloaded, or only offered (available, not downloaded)
+		var update = ( await GetAllDownloadStatesAsync() ).FirstOrDefault( s =>
+			string.Equals( s.ProductName, productName, StringComparison.OrdinalIgnoreCase ) && s.TargetVersion == targetVersion );
 		using var context = _dbContextFactory();
 		var known = ( await context.UpdateSkipPreferences.Where( p => p.ProductName == productName && p.SkipType == SkipType.SkipBuild ).ToListAsync() )
 			.Any( p => p.TargetVersion == targetVersion );
@@ -64,7 +66,7 @@ internal partial class DownloadStateManager
 		context.UpdateSkipPreferences.Add( UpdateSkipPreferenceEntity.FromDomainModel( new UpdateSkipPreference
 		{
 			ProductName = productName,
-			CurrentVersion = pending?.currentVersion ?? PartialVersion.Empty,
+			CurrentVersion = update?.CurrentVersion ?? PartialVersion.Empty,
 			TargetVersion = targetVersion,
 			SkipType = SkipType.SkipBuild,
 			CreatedAt = DateTimeOffset.UtcNow,
