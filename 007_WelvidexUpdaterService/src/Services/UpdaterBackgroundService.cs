@@ -153,6 +153,15 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             throw;
         }
 
+        if (_trayIconService != null)
+        {
+            // Start status monitoring: the tray icon, then its state from the operations and downloads
+            _trayIconService.Initialize();
+            await UpdateTrayIconForVerifiedDownloadsAsync();
+            if (_startupOptions.ShowManagerOnStartup)
+                _trayIconService.ShowManagerWindow();
+        }
+
         await CheckForPendingInstallationsAsync();
 
         _serviceStartTime = DateTimeOffset.Now;
@@ -167,6 +176,10 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             state: null,
             dueTime: TimeSpan.FromHours(1),
             period: TimeSpan.FromHours(1));
+
+        // The updater is a product too: register it, and watch its install directory for a self-update
+        await _selfUpdateManager.RegisterSelfAsync();
+        _selfUpdateManager.StartInstallDirectoryMonitor();
 
         // Always do an initial check when service starts (once per 24h) regardless of policy
         await PerformPeriodicUpdateChecksAsync();
@@ -565,7 +578,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
 
         var updateInstaller = _installationManager;
 
-        var updateResult = await updateInstaller.InstallUpdateAsync(productName, version, targetVersion);
+        var updateResult = await updateInstaller.InstallUpdateUnderLockAsync(productName, version, targetVersion);
+        if (updateResult.Status != UpdateStatus.LockNotAcquired)
+            await InstallationLock.Instance.ReleaseAsync();
 
         if (updateResult.Status == UpdateStatus.Installed)
         {
@@ -631,7 +646,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 
                 try
                 {
-                    var result = await _installationManager.InstallUpdateAsync(pendingUpdateOps.productName, pendingUpdateOps.currentVersion, pendingUpdateOps.targetVersion);
+                    var result = await _installationManager.InstallUpdateFromPendingAsync(pendingUpdateOps);
                     _logger.LogInformation("Update {OperationId} completed with status {Status}",
                         pendingStr, result.Status);
 
@@ -922,9 +937,9 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     }
 
                     // Compatibility check
-                    if (updateCheckResult.CompatibilityInfo?.NotReady?.Count > 0)
+                    if (updateCheckResult.CompatibilityInfo?.NotReady?.Count > 0 && _notificationService != null)
                     {
-                        await _notificationService!.ShowNotificationAsync(
+                        await _notificationService.ShowNotificationAsync(
                             StringTranslatorCs.Translate("UpdaterNotifications.CompatibilityIssue.Title"),
                             StringTranslatorCs.Translate("UpdaterNotifications.CompatibilityIssue.Message"),
                             NotificationType.Warning);
@@ -936,6 +951,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     {
                         _logger.LogInformation("[{ProductName}] Update {Version} downloaded to {FilePath}, awaiting installation at next product launch",
                             product.Name, newVersion, Path.GetFileName(pendingOps.filePath!));
+                        await SendUpdateAvailableNotificationAsync(product.Name);
                     }
                     else
                     {
@@ -1009,6 +1025,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         try
         {
+            await PerformServiceDiscoveryScanAsync(productName);
             _logger.LogInformation("[{ProductName}] Update available notification sent to user", productName);
         }
         catch (Exception ex)
@@ -1094,7 +1111,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 var matchingUpdate = allDownloadedUpdates
                     .Where(u => u.status.IsFile() && 
                                 string.Equals(u.productName, productName, StringComparison.OrdinalIgnoreCase))
-                    .FirstOrDefault(u => !u.status.IsReadyToInstall());
+                    .FirstOrDefault(u => u.status != PendingUpdateStatus.ReadyToInstallDeferredUntilClosed);
 
                 _logger.LogInformation("Matching update for {ProductName}: {MatchingUpdate}",
                     productName, matchingUpdate.productName != null ? "found" : "not found");
