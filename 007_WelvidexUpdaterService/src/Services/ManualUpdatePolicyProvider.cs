@@ -137,7 +137,7 @@ internal class ManualUpdatePolicyProvider : IManualUpdatePolicyProvider
 
 /// <summary>
 /// No-op policy provider for non-Windows platforms.
-/// Always returns 'Blocked' - manual updates are not available.
+/// Always returns ViewOnly (blocked) - manual updates are not available.
 /// </summary>
 internal class NoOpManualUpdatePolicyProvider : IManualUpdatePolicyProvider
 {

@@ -8,8 +8,8 @@ namespace Welvidex.Updater.Service.Services;
 /// <summary>
 /// Handles state transitions when manual update policy mode changes.
 /// Determines what actions to take based on mode changes:
-/// - AutoDownloadAuto → ManualOnly: Remove AutoStart, cancel downloads
-/// - ManualOnly → AutoDownloadAuto: Restore AutoStart, trigger re-check
+/// - FullyManaged → ViewOnly: Remove AutoStart, cancel downloads
+/// - ViewOnly → FullyManaged: Restore AutoStart, trigger re-check
 /// - Startup: Apply policy for the current mode
 /// </summary>
 internal class ManualUpdatePolicyTransitionHandler
@@ -46,8 +46,8 @@ internal class ManualUpdatePolicyTransitionHandler
 
     /// <summary>
     /// Applies policy on startup.
-    /// - ManualOnly: remove AutoStart and cancel all downloads
-    /// - AutoDownloadAuto: reset downloads that are not ready to install back to Notified
+    /// - ViewOnly: remove AutoStart and cancel all downloads
+    /// - FullyManaged: reset downloads that are not ready to install back to Notified
     /// </summary>
     internal async Task ApplyPolicyOnStartupAsync(ManualUpdatePolicyMode policy)
     {
@@ -100,17 +100,17 @@ internal class ManualUpdatePolicyTransitionHandler
 
         try
         {
-            // Case 1: Disabled → Enabled (either ManualOnly or AutoDownloadAuto)
+            // Case 1: Allowed → restricted (either ViewOnly or FullyManaged)
             if (previousMode == ManualUpdatePolicyMode.Allowed)
             {
                 await OnPolicyEnabledAsync(newMode);
             }
-            // Case 2: Enabled → Disabled
+            // Case 2: restricted → Allowed
             else if (newMode == ManualUpdatePolicyMode.Allowed)
             {
                 await OnPolicyDisabledAsync(previousMode);
             }
-            // Case 3: AutoDownloadAuto ↔ ManualOnly
+            // Case 3: FullyManaged ↔ ViewOnly
             else if (previousMode == ManualUpdatePolicyMode.FullyManaged &&
                      newMode == ManualUpdatePolicyMode.ViewOnly)
             {
@@ -133,8 +133,8 @@ internal class ManualUpdatePolicyTransitionHandler
     }
 
     /// <summary>
-    /// Handles Disabled → ManualOnly or Disabled → AutoDownloadAuto transition.
-    /// Stops active downloads, then resets (AutoDownloadAuto) or cancels (ManualOnly) every download state.
+    /// Handles Allowed → ViewOnly or Allowed → FullyManaged transition.
+    /// Stops active downloads, then resets (FullyManaged) or cancels (ViewOnly) every download state.
     /// </summary>
     private async Task OnPolicyEnabledAsync(
         ManualUpdatePolicyMode newMode)
@@ -162,7 +162,7 @@ internal class ManualUpdatePolicyTransitionHandler
     }
 
     /// <summary>
-    /// Handles ManualOnly → Disabled or AutoDownloadAuto → Disabled transition.
+    /// Handles ViewOnly → Allowed or FullyManaged → Allowed transition.
     /// Restores AutoStart, clears download states that are ready to install or whose file is missing,
     /// and forces an update check for the affected products.
     /// </summary>
@@ -184,7 +184,7 @@ internal class ManualUpdatePolicyTransitionHandler
             }
         }
 
-        // If transitioning from ManualOnly to Disabled, force immediate update check
+        // If transitioning from ViewOnly to Allowed, force immediate update check
         if (productsToRecheck.Count > 0 || previousMode == ManualUpdatePolicyMode.ViewOnly)
         {
             var productRegistrations = await _registryManager.GetRegisteredProductsAsync();
@@ -197,7 +197,7 @@ internal class ManualUpdatePolicyTransitionHandler
     }
 
     /// <summary>
-    /// Handles AutoDownloadAuto → ManualOnly transition.
+    /// Handles FullyManaged → ViewOnly transition.
     /// Removes AutoStart, stops active downloads and cancels every download state.
     /// </summary>
     private async Task OnPolicyEscalatedAsync()
@@ -215,7 +215,7 @@ internal class ManualUpdatePolicyTransitionHandler
     }
 
     /// <summary>
-    /// Handles ManualOnly → AutoDownloadAuto transition.
+    /// Handles ViewOnly → FullyManaged transition.
     /// Restores AutoStart and forces an immediate update check to trigger automatic downloads.
     /// </summary>
     private async Task OnPolicyDeescalatedAsync()
