@@ -169,6 +169,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         await CheckForPendingInstallationsAsync();
         await CleanupObsoleteOperationsAsync();
         await CleanupObsoleteRegistrationsAsync();
+        await ApplyManualUpdatePolicyAtStartupAsync();
 
         _cleanupTimer = new Timer(
             async state => await CleanupObsoleteOperationsAsync(),
@@ -341,6 +342,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
     }
 
+#if UBS_DUPLICATE_MEMBER // DeferUpdateAsync: the copy in UpdaterBackgroundService.6.cs is built (it defers for UserSettings.LaterDeferDuration hours); this one stays out of the build
     /// <summary>
     /// Defers an update installation to the next application launch.
     /// </summary>
@@ -368,6 +370,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                 productName, targetVersion);
         }
     }
+#endif
 
     /// <summary>
     /// Marks a specific build version as skipped.
@@ -776,7 +779,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         _ = Task.Run(async () =>
         {
-            await CheckUpdatesForRegistrationsAsync(products);
+            await CheckUpdatesForRegistrationsAsync(products, forceCheck: true);
         });
     }
     
