@@ -66,7 +66,7 @@ namespace Welvidex.Updater.ClientApi
                 Version = modelVersion,
                 RegisteredAt = DateTimeOffset.UtcNow,
                 UpdateStrategy = updateStrategy.ToCore(),
-                AnchorFilePath = anchorFilePath,
+                AnchorFilePath = System.IO.Path.GetFullPath(anchorFilePath),
                 IsComponent = isComponent
             };
             

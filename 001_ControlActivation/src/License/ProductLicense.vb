@@ -35,7 +35,8 @@ Namespace License
 
         ''' <summary>
         ''' Reads the licence state: the result is the status code, parmPeriod the days or uses
-        ''' left. A negative result is the engine's error and is thrown.
+        ''' left, PeriodType and EvaluationExpiredType whether they are uses. A negative result is
+        ''' the engine's error and is thrown.
         ''' </summary>
         Public Function nAuditLicense(ByRef parmPeriod As Integer) As Integer
             Dim result As Integer = _library.AuditLicense(parmPeriod)
@@ -44,7 +45,16 @@ Namespace License
             End If
             LicenseStatus = If(result < StatusNames.Length, StatusNames(result), "Indeterminate")
             LicensePeriod = parmPeriod
-            PeriodType = If(LicenseStatus.StartsWith("Lease"), "Lease", "Trial")
+            ' The trial screen's statuses may count uses instead of days: the engine's ViewUses
+            ' answers 0 for such a licence.
+            Dim uses As Integer
+            If (LicenseStatus.StartsWith("Evaluation") OrElse LicenseStatus = "Lease-Expired") AndAlso
+               _library.ViewUses(uses) = 0 Then
+                PeriodType = "Uses"
+            Else
+                PeriodType = If(LicenseStatus.StartsWith("Lease"), "Lease", "Trial")
+            End If
+            EvaluationExpiredType = If(PeriodType = "Uses", "Use", "Day")
             Return result
         End Function
 

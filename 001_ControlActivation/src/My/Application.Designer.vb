@@ -4,7 +4,8 @@ Option Explicit On
 Namespace My
 
     ' The VB application framework starts the program: the splash screen first, then the
-    ' activation dialog as the main form. The program ends when the dialog closes.
+    ' activation dialog as the main form. The program ends when the dialog closes. The dialog
+    ' assigns no setting, so none is saved on exit.
     Partial Friend Class MyApplication
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
@@ -12,7 +13,7 @@ Namespace My
             MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
             Me.IsSingleInstance = False
             Me.EnableVisualStyles = True
-            Me.SaveMySettingsOnExit = True
+            Me.SaveMySettingsOnExit = False
             Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
         End Sub
 

@@ -1,3 +1,4 @@
+using System.Diagnostics;
 using System.Text.Json;
 
 namespace Welvidex.Tests.Service;
@@ -29,6 +30,30 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
         Assert.DoesNotContain(service.Products(), p => p.Name == "Nobody");
         var answer = Parse(service.Send($$"""{"requestType":"notify-self-update","clientVersion":{{ClientVersion}}}"""));
         Assert.True(answer.GetProperty("success").GetBoolean());
+    }
+
+    [Fact]
+    public void SV1_StartedWithoutShadowFlagTheLauncherStartsTheShadowCopyThatServesThePipe()
+    {
+        var root = Path.Combine(service.Root, "launcher");
+        var start = service.StartInfo(ServiceFixture.ServicePath);
+        start.Environment["TMPDIR"] = Directory.CreateDirectory(Path.Combine(root, "tmp")).FullName;
+        start.Environment["XDG_DATA_HOME"] = Directory.CreateDirectory(Path.Combine(root, "data")).FullName;
+        using var launcher = Process.Start(start)!;
+        try
+        {
+            Assert.True(launcher.WaitForExit(60_000));
+            Assert.Equal(0, launcher.ExitCode);
+            Assert.True(ServiceFixture.Eventually(() => File.Exists(Path.Combine(root, "tmp", "CoreFxPipe_WelvidexUpdaterPipe"))));
+        }
+        finally
+        {
+            foreach (var shadow in Process.GetProcessesByName("Welvidex.Updater.Gui.exe"))
+            {
+                if (shadow.MainModule?.FileName.StartsWith(root) == true)
+                    shadow.Kill();
+            }
+        }
     }
 
     [Fact]

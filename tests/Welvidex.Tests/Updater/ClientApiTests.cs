@@ -25,7 +25,8 @@ public class ClientApiTests : IDisposable
         var serving = server.ServeOnceAsync("""{"success":true,"message":"registered"}""");
 
         var registered = new WelvidexUpdaterApi(server).Register(
-            "Prod", "", new ApiFullVersion(1, 2, 3, 4), _anchor, isComponent: true, ApiUpdateStrategy.Latest, force: true);
+            "Prod", "", new ApiFullVersion(1, 2, 3, 4), Path.GetRelativePath(Environment.CurrentDirectory, _anchor), // sent as the full path
+            isComponent: true, ApiUpdateStrategy.Latest, force: true);
 
         Assert.True(registered);
         var json = await serving;
