@@ -84,6 +84,7 @@ namespace LicenseUtility
             {
                 var rKeyMinYear = rKey.GetValue(minYearKeyName);
                 var rKeyMaxYear = rKey.GetValue(maxYearKeyName);
+                rKey.Dispose();
                 defaultMinYear = rKeyMinYear != null ? rKeyMinYear.ToString() : defaultMinYear;
                 defaultMaxYear = rKeyMaxYear != null ? rKeyMaxYear.ToString() : defaultMaxYear;
             }
