@@ -1406,7 +1406,7 @@ namespace RallaFen
         private string GetTrialId()
         {
             string regPath = "Software\\Welvidex\\License Manager\\";
-            RegistryKey? rkey = Registry.CurrentUser.OpenSubKey(regPath);
+            using RegistryKey? rkey = Registry.CurrentUser.OpenSubKey(regPath);
 
             if (rkey != null && !string.IsNullOrEmpty(DemoASRPath))
             {

@@ -190,7 +190,7 @@ namespace LicenseUtility.GUI
                     // OpenSubKey with writable true returns null for a missing key, and
                     // CreateSubKey then creates it. Both years are stored as the strings entered.
                     var registryKey = Registry.CurrentUser;
-                    var subKey = registryKey.OpenSubKey(@"Software\Welvidex\License Manager", true)
+                    using var subKey = registryKey.OpenSubKey(@"Software\Welvidex\License Manager", true)
                         ?? registryKey.CreateSubKey(@"Software\Welvidex\License Manager");
 
                     if (subKey is null)
