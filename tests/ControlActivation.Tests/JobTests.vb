@@ -1,6 +1,6 @@
 Imports ControlActivation.Tests.Dialog
 
-''' <summary>One test a job of the activation dialog (CA1-CA13 in JOBS.md), through the real form and engine stand-in.</summary>
+''' <summary>One test a job of the activation dialog, through the real form and engine stand-in.</summary>
 <Collection("Dialog")>
 Public Class JobTests
     Implements IClassFixture(Of LiveCAServerFixture)
@@ -10,7 +10,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA1_StartShowsActivationChoicesForAnUnlicensedComputer()
+    Public Sub StartShowsActivationChoicesForAnUnlicensedComputer()
         Using d As New Dialog()
             Assert.Equal("None", d.Form.oProductActivation.LicenseStatus)
             Assert.Equal(Settings.Text_Title_ActivationRequired, d.Form.lblScreenTitle.Text)
@@ -19,7 +19,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA2_WellFormedLicenseNumberReachesTheEngineWhichRefusesIt()
+    Public Sub WellFormedLicenseNumberReachesTheEngineWhichRefusesIt()
         Using d As New Dialog()
             d.Form.optActivate.Checked = True
             d.Form.btnContinue.PerformClick()
@@ -32,7 +32,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA5_UnlockCodeScreenShowsInstallationIDAndEngineRefusesTheCode()
+    Public Sub UnlockCodeScreenShowsInstallationIDAndEngineRefusesTheCode()
         Using d As New Dialog()
             d.Form.optActivate.Checked = True
             d.Form.btnContinue.PerformClick()
@@ -49,7 +49,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA6_CertificateImportShowsInstallationIDAndEngineRefusesTheCertificate()
+    Public Sub CertificateImportShowsInstallationIDAndEngineRefusesTheCertificate()
         Using d As New Dialog("generation=0 certificate=1")
             d.Form.optActivate.Checked = True
             d.Form.btnContinue.PerformClick()
@@ -65,7 +65,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA7_ReturnOnlineIsRefusedAndTheDialogStays()
+    Public Sub ReturnOnlineIsRefusedAndTheDialogStays()
         Using d As New Dialog(licence:="123456789012345")
             d.ShowMode(ProductActivation.Mode.DeactivateApplication)
             Assert.Equal("12345-67890-12345", d.Form.txtDeactivateLN.Text)
@@ -77,7 +77,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA8_ManualDeactivationGivesRemovalCodeAndNewInstallationID()
+    Public Sub ManualDeactivationGivesRemovalCodeAndNewInstallationID()
         Using d As New Dialog()
             d.ShowMode(ProductActivation.Mode.DeactivateApplication)
             d.Invoke("lnklblManualDeactivation_LinkClicked")
@@ -95,7 +95,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA9_BuyGoesToThePurchasePageAndCloses()
+    Public Sub BuyGoesToThePurchasePageAndCloses()
         Using d As New Dialog()
             d.Form.optBuy.Checked = True
             Dim seen = d.Answering(Sub() d.Form.btnContinue.PerformClick())
@@ -106,7 +106,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA10_RegisterOnlineGoesToTheRegistrationPageAndCloses()
+    Public Sub RegisterOnlineGoesToTheRegistrationPageAndCloses()
         Settings.Application_Force_Registration = "After"
         Try
             Using d As New Dialog(licence:="123456789012345")
@@ -123,7 +123,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA12_AboutShowsApplicationAndEngineVersion()
+    Public Sub AboutShowsApplicationAndEngineVersion()
         Using d As New Dialog()
             Dim seen = d.Answering(Sub() d.Invoke("LinkLabel1_LinkClicked"))
             Assert.Single(seen)
@@ -134,7 +134,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub CA13_SupportLinksAndCopyPasteButtons()
+    Public Sub SupportLinksAndCopyPasteButtons()
         Using d As New Dialog()
             Assert.Equal({Settings.Text_Internet_Connection_Not_Present}, d.Answering(Sub() d.Invoke("lnklblSupportWebText_LinkClicked")))
             Assert.Equal({Settings.Text_Email_Client_Not_Present}, d.Answering(Sub() d.Invoke("lnklblSupportEmailText_LinkClicked")))

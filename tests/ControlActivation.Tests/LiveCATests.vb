@@ -5,8 +5,8 @@ Imports System.Xml.Linq
 Imports ControlActivation.Tests.Dialog
 
 ''' <summary>
-''' The dialog's jobs on the activation web service, against the LiveCA stand-in: the branches after CA2's
-''' registration check, CA3 (new user), CA4 (existing user), CA11 (Status form and proxy).
+''' The dialog's jobs on the activation web service, against the LiveCA stand-in: the branches after the licence number's
+''' registration check, a new user, an existing user, the Status form and proxy.
 ''' </summary>
 Public Class LiveCATests
     Implements IClassFixture(Of LiveCAServerFixture), IDisposable
@@ -65,7 +65,7 @@ Public Class LiveCATests
     End Function
 
     <Fact>
-    Public Sub CA3_ForcedLicenceRegistersANewUserOnTheServicesForm()
+    Public Sub ForcedLicenceRegistersANewUserOnTheServicesForm()
         Using d As New Dialog()
             Assert.Empty(Activate(d, Forced))
             Assert.Equal(ProductActivation.Mode.RegisterApplication, d.Mode)
@@ -83,7 +83,7 @@ Public Class LiveCATests
     End Sub
 
     <Fact>
-    Public Sub CA3_TakenUserNameAndUnequalPasswordsAreMarkedAndNothingIsStored()
+    Public Sub TakenUserNameAndUnequalPasswordsAreMarkedAndNothingIsStored()
         Using d As New Dialog()
             Activate(d, Forced)
             Register(d, "ada", "secret1", "secret1")
@@ -99,7 +99,7 @@ Public Class LiveCATests
     End Sub
 
     <Fact>
-    Public Sub CA4_ExistingUserLogsInAndAWrongPasswordIsRefused()
+    Public Sub ExistingUserLogsInAndAWrongPasswordIsRefused()
         Using d As New Dialog()
             Activate(d, Forced)
             Register(d, "ada", "secret1", "secret1")
@@ -121,7 +121,7 @@ Public Class LiveCATests
     End Sub
 
     <Fact>
-    Public Sub CA4_ExistingUserBoxOnTheRegistrationFormLeadsToTheLogin()
+    Public Sub ExistingUserBoxOnTheRegistrationFormLeadsToTheLogin()
         Using d As New Dialog()
             Activate(d, Forced)
             CType(d.Form.tblPanel1.Controls("checkboxExistingUser"), CheckBox).Checked = True
@@ -133,7 +133,7 @@ Public Class LiveCATests
     End Sub
 
     <Fact>
-    Public Sub CA2_RegisteredAndAllowedLicencesGoOnToActivateAndAnUnreachableServiceStopsBeforeIt()
+    Public Sub RegisteredAndAllowedLicencesGoOnToActivateAndAnUnreachableServiceStopsBeforeIt()
         File.WriteAllText(Path.Combine(_service.DataFolder, "registered.txt"), "123451234512345" & vbTab & "ada" & vbLf)
         Using d As New Dialog()
             Assert.Equal({"This code has already been registered.", EngineRefusal}, Activate(d, Forced))
@@ -150,7 +150,7 @@ Public Class LiveCATests
     End Sub
 
     <Fact>
-    Public Sub CA11_StatusFormSavesAProxyThatTheNextWebCallUses()
+    Public Sub StatusFormSavesAProxyThatTheNextWebCallUses()
         Using d As New Dialog()
             Dim shown As New List(Of String)
             Dim timer As New Timer() With {.Interval = 50}
@@ -179,7 +179,7 @@ Public Class LiveCATests
     End Sub
 
     <Fact>
-    Public Sub CA11_StatusFormRefusesAnInvalidProxyAndSavesNothing()
+    Public Sub StatusFormRefusesAnInvalidProxyAndSavesNothing()
         Using d As New Dialog()
             Using status As New Status()
                 status.Show()

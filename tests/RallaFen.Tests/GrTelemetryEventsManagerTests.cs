@@ -27,7 +27,7 @@ namespace RallaFen.Tests
         private static string[] Values(string batch, string key)
             => Regex.Matches(batch, "\"" + key + "\":\"([^\"]*)\"").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
 
-        [Fact] // RF1
+        [Fact]
         public void LaunchAndCommandGoOutInOneBatchWithExecutionTimeAndSerials()
         {
             CultureInfo.DefaultThreadCurrentCulture = new CultureInfo("de-DE");
@@ -85,7 +85,7 @@ namespace RallaFen.Tests
             manager2.Dispose();
         }
 
-        [Fact] // RF4
+        [Fact]
         public void EventsAreRoutedByTheGatewaysRouting()
         {
             gateway.Routing = "{\"default\":{\"save_to_ga4\":true,\"save_to_welvidex_telemetry\":false},\"events\":{"
@@ -104,7 +104,7 @@ namespace RallaFen.Tests
             Assert.Equal("?api_secret=ga4-secret&measurement_id=G-TEST", gateway.Requests.Single(r => r.Path == "/mp/collect").Query);
         }
 
-        [Fact] // RF2
+        [Fact]
         public void RefusedBatchesAreKeptOnDiskAndResentAfterRecovery()
         {
             gateway.EventStatus = 503;
@@ -146,7 +146,7 @@ namespace RallaFen.Tests
             Assert.False(File.Exists(PersistenceFile.Path));
         }
 
-        [Fact] // RF3
+        [Fact]
         public void TrackConsumptionReturnsTheGatewaysFigures()
         {
             gateway.ConsumptionReply = "{\"consumption\":{\"SEATS\":{\"maximum\":5,\"current\":1},\"HOURS\":{\"maximum\":10.5,\"current\":0.25}}}";

@@ -18,7 +18,7 @@ public class NamedAccountSorcererTests
     private static (int, string) Json(string body, int status = 200) => (status, body);
 
     [Fact]
-    public void NU2_EachCallUsesItsRouteAndParsesTheReply()
+    public void EachCallUsesItsRouteAndParsesTheReply()
     {
         var replies = new Dictionary<string, (int, string)>
         {
@@ -73,7 +73,7 @@ public class NamedAccountSorcererTests
     }
 
     [Fact]
-    public void NU2_A401RefreshesTheTokenAndRetriesOnce()
+    public void A401RefreshesTheTokenAndRetriesOnce()
     {
         bool refuseAll = false;
         using var server = new FakeNamedUserServer(r => r.Headers["Authorization"] != "Bearer t1" && !refuseAll
@@ -99,7 +99,7 @@ public class NamedAccountSorcererTests
     }
 
     [Fact]
-    public void NU2_FlushRefusedWith529GivesIntervalAndDaysLeftRoundedUp()
+    public void FlushRefusedWith529GivesIntervalAndDaysLeftRoundedUp()
     {
         using var server = new FakeNamedUserServer(_ => Json(
             """{"success":false,"error":{"errorType":"TooEarly","code":529,"message":"too early","data":{"flushInterval":30,"daysLeft":2.2}}}""", 409));

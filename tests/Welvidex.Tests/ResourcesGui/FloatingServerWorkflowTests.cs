@@ -4,7 +4,7 @@ using resourcesGui.Network;
 namespace Welvidex.Tests.ResourcesGui;
 
 /// <summary>
-/// The floating-server workflow (RG6) without its message boxes: row validation, duplicates, the
+/// The floating-server workflow without its message boxes: row validation, duplicates, the
 /// per-system managers and the registration passes that Save (test checkout) and force save run.
 /// </summary>
 public class FloatingServerWorkflowTests

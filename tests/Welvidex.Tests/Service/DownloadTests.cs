@@ -72,7 +72,7 @@ public sealed class DownloadServerFixture : IDisposable
     }
 }
 
-/// <summary>SV5's rules: resume, 416 and the checksum check.</summary>
+/// <summary>The download's rules: resume, 416 and the checksum check.</summary>
 public class DownloadTests(DownloadServerFixture server) : IClassFixture<DownloadServerFixture>
 {
     private sealed class DefaultTextTranslator : ITranslator
@@ -89,7 +89,7 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
     }
 
     [Fact]
-    public async Task SV5_AnInterruptedDownloadResumesFromWhatIsOnDisk()
+    public async Task AnInterruptedDownloadResumesFromWhatIsOnDisk()
     {
         using var file = new MemoryStream();
         file.Write(server.Package, 0, 100_000);
@@ -103,7 +103,7 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
     }
 
     [Fact]
-    public async Task SV5_AThrottledDownloadKeepsToItsRate()
+    public async Task AThrottledDownloadKeepsToItsRate()
     {
         using var file = new MemoryStream();
         using var timeout = new CancellationTokenSource(TimeSpan.FromSeconds(20));
@@ -117,7 +117,7 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
     }
 
     [Fact]
-    public async Task SV5_ACompleteFileGets416()
+    public async Task ACompleteFileGets416()
     {
         using var file = new MemoryStream(server.Package.ToArray());
 
@@ -126,7 +126,7 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
     }
 
     [Fact]
-    public async Task SV5_APackageWithTheWrongChecksumIsRejected()
+    public async Task APackageWithTheWrongChecksumIsRejected()
     {
         var factory = new ProductStorageDbContextFactory();
         var states = new DownloadStateManager(NullLogger<DownloadStateManager>.Instance, factory);
@@ -149,7 +149,7 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
     }
 
     [Fact]
-    public async Task SV4_AForcedCheckPassesTheDailyGateOnceInItsCooldown()
+    public async Task AForcedCheckPassesTheDailyGateOnceInItsCooldown()
     {
         var builder = Host.CreateApplicationBuilder();
         builder.Configuration["WebApiClient:BaseUrl"] = "http://127.0.0.1:5530/api/updates/";

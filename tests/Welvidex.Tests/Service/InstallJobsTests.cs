@@ -18,7 +18,7 @@ using Welvidex.Updater.Translations;
 namespace Welvidex.Tests.Service;
 
 /// <summary>
-/// SV6 (install a downloaded update) and SV8 (self-update) in this process: installers run through a recording
+/// Installing a downloaded update and self-update in this process: installers run through a recording
 /// process starter with scripted exit codes, download states in a private product database.
 /// </summary>
 public sealed class InstallJobsTests : IDisposable
@@ -95,7 +95,7 @@ public sealed class InstallJobsTests : IDisposable
         (await _registrations.GetRegisteredProductsAsync()).SingleOrDefault(r => r.Name == product)?.Version;
 
     [Fact]
-    public async Task SV6_ADownloadedMsiIsInstalledThroughMsiexecAndTheNewVersionRegistered()
+    public async Task ADownloadedMsiIsInstalledThroughMsiexecAndTheNewVersionRegistered()
     {
         var starter = new RecordingProcessStarter(0);
         var (manager, installer) = await DownloadedAsync("Demo", "Demo1.0.0.2.msi", starter);
@@ -111,7 +111,7 @@ public sealed class InstallJobsTests : IDisposable
     }
 
     [Fact]
-    public async Task SV6_TheUpdatersOwnExeStartsPassiveAndFallsBackToInteractive()
+    public async Task TheUpdatersOwnExeStartsPassiveAndFallsBackToInteractive()
     {
         var starter = new RecordingProcessStarter(1603, 0);
         var (manager, installer) = await DownloadedAsync(UpdaterConstants.SELF_UPDATER_COMPONENT_NAME, "setup.exe", starter);
@@ -125,7 +125,7 @@ public sealed class InstallJobsTests : IDisposable
     }
 
     [Fact]
-    public async Task SV6_ACancelledInstallKeepsTheOldRegistration()
+    public async Task ACancelledInstallKeepsTheOldRegistration()
     {
         var (manager, _) = await DownloadedAsync("Demo", "Demo.msi", new RecordingProcessStarter(1602));
 
@@ -138,7 +138,7 @@ public sealed class InstallJobsTests : IDisposable
     }
 
     [Fact]
-    public async Task SV6_ADownloadOfAnotherFileTypeGetsNoInstaller()
+    public async Task ADownloadOfAnotherFileTypeGetsNoInstaller()
     {
         var starter = new RecordingProcessStarter();
         var (manager, _) = await DownloadedAsync("Demo", "Demo.zip", starter);
@@ -152,7 +152,7 @@ public sealed class InstallJobsTests : IDisposable
     }
 
     [Fact]
-    public async Task SV6_NoInstallerStartsWhileAnotherInstallationHoldsTheLock()
+    public async Task NoInstallerStartsWhileAnotherInstallationHoldsTheLock()
     {
         var starter = new RecordingProcessStarter(0);
         var (manager, _) = await DownloadedAsync("Demo", "Demo.exe", starter);
@@ -174,7 +174,7 @@ public sealed class InstallJobsTests : IDisposable
     [InlineData("Silent", new[] { 1603, 1618, 3010 }, "Installed")] // fatal: passive; busy: next; reboot needed: done
     [InlineData("Passive", new[] { 1603, 1603 }, "Failed")] // fatal with UI: interactive, then stop
     [InlineData("Silent", new[] { 1602 }, "Cancelled")] // the user cancelled: no retry
-    public async Task SV6_MsiExitCodesPickTheNextStrategy(string startingStrategy, int[] exitCodes, string expected)
+    public async Task MsiExitCodesPickTheNextStrategy(string startingStrategy, int[] exitCodes, string expected)
     {
         var start = Enum.Parse<MsiInstallationStrategy>(startingStrategy);
         var package = Path.Combine(_root, "Demo.msp");
@@ -210,7 +210,7 @@ public sealed class InstallJobsTests : IDisposable
     }
 
     [Fact]
-    public async Task SV8_ANotifySelfUpdateRequestRunsTheInstallDirectoryCheckAtOnce()
+    public async Task ANotifySelfUpdateRequestRunsTheInstallDirectoryCheckAtOnce()
     {
         using var trigger = new SelfUpdateTrigger(NullLogger<SelfUpdateTrigger>.Instance);
         var lifetime = new RecordingLifetime();

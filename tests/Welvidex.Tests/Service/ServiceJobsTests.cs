@@ -4,7 +4,7 @@ using System.Text.Json;
 namespace Welvidex.Tests.Service;
 
 /// <summary>
-/// SV1-SV3 against the running service: the CLI (through 004) and raw pipe messages.
+/// Start, register and unregister against the running service: the CLI (through 004) and raw pipe messages.
 /// </summary>
 [Collection("Updater service")] // one service at a time: it holds a single-instance mutex
 public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFixture>
@@ -24,7 +24,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
         $$"""{"requestType":"register-product","clientVersion":{{ClientVersion}},"productInfo":{"name":"{{name}}","version":{{version}},"anchorFilePath":{{JsonSerializer.Serialize(anchor)}}},"force":false}""");
 
     [Fact]
-    public void SV1_StartedServiceListensAndHasCreatedItsProductDatabase()
+    public void StartedServiceListensAndHasCreatedItsProductDatabase()
     {
         Assert.True(File.Exists(service.SocketPath));
         Assert.DoesNotContain(service.Products(), p => p.Name == "Nobody");
@@ -33,7 +33,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     }
 
     [Fact]
-    public void SV1_StartedWithoutShadowFlagTheLauncherStartsTheShadowCopyThatServesThePipe()
+    public void StartedWithoutShadowFlagTheLauncherStartsTheShadowCopyThatServesThePipe()
     {
         var root = Path.Combine(service.Root, "launcher");
         var start = service.StartInfo(ServiceFixture.ServicePath);
@@ -57,7 +57,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     }
 
     [Fact]
-    public void SV2_SV3_RegisterAndUnregisterFromTheCli()
+    public void RegisterAndUnregisterFromTheCli()
     {
         var anchor = Anchor("Alpha");
 
@@ -69,7 +69,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     }
 
     [Fact]
-    public void SV2_RegisteringTheSameProductTwiceKeepsOneRow()
+    public void RegisteringTheSameProductTwiceKeepsOneRow()
     {
         var anchor = Anchor("Twice");
         var version = """{"major":2,"minor":0,"patch":0,"build":5}""";
@@ -82,7 +82,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     }
 
     [Fact]
-    public void SV2_NewerVersionReplacesTheRegistrationInPlace()
+    public void NewerVersionReplacesTheRegistrationInPlace()
     {
         var anchor = Anchor("Upgraded");
         Register("Upgraded", """{"major":1,"minor":0,"patch":0,"build":1}""", anchor);
@@ -94,7 +94,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     }
 
     [Fact]
-    public void SV2_RegistrationIsRefusedWithoutValidVersionOrReadableAnchor()
+    public void RegistrationIsRefusedWithoutValidVersionOrReadableAnchor()
     {
         var anchor = Anchor("Refused");
 
@@ -107,7 +107,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     }
 
     [Fact]
-    public void SV3_UnregisterKeepsAnInstalledProductUnlessForcedOrGone()
+    public void UnregisterKeepsAnInstalledProductUnlessForcedOrGone()
     {
         var anchor = Anchor("Kept");
         Assert.Equal(0, service.RunCli("register", "--name", "Kept", "--version", "3.0.0.1", "--anchor", anchor));
@@ -121,7 +121,7 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     }
 
     [Fact]
-    public void SV3_UnregisteringAnUnknownProductFails()
+    public void UnregisteringAnUnknownProductFails()
     {
         Assert.Equal(2, service.RunCli("unregister", "--name", "NeverRegistered", "--version", "1.0.0"));
     }

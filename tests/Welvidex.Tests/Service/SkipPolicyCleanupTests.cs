@@ -55,7 +55,7 @@ public sealed class InProcessServiceFixture : IDisposable
 }
 
 /// <summary>
-/// SV7 (skip a version, later, never) and SV9 (policy transitions) through the service's own members, as the manager
+/// Skip a version, later and never, and the policy transitions, through the service's own members, as the manager
 /// page (006, WPF) calls them in the service's process; the service is built from the program's own registrations.
 /// </summary>
 [Collection("Updater service in process")]
@@ -126,7 +126,7 @@ public class SkipAndPolicyTests(InProcessServiceFixture server) : IClassFixture<
         (await host.Services.GetRequiredService<ProductRegistryManager>().GetRegisteredProductsAsync()).Single(p => p.Name == product).LastChecked;
 
     [Fact]
-    public async Task SV7_SkipLaterAndNeverKeepAnAvailableUpdateFromBeingDownloaded()
+    public async Task SkipLaterAndNeverKeepAnAvailableUpdateFromBeingDownloaded()
     {
         using (var first = NewService())
         {
@@ -164,7 +164,7 @@ public class SkipAndPolicyTests(InProcessServiceFixture server) : IClassFixture<
     }
 
     [Fact]
-    public async Task SV7_NeverForTheProductWinsOverItsOtherPreferences()
+    public async Task NeverForTheProductWinsOverItsOtherPreferences()
     {
         using var host = NewService();
         var preferences = host.Services.GetRequiredService<IUpdateSkipPreferenceManager>();
@@ -179,7 +179,7 @@ public class SkipAndPolicyTests(InProcessServiceFixture server) : IClassFixture<
     }
 
     [Fact]
-    public async Task SV9_PolicyChangesGoThroughTheTransitionHandler()
+    public async Task PolicyChangesGoThroughTheTransitionHandler()
     {
         var policy = new TestPolicyProvider();
         var autoStart = new TestAutoStartManager();
@@ -201,12 +201,12 @@ public class SkipAndPolicyTests(InProcessServiceFixture server) : IClassFixture<
 /// <summary>The service with the update web API stand-in on 127.0.0.1:5851.</summary>
 public sealed class CleanupServiceFixture() : ServiceFixture(5851);
 
-/// <summary>SV10 against the running service: at start it cleans up what belongs to a product whose anchor file is gone.</summary>
+/// <summary>Cleanup against the running service: at start it cleans up what belongs to a product whose anchor file is gone.</summary>
 [Collection("Updater service")]
 public class CleanupTests(CleanupServiceFixture service) : IClassFixture<CleanupServiceFixture>
 {
     [Fact]
-    public void SV10_ARegistrationWhoseAnchorIsGoneIsCleanedUpWithItsDownloadAndPreferences()
+    public void ARegistrationWhoseAnchorIsGoneIsCleanedUpWithItsDownloadAndPreferences()
     {
         Directory.CreateDirectory(Path.Combine(service.PackagesDir, "Gone", "5.0.0.2"));
         File.WriteAllText(Path.Combine(service.PackagesDir, "Gone", "5.0.0.2", "Gone.msi"), "package");

@@ -6,7 +6,7 @@ namespace Welvidex.Tests.Service;
 public sealed class UpdateServiceFixture() : ServiceFixture(5520);
 
 /// <summary>
-/// SV4 (check) and SV5 (download) against the running service and the update web API stand-in.
+/// The update check and the download against the running service and the update web API stand-in.
 /// </summary>
 [Collection("Updater service")]
 public class UpdateJobsTests(UpdateServiceFixture service) : IClassFixture<UpdateServiceFixture>
@@ -35,7 +35,7 @@ public class UpdateJobsTests(UpdateServiceFixture service) : IClassFixture<Updat
         service.Query($"SELECT LastChecked FROM Products WHERE Name = '{product}'").Single()[0] is not DBNull;
 
     [Fact]
-    public void SV4_SV5_NewerPackageIsFoundDownloadedAndVerified()
+    public void NewerPackageIsFoundDownloadedAndVerified()
     {
         var package = Publish("Fresh", "2.0.0.5", 300_000);
 
@@ -48,7 +48,7 @@ public class UpdateJobsTests(UpdateServiceFixture service) : IClassFixture<Updat
     }
 
     [Fact]
-    public void SV4_TheStrategyKeepsAnotherMajorVersionAway()
+    public void TheStrategyKeepsAnotherMajorVersionAway()
     {
         Publish("NextMajor", "2.0.0.1", 1000);
 
@@ -59,7 +59,7 @@ public class UpdateJobsTests(UpdateServiceFixture service) : IClassFixture<Updat
     }
 
     [Fact]
-    public void SV4_AtStartOnlyProductsNotCheckedForADayAreChecked()
+    public void AtStartOnlyProductsNotCheckedForADayAreChecked()
     {
         Publish("Recent", "4.0.0.9", 1000);
         Publish("Stale", "4.0.0.9", 1000);

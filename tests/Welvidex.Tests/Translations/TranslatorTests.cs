@@ -17,7 +17,7 @@ public class TranslatorTests : IDisposable
     }
 
     [Fact]
-    public void TR1_TranslatesIntoTheUiCultureLanguageWithFallback()
+    public void TranslatesIntoTheUiCultureLanguageWithFallback()
     {
         var translator = new MultiLanguageEfTranslator(_db.Create, new CultureToLanguageMapper(_db.Create));
         CultureInfo saved = CultureInfo.CurrentCulture;
@@ -61,13 +61,13 @@ public class TranslatorTests : IDisposable
     [InlineData("de-DE", 9)] // not available
     [InlineData("xx", 9)]
     [InlineData("", 9)]
-    public void TR2_MapsCultureToLanguage(string culture, int expected)
+    public void MapsCultureToLanguage(string culture, int expected)
     {
         Assert.Equal((LanguageId)expected, new CultureToLanguageMapper(_db.Create).GetLanguageIdFromCulture(culture));
     }
 
     [Fact]
-    public void TR2_MissingDatabaseMapsEverythingToEnglish()
+    public void MissingDatabaseMapsEverythingToEnglish()
     {
         var mapper = new CultureToLanguageMapper(() => throw new InvalidOperationException("no database"));
         Assert.Equal(LanguageId.EnglishInternational, mapper.GetLanguageIdFromCulture("fr-FR"));

@@ -16,7 +16,7 @@ public class CliTests : IDisposable
     private ExitCode Run(params string[] args) => Program.Run(args, new WelvidexUpdaterApi(_service));
 
     [Fact]
-    public void CLI1_RegisterDrivesTheApi()
+    public void RegisterDrivesTheApi()
     {
         Assert.Equal(ExitCode.Success, Run("register", "--name", "Prod", "--version", "2.0.1.7", "--anchor", _anchor, "--strategy", "majorminor", "--component"));
 
@@ -28,7 +28,7 @@ public class CliTests : IDisposable
     }
 
     [Fact]
-    public void CLI2_UnregisterDrivesTheApi()
+    public void UnregisterDrivesTheApi()
     {
         Assert.Equal(ExitCode.Success, Run("unregister", "--name", "Prod", "--version", "2.0.1", "--force"));
 
@@ -38,7 +38,7 @@ public class CliTests : IDisposable
     }
 
     [Fact]
-    public void CLI3_ExitCodes()
+    public void ExitCodes()
     {
         Assert.Equal(ExitCode.Success, Run("help"));
         Assert.Equal(ExitCode.InvalidArguments, Run());

@@ -19,7 +19,7 @@ public class ClientApiTests : IDisposable
     public void Dispose() => File.Delete(_anchor);
 
     [Fact]
-    public async Task API1_RegisterSendsTheProductOverThePipe()
+    public async Task RegisterSendsTheProductOverThePipe()
     {
         var server = new FramedPipeServer();
         var serving = server.ServeOnceAsync("""{"success":true,"message":"registered"}""");
@@ -41,7 +41,7 @@ public class ClientApiTests : IDisposable
     }
 
     [Fact]
-    public void API1_RegisterRefusesBadArgumentsWithoutCallingTheService()
+    public void RegisterRefusesBadArgumentsWithoutCallingTheService()
     {
         var service = new RecordingServiceCommunication();
         var api = new WelvidexUpdaterApi(service);
@@ -55,7 +55,7 @@ public class ClientApiTests : IDisposable
     }
 
     [Fact]
-    public async Task API2_UnregisterSendsNameAndVersionAndReturnsTheServiceAnswer()
+    public async Task UnregisterSendsNameAndVersionAndReturnsTheServiceAnswer()
     {
         var server = new FramedPipeServer();
         var serving = server.ServeOnceAsync("""{"success":false,"error":"Invalid message length"}""");
@@ -70,7 +70,7 @@ public class ClientApiTests : IDisposable
     }
 
     [Fact]
-    public void API3_FindsTheServiceExecutableNextToOrAboveTheProduct()
+    public void FindsTheServiceExecutableNextToOrAboveTheProduct()
     {
         var product = Path.Combine("/opt", "vendor", "product", "bin", "Product.dll");
         string Resolve(params string[] existing) =>

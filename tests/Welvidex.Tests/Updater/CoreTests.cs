@@ -11,7 +11,7 @@ namespace Welvidex.Tests.Updater;
 public class CoreTests
 {
     [Fact]
-    public void CO1_VersionsParseCompareFormatAndComeFromAnAssembly()
+    public void VersionsParseCompareFormatAndComeFromAnAssembly()
     {
         var version = FullVersion.ParseFull("1.2.3.4");
         Assert.Equal(new FullVersion(1, 2, 3, 4), version);
@@ -49,7 +49,7 @@ public class CoreTests
     [InlineData(UpdateStrategy.MajorMinorPatch, "1.2.4.1", false)]
     [InlineData(UpdateStrategy.Latest, "7.0.0.1", true)]
     [InlineData(UpdateStrategy.Latest, "1.2.3.4", false)]
-    public void CO1_CompatibilityFollowsTheUpdateStrategy(UpdateStrategy strategy, string update, bool expected)
+    public void CompatibilityFollowsTheUpdateStrategy(UpdateStrategy strategy, string update, bool expected)
     {
         Assert.Equal(expected, VersionHelper.IsUpdateCompatible(new FullVersion(1, 2, 3, 4), FullVersion.ParseFull(update), strategy));
     }
@@ -73,20 +73,20 @@ public class CoreTests
     [InlineData("https://updates.example/p/%252e%252e/setup.msi", false)]
     [InlineData("https://updates.example/p/../setup.msi", false)]
     [InlineData("not a url", false)]
-    public void CO2_DownloadUrlValidation(string url, bool expected)
+    public void DownloadUrlValidation(string url, bool expected)
     {
         Assert.Equal(expected, DownloadUrlValidator.IsValidDownloadUrl(url));
     }
 
     [Fact]
-    public void CO2_DownloadUrlValidation_RefusesOverlongUrls()
+    public void DownloadUrlValidation_RefusesOverlongUrls()
     {
         Assert.False(DownloadUrlValidator.IsValidDownloadUrl("https://updates.example/" + new string('a', 2048) + ".msi", out var reason));
         Assert.Contains("2048", reason);
     }
 
     [Fact]
-    public void CO2_FileNameFromUrlOrContentDisposition()
+    public void FileNameFromUrlOrContentDisposition()
     {
         Assert.Equal("setup 2.msi", FileNameExtractor.ExtractFromUrl("https://updates.example/p/setup%202.msi"));
         Assert.Null(FileNameExtractor.ExtractFromUrl("https://updates.example/p/readme.txt"));
@@ -99,7 +99,7 @@ public class CoreTests
     }
 
     [Fact]
-    public async Task CO2_Sha256ChecksumOfADownloadedFile()
+    public async Task Sha256ChecksumOfADownloadedFile()
     {
         var file = Path.GetTempFileName();
         try

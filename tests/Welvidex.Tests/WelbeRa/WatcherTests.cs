@@ -38,7 +38,7 @@ public class WatcherTests
     private static bool SynchNeeded(Watcher watcher) => (bool)typeof(Watcher).GetField("synchNeeded", Members)!.GetValue(watcher)!;
 
     [Fact]
-    public void WR2_PipeMessagesTrackProcessesAndAskForSync()
+    public void PipeMessagesTrackProcessesAndAskForSync()
     {
         var watcher = NewWatcher();
 
@@ -52,7 +52,7 @@ public class WatcherTests
     }
 
     [Fact]
-    public void WR3_AnEndedTrackedProcessIsDroppedAndAsksForSync()
+    public void AnEndedTrackedProcessIsDroppedAndAsksForSync()
     {
         int endedId;
         using (var ended = Process.Start(new ProcessStartInfo("dotnet", "--version") { RedirectStandardOutput = true })!)
@@ -73,7 +73,7 @@ public class WatcherTests
     }
 
     [Fact]
-    public void NU3_TheNamedUserClientsMessagesAreTheOnesTheWatcherHandles()
+    public void TheNamedUserClientsMessagesAreTheOnesTheWatcherHandles()
     {
         var watcher = NewWatcher();
         var messages = new List<string>();
