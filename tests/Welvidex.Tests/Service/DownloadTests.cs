@@ -137,14 +137,14 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
         var current = new FullVersion(1, 0, 0, 1);
         var update = new UpdateInfo
         {
-            ProductName = "Pkg", Version = new FullVersion(1, 0, 0, 2), FileSize = server.Package.Length, PackageName = "Pkg.msi",
+            ProductName = "WrongSum", Version = new FullVersion(1, 0, 0, 2), FileSize = server.Package.Length, PackageName = "Pkg.msi",
             DownloadURL = server.PackageUrl, DownloadURLShaChecksum = new string('0', 64),
         };
 
         var result = await manager.DownloadUpdateAsync(update, current, UpdateStrategy.Major);
 
         Assert.False(result.Success);
-        Assert.Equal(DownloadState.Failed, (await states.GetDownloadStateAsync("Pkg", current))!.State);
+        Assert.Equal(DownloadState.Failed, (await states.GetDownloadStateAsync("WrongSum", current))!.State);
         Assert.Empty(Directory.GetFiles(Path.Combine(server.Root, "downloads")));
     }
 
