@@ -32,7 +32,7 @@ Partial Public Class ProductActivation
 
 
         ' Install license
-        If blnUnlockCode And sReCancel <> "" Or ScreenMode = 8 Then
+        If blnUnlockCode And sReCancel <> "" Or ScreenMode = Mode.ManualActivation Then
             ' And binds tighter than Or. This branch runs when blnUnlockCode is set and an unlock
             ' code was typed, or whenever ScreenMode is 8, even with the flag cleared and an empty
             ' code.
@@ -56,13 +56,13 @@ Partial Public Class ProductActivation
             End Try
 
             If lRetCode <> 0 Then
-                ScreenMode = 3
+                ScreenMode = Mode.UnsuccessfulActivation
                 ScreenSetup()
                 Exit Sub
             End If
 
             ' Success reaches ScreenSetup at the end of this method.
-            ScreenMode = 2
+            ScreenMode = Mode.SuccessfulActivation
 
             ' Activation Code required
         Else
@@ -104,14 +104,14 @@ Partial Public Class ProductActivation
                     ' Existing user ?
                     dResult = MessageBox.Show(My.Settings.Text_Registration_option, My.Settings.Application_Name, MessageBoxButtons.YesNo)
                     If dResult = DialogResult.Yes Then
-                        ScreenMode = 10
+                        ScreenMode = Mode.CheckRegistration
                         ScreenSetup()
                         Exit Sub
                     End If
 
                 Case "FORCED"
                     ' New user screen
-                    ScreenMode = 4
+                    ScreenMode = Mode.RegisterApplication
                     ScreenSetup()
                     Exit Sub
             End Select
@@ -155,11 +155,11 @@ Partial Public Class ProductActivation
             Select Case ScreenMode
                 ' Only mode 1 moves on here. In any other mode the screen mode is kept, but the
                 ' license file is still written.
-                Case 1
+                Case Mode.ActivateApplication
                     If My.Settings.Application_Force_Registration = "After" Then
-                        ScreenMode = 10
+                        ScreenMode = Mode.CheckRegistration
                     Else
-                        ScreenMode = 2
+                        ScreenMode = Mode.SuccessfulActivation
                     End If
 
             End Select
@@ -181,48 +181,48 @@ Partial Public Class ProductActivation
         blnUnlockCode = False
 
         Select Case ScreenMode
-            Case 1 ' Activate Product
+            Case Mode.ActivateApplication ' Activate Product
                 ' A ScreenPurpose other than "Install" or "Trial" keeps the current mode, but the
                 ' screen is still rebuilt.
                 Select Case ScreenPurpose
                     Case "Install"
-                        ScreenMode = 0
+                        ScreenMode = Mode.ActivationRequired
                     Case "Trial"
-                        ScreenMode = 6
+                        ScreenMode = Mode.TrialApplication
                 End Select
                 ScreenSetup()
 
-            Case 5 ' Already Activated Product
+            Case Mode.TryApplication ' Already Activated Product
                 Select Case ScreenPurpose
                     Case "Install"
-                        ScreenMode = 0
+                        ScreenMode = Mode.ActivationRequired
                     Case "Trial"
-                        ScreenMode = 6
+                        ScreenMode = Mode.TrialApplication
                 End Select
                 ScreenSetup()
 
-            Case 8, 9, 12 ' Activate Unlock
-                ScreenMode = 7
+            Case Mode.ManualActivation, Mode.ManualDeactivation, Mode.ExportCertificate ' Activate Unlock
+                ScreenMode = Mode.DeactivateApplication
                 ScreenSetup()
-            Case 7
-                ScreenMode = 6
+            Case Mode.DeactivateApplication
+                ScreenMode = Mode.TrialApplication
                 ScreenSetup()
-            Case 4 ' Register New User
-                ScreenMode = 1
+            Case Mode.RegisterApplication ' Register New User
+                ScreenMode = Mode.ActivateApplication
 
                 ScreenSetup()
 
-            Case 10 ' Register Existing user
-                ScreenMode = 1
+            Case Mode.CheckRegistration ' Register Existing user
+                ScreenMode = Mode.ActivateApplication
                 ScreenSetup()
 
-            Case 11 ' Register New User
+            Case Mode.ImportCertificate ' Register New User
                 ' Mode 11 returns to the deactivate screen (7) when reached through the deactivate
                 ' or import path, otherwise to activation (1).
                 If blnDeactivateImportLicense = True Then
-                    ScreenMode = 7
+                    ScreenMode = Mode.DeactivateApplication
                 Else
-                    ScreenMode = 1
+                    ScreenMode = Mode.ActivateApplication
                 End If
                 ScreenSetup()
         End Select
@@ -231,36 +231,36 @@ Partial Public Class ProductActivation
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         ' Modes not listed, such as 6, make Cancel do nothing.
         Select Case ScreenMode
-            Case 0 ' Activate or Try
+            Case Mode.ActivationRequired ' Activate or Try
                 ' Shutdown
                 CloseDown()
-            Case 1 ' Activate Product
+            Case Mode.ActivateApplication ' Activate Product
                 ' Shutdown
                 CloseDown()
-            Case 2, 3 ' Successful or Unsuccessful Intall
+            Case Mode.SuccessfulActivation, Mode.UnsuccessfulActivation ' Successful or Unsuccessful Intall
                 ' Shutdown
                 CloseDown()
-            Case 10
+            Case Mode.CheckRegistration
                 CloseDown()
-            Case 4 ' Register New User
+            Case Mode.RegisterApplication ' Register New User
                 ' Shutdown
                 CloseDown()
-            Case 5 ' Already Activated Product
+            Case Mode.TryApplication ' Already Activated Product
                 ' Shutdown
                 CloseDown()
-            Case 7 ' Deactivate/AboutCP
+            Case Mode.DeactivateApplication ' Deactivate/AboutCP
                 ' Shutdown
                 CloseDown()
-            Case 8 ' Activate Unlock
+            Case Mode.ManualActivation ' Activate Unlock
                 ' Shutdown
                 CloseDown()
-            Case 9 ' Activate Unlock
+            Case Mode.ManualDeactivation ' Activate Unlock
                 ' Shutdown
                 CloseDown()
-            Case 11 ' Register Existing User
+            Case Mode.ImportCertificate ' Register Existing User
                 ' Shutdown
                 CloseDown()
-            Case 12 ' Successful Deactivation
+            Case Mode.ExportCertificate ' Successful Deactivation
                 ' Shutdown
                 CloseDown()
         End Select
@@ -271,9 +271,9 @@ Partial Public Class ProductActivation
         Dim iLoop As Integer
         Dim bFormLoaded As Boolean
         Select Case ScreenMode
-            Case 0
+            Case Mode.ActivationRequired
                 If optActivate.Checked Then
-                    ScreenMode = 1
+                    ScreenMode = Mode.ActivateApplication
                     ScreenSetup()
                 ElseIf optTry.Checked Then
                     Try
@@ -284,7 +284,7 @@ Partial Public Class ProductActivation
                     End Try
                     CloseDown()
 
-                    ScreenMode = 5
+                    ScreenMode = Mode.TryApplication
                     ScreenSetup()
                 ElseIf optBuy.Checked Then
                     Try
@@ -295,9 +295,9 @@ Partial Public Class ProductActivation
                     CloseDown()
                 End If
 
-            Case 6
+            Case Mode.TrialApplication
                 If optTrialActivate.Checked Then
-                    ScreenMode = 1
+                    ScreenMode = Mode.ActivateApplication
                     ScreenSetup()
                 ElseIf optTrialTry.Checked Then
                     Try
@@ -308,7 +308,7 @@ Partial Public Class ProductActivation
                     End Try
                     CloseDown()
 
-                    ScreenMode = 5
+                    ScreenMode = Mode.TryApplication
                     ScreenSetup()
                 ElseIf optTrialBuy.Checked Then
                     Try
@@ -318,32 +318,32 @@ Partial Public Class ProductActivation
                     End Try
                     CloseDown()
                 ElseIf optTrialDeactivate.Checked Then
-                    ScreenMode = 7
+                    ScreenMode = Mode.DeactivateApplication
                     ScreenSetup()
                     btnBack.Visible = True
                 End If
 
 
-            Case 4
+            Case Mode.RegisterApplication
 
                 ' A ticked existing-user box skips the new-user registration and opens the
                 ' existing-user form (mode 10).
                 If ExistingUser() Then
-                    ScreenMode = 10                       'RegistrationForm
+                    ScreenMode = Mode.CheckRegistration                       'RegistrationForm
                     ScreenSetup()
 
                 Else
                     ' Registration Process
 
                     If Registration_Process(bFormLoaded) Then 'registration successful -> screenmode = 2
-                        ScreenMode = 2
+                        ScreenMode = Mode.SuccessfulActivation
                         tblPanel1.Visible = False
                         ScreenSetup()
                     Else
                         ' If bFormLoaded is True after a failed registration, mode and screen are
                         ' left as they are.
                         If bFormLoaded = False Then ' registration unsuccessful -> screenmode = 3
-                            ScreenMode = 3
+                            ScreenMode = Mode.UnsuccessfulActivation
                             ScreenSetup()
                         End If
                         Exit Sub
@@ -351,7 +351,7 @@ Partial Public Class ProductActivation
 
                 End If
 
-            Case 7
+            Case Mode.DeactivateApplication
 
                 If optDeactivateNo.Checked = True Then
                     ' Show Application

@@ -243,7 +243,7 @@ Partial Public Class ProductActivation
         Dim ErrorMessage As String = ""
 
         Select Case ScreenMode
-            Case 0
+            Case Mode.ActivationRequired
                 lblScreenTitle.Text = My.Settings.Text_Title_ActivationRequired
                 pnlCurrent = pnlActivationRequired
                 btnHelp.Visible = True
@@ -251,7 +251,7 @@ Partial Public Class ProductActivation
                 btnCancel.Visible = True
                 If My.Settings.CA_Show_Buy = False Then optBuy.Visible = False
                 If My.Settings.CA_Show_Try = False Then optTry.Visible = False
-            Case 1
+            Case Mode.ActivateApplication
                 ' The license file is read only on the first visit, so text the user typed
                 ' survives going Back and returning.
                 If Not blnReadLicense Then
@@ -285,7 +285,7 @@ Partial Public Class ProductActivation
                 btnHelp.Visible = True
                 btnBack.Visible = True
                 btnCancel.Visible = True
-            Case 2
+            Case Mode.SuccessfulActivation
                 ' Manual Activation
                 lblScreenTitle.Text = My.Settings.Text_Title_SuccessfulActivation
                 pnlCurrent = pnlSuccessfulActivation
@@ -296,7 +296,7 @@ Partial Public Class ProductActivation
                 btnCancel.Focus()
                 PicActFailure.Visible = False
                 PicActSuccess.Visible = True
-            Case 3
+            Case Mode.UnsuccessfulActivation
                 lblScreenTitle.Text = My.Settings.Text_Title_UnSuccessfulActivation
                 pnlCurrent = pnlSuccessfulActivation
                 tblPanel1.Visible = False 'hide panel top
@@ -306,7 +306,7 @@ Partial Public Class ProductActivation
                 btnCancel.Focus()
                 PicActFailure.Visible = True
                 PicActSuccess.Visible = False
-            Case 10
+            Case Mode.CheckRegistration
                 lblScreenTitle.Text = My.Settings.Text_Title_RegisterApplication
                 pnlCurrent = pnlSuccessfulActivation
                 tblPanel1.Visible = False 'hide panel top
@@ -316,7 +316,7 @@ Partial Public Class ProductActivation
                 PicActFailure.Visible = False
                 PicActSuccess.Visible = False
                 grpAlreadyRegistered.Visible = True
-            Case 4
+            Case Mode.RegisterApplication
                 lblScreenTitle.Text = My.Settings.Text_Title_RegisterApplication
 
                 pnlCurrent = pnlSuccessfulActivation
@@ -340,7 +340,7 @@ Partial Public Class ProductActivation
 
                 End If
 
-            Case 5
+            Case Mode.TryApplication
                 ' Trial from evaluation
 
                 lblScreenTitle.Text = My.Settings.Text_Title_TryApplication & " " & My.Settings.Application_Name
@@ -353,7 +353,7 @@ Partial Public Class ProductActivation
                 btnStartTrial.Enabled = False
 
 
-            Case 6
+            Case Mode.TrialApplication
                 'hide try application screen to activate screen "activate the application screen"
                 lblScreenTitle.Text = My.Settings.Text_Title_ActivateApplication
                 pnlCurrent = pnlTrialApplication
@@ -362,7 +362,7 @@ Partial Public Class ProductActivation
                 If My.Settings.CA_Show_Buy = False Then optTrialBuy.Visible = False
                 If My.Settings.CA_Show_Try = False Then optTrialTry.Visible = False
                 optTrialDeactivate.Visible = False
-            Case 7
+            Case Mode.DeactivateApplication
                 Dim oldLicense As String = ""
                 ' Unlike mode 1, the license file is read again on every visit here.
                 If oProductActivation.ReadLicenseFile(oldLicense) Then
@@ -377,7 +377,7 @@ Partial Public Class ProductActivation
                 btnContinue.Visible = True
                 btnCancel.Text = My.Settings.Text_PanelBottom_Exit
                 btnCancel.Visible = True
-            Case 8
+            Case Mode.ManualActivation
                 'activatation process.
                 'get activation number
                 Dim oldLicense As String = ""
@@ -415,7 +415,7 @@ Partial Public Class ProductActivation
                 pnlCurrent = pnlActivateApplication
                 btnHelp.Visible = True
                 btnBack.Visible = True
-            Case 9
+            Case Mode.ManualDeactivation
                 ' Manual Deactivation
                 lblScreenTitle.Text = My.Settings.Text_PanelMain_ManualDeactivation_Remove
                 pnlCurrent = pnlManualDeactivation
@@ -423,7 +423,7 @@ Partial Public Class ProductActivation
                 btnBack.Visible = True
                 btnCancel.Text = My.Settings.Text_PanelBottom_Exit
                 btnCancel.Visible = True
-            Case 11
+            Case Mode.ImportCertificate
                 ' Import Certificate
                 lblScreenTitle.Text = My.Settings.Text_Title_ImportCertificate
                 ' The license number comes from the deactivation field when deactivating,
@@ -455,7 +455,7 @@ Partial Public Class ProductActivation
                 btnCancel.Visible = True
                 PicActFailure.Visible = False
                 PicActSuccess.Visible = False
-            Case 12
+            Case Mode.ExportCertificate
                 ' Export Certificate
                 txtExportLN.Text = txtDeactivateLN.Text.Trim()
                 lblScreenTitle.Text = My.Settings.Text_Title_ExportCertificate

@@ -98,14 +98,14 @@ Partial Public Class ProductActivation
         optTrialDeactivate.Visible = True
         If My.Settings.Deactivate_Ask = True Then
         End If
-        ScreenMode = 7
+        ScreenMode = Mode.DeactivateApplication
         blnLicenseDeactivate = True
         ScreenPurpose = "Activated"
       Else
         If oProductActivation.LicenseStatus = "None" OrElse _
            oProductActivation.LicenseStatus = "Deactivated" OrElse _
            oProductActivation.LicenseStatus = "Indeterminate" Then
-          ScreenMode = 0
+          ScreenMode = Mode.ActivationRequired
           ScreenPurpose = "Install"
           optActivate.Text = My.Settings.Text_PanelMain_ActivationRequired_Activate
           ' In control text "&&" shows as a single ampersand, because a lone "&" would mark a
@@ -116,7 +116,7 @@ Partial Public Class ProductActivation
           If oProductActivation.LicenseStatus = "Evaluation-Ok" OrElse _
             oProductActivation.LicenseStatus = "Evaluation-Expired" OrElse _
             oProductActivation.LicenseStatus = "Lease-Expired" Then
-            ScreenMode = 6
+            ScreenMode = Mode.TrialApplication
             ScreenPurpose = "Trial"
             optTrialDeactivate.Enabled = False
             optTrialDeactivate.Visible = False
