@@ -206,20 +206,20 @@ Partial Public Class ProductActivation
         End If
       End If
 
-      Dim ss1 As String = ""
-      Dim ss2 As Integer = 0
-      Dim ss3 As String = ""
-      Dim ss4 As String = ""
+      Dim sServer As String = ""
+      Dim iPort As Integer = 0
+      Dim sUsername As String = ""
+      Dim sPassword As String = ""
 
-      oProductActivation.ReadProxyFile(ss1, ss2, ss3, ss4)
+      oProductActivation.ReadProxyFile(sServer, iPort, sUsername, sPassword)
       ' Proxy values are applied only when the first value is non-empty. Credentials are applied
       ' only when a username is present.
-      If ss1 <> "" Then
-        oProductActivation.ProxyPort = ss1
-        oProductActivation.PortNumber = ss2
-        If ss3 <> "" Then
-          oProductActivation.ProxyUsername = ss3
-          oProductActivation.ProxyPassword = ss4
+      If sServer <> "" Then
+        oProductActivation.ProxyPort = sServer
+        oProductActivation.PortNumber = iPort
+        If sUsername <> "" Then
+          oProductActivation.ProxyUsername = sUsername
+          oProductActivation.ProxyPassword = sPassword
         End If
       End If
 
