@@ -8,8 +8,8 @@ Partial Public Class ProductActivation
     Friend oProductActivation As New License.ProductLicense()
 
     ' Width and height of grpLeft, from which ScreenConfigure and ScreenSetup place the panels.
-    Private sx1 As Integer
-    Private sy1 As Integer
+    Private grpLeftWidth As Integer
+    Private grpLeftHeight As Integer
     Private workGetActivationMethod As Integer
     Private blnReadLicense As Boolean
     Private blnLicenseDeactivate As Boolean

@@ -149,19 +149,19 @@ Partial Public Class ProductActivation
         End With
         ' Read after AutoSize is set, so these hold the group's actual size. The top and bottom
         ' groups and every panel are placed from them.
-        sx1 = grpLeft.Size.Width
-        sy1 = grpLeft.Size.Height
+        grpLeftWidth = grpLeft.Size.Width
+        grpLeftHeight = grpLeft.Size.Height
 
         With grpTop
-            .Location = New Point(sx1 + 4, 1)
+            .Location = New Point(grpLeftWidth + 4, 1)
             .Size = New Size(482, 42)
             .AutoSize = True
         End With
 
         With grpBottom
             ' The bottom edge lines up with grpLeft's, using grpBottom's height before the resize
-            ' that follows. With height 48 and sy1 412, y = 364.
-            .Location = New Point(sx1 + 4, sy1 - grpBottom.Size.Height)
+            ' that follows. With height 48 and grpLeftHeight 412, y = 364.
+            .Location = New Point(grpLeftWidth + 4, grpLeftHeight - grpBottom.Size.Height)
             .Size = New Size(482, 48)
             .AutoSize = True
         End With
@@ -472,7 +472,7 @@ Partial Public Class ProductActivation
         With pnlCurrent
             ' set location of screen current
             .Visible = True
-            .Location = New Point(sx1 + 4, 43)
+            .Location = New Point(grpLeftWidth + 4, 43)
             .Size = New System.Drawing.Size(482, 316)
             .AutoSize = True
         End With
