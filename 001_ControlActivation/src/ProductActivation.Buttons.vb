@@ -269,7 +269,7 @@ Partial Public Class ProductActivation
     Private Sub btnContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnContinue.Click
 
         Dim iLoop As Integer
-        Dim bFormLoaded As Boolean
+        Dim bRegErrFlag As Boolean
         Select Case ScreenMode
             Case Mode.ActivationRequired
                 If optActivate.Checked Then
@@ -335,14 +335,14 @@ Partial Public Class ProductActivation
                 Else
                     ' Registration Process
 
-                    If Registration_Process(bFormLoaded) Then 'registration successful -> screenmode = 2
+                    If Registration_Process(bRegErrFlag) Then 'registration successful -> screenmode = 2
                         ScreenMode = Mode.SuccessfulActivation
                         tblPanel1.Visible = False
                         ScreenSetup()
                     Else
-                        ' If bFormLoaded is True after a failed registration, mode and screen are
+                        ' If bRegErrFlag is True after a failed registration, mode and screen are
                         ' left as they are.
-                        If bFormLoaded = False Then ' registration unsuccessful -> screenmode = 3
+                        If bRegErrFlag = False Then ' registration unsuccessful -> screenmode = 3
                             ScreenMode = Mode.UnsuccessfulActivation
                             ScreenSetup()
                         End If
