@@ -560,19 +560,19 @@ Partial Public Class ProductActivation
 
         ' Add existing user checkbox
 
-        Dim chkUser As Control = New CheckBox()
+        Dim ctlInput As Control = New CheckBox()
         Dim lbl As Control = New Label()
-        chkUser.Name = "checkboxExistingUser"
-        CType(chkUser, System.Windows.Forms.CheckBox).Text = "Existing user?"
+        ctlInput.Name = "checkboxExistingUser"
+        CType(ctlInput, System.Windows.Forms.CheckBox).Text = "Existing user?"
         ' The empty label fills the left cell so the checkbox lands in the input column.
         lbl.Text = ""
         lbl.Margin = New Padding(5, 6, 0, 0)
-        chkUser.Margin = New Padding(10, 0, 100, 0)
-        chkUser.Anchor = AnchorStyles.Right Or AnchorStyles.Left
+        ctlInput.Margin = New Padding(10, 0, 100, 0)
+        ctlInput.Anchor = AnchorStyles.Right Or AnchorStyles.Left
         ' Ticking the box disables every other field except the header.
-        AddHandler DirectCast(chkUser, System.Windows.Forms.CheckBox).CheckedChanged, AddressOf ExistingUserChecked
+        AddHandler DirectCast(ctlInput, System.Windows.Forms.CheckBox).CheckedChanged, AddressOf ExistingUserChecked
         tblPanel1.Controls.Add(lbl)
-        tblPanel1.Controls.Add(chkUser)
+        tblPanel1.Controls.Add(ctlInput)
 
 
         For Each dr In ds.Tables(0).Rows
@@ -593,25 +593,25 @@ Partial Public Class ProductActivation
             ' visibility lines below then apply to the previously added pair.
             Select Case dr("FieldType").ToString
                 Case "1" ' Text Box
-                    chkUser = New TextBox()
+                    ctlInput = New TextBox()
                     lbl = New Label()
                     ' CInt throws if maxlength is DBNull or not numeric, which aborts building the
                     ' rest of the form.
-                    CType(chkUser, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
+                    CType(ctlInput, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
                     ' Tag holds "Displayname|Manditory|Fieldname". A '|' inside any of these
                     ' values would shift the parts for anything that splits the tag.
-                    CType(chkUser, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    CType(ctlInput, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
                     lbl.Margin = New Padding(5, 6, 0, 0)
-                    chkUser.Margin = New Padding(10, 0, 100, 0)
-                    chkUser.Anchor = AnchorStyles.Right Or AnchorStyles.Left
+                    ctlInput.Margin = New Padding(10, 0, 100, 0)
+                    ctlInput.Anchor = AnchorStyles.Right Or AnchorStyles.Left
                     tblPanel1.Controls.Add(lbl)
-                    tblPanel1.Controls.Add(chkUser)
+                    tblPanel1.Controls.Add(ctlInput)
 
                 Case "2" ' Dropdown list
-                    chkUser = New ComboBox()
+                    ctlInput = New ComboBox()
                     lbl = New Label()
-                    CType(chkUser, System.Windows.Forms.ComboBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    CType(ctlInput, System.Windows.Forms.ComboBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
 
                     Dim sXML As String
@@ -629,56 +629,56 @@ Partial Public Class ProductActivation
 
                     Reader1 = LoadXMLReader(oProductActivation.Decrypt(sXML))
 
-                    LoadComboBox(Reader1, chkUser)
-                    CType(chkUser, System.Windows.Forms.ComboBox).DropDownStyle = ComboBoxStyle.DropDownList
+                    LoadComboBox(Reader1, ctlInput)
+                    CType(ctlInput, System.Windows.Forms.ComboBox).DropDownStyle = ComboBoxStyle.DropDownList
                     ' Setting SelectedIndex to 0 requires the service to return at least one
                     ' option, or it throws ArgumentOutOfRangeException.
-                    CType(chkUser, System.Windows.Forms.ComboBox).SelectedIndex = 0
+                    CType(ctlInput, System.Windows.Forms.ComboBox).SelectedIndex = 0
                     lbl.Margin = New Padding(5, 6, 0, 0)
-                    chkUser.Margin = New Padding(10, 0, 100, 0)
-                    chkUser.Anchor = AnchorStyles.Right Or AnchorStyles.Left
+                    ctlInput.Margin = New Padding(10, 0, 100, 0)
+                    ctlInput.Anchor = AnchorStyles.Right Or AnchorStyles.Left
                     tblPanel1.Controls.Add(lbl)
-                    tblPanel1.Controls.Add(chkUser)
+                    tblPanel1.Controls.Add(ctlInput)
 
                 Case "3" ' Numeric
-                    chkUser = New TextBox()
+                    ctlInput = New TextBox()
                     lbl = New Label()
-                    CType(chkUser, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
-                    CType(chkUser, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    CType(ctlInput, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
+                    CType(ctlInput, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
                     lbl.Margin = New Padding(5, 6, 0, 0)
-                    chkUser.Margin = New Padding(10, 0, 100, 0)
+                    ctlInput.Margin = New Padding(10, 0, 100, 0)
                     tblPanel1.Controls.Add(lbl)
-                    tblPanel1.Controls.Add(chkUser)
+                    tblPanel1.Controls.Add(ctlInput)
 
                 Case "4" ' Password
-                    chkUser = New TextBox()
+                    ctlInput = New TextBox()
                     lbl = New Label()
-                    CType(chkUser, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
+                    CType(ctlInput, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
                     ' Masks typed characters on screen only. Text still holds the plain value.
-                    CType(chkUser, System.Windows.Forms.TextBox).PasswordChar = "*"
-                    CType(chkUser, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    CType(ctlInput, System.Windows.Forms.TextBox).PasswordChar = "*"
+                    CType(ctlInput, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
                     lbl.Margin = New Padding(5, 6, 0, 0)
-                    chkUser.Margin = New Padding(10, 0, 100, 0)
+                    ctlInput.Margin = New Padding(10, 0, 100, 0)
                     tblPanel1.Controls.Add(lbl)
-                    tblPanel1.Controls.Add(chkUser)
+                    tblPanel1.Controls.Add(ctlInput)
 
                 Case "5" ' Check Box
-                    chkUser = New CheckBox()
+                    ctlInput = New CheckBox()
                     lbl = New Label()
-                    CType(chkUser, System.Windows.Forms.CheckBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
-                    CType(chkUser, System.Windows.Forms.CheckBox).Text = dr("Displayname").ToString
+                    CType(ctlInput, System.Windows.Forms.CheckBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    CType(ctlInput, System.Windows.Forms.CheckBox).Text = dr("Displayname").ToString
                     lbl.Text = ""
                     lbl.Margin = New Padding(5, 6, 0, 0)
-                    chkUser.Margin = New Padding(10, 0, 100, 0)
-                    chkUser.Anchor = AnchorStyles.Right Or AnchorStyles.Left
+                    ctlInput.Margin = New Padding(10, 0, 100, 0)
+                    ctlInput.Anchor = AnchorStyles.Right Or AnchorStyles.Left
                     tblPanel1.Controls.Add(lbl)
-                    tblPanel1.Controls.Add(chkUser)
+                    tblPanel1.Controls.Add(ctlInput)
             End Select
 
             lbl.Visible = bVisible
-            chkUser.Visible = bVisible
+            ctlInput.Visible = bVisible
 
         Next
         Timer1.Enabled = False
