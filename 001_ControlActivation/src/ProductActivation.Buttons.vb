@@ -563,7 +563,7 @@ Partial Public Class ProductActivation
         Dim ctlInput As Control = New CheckBox()
         Dim lbl As Control = New Label()
         ctlInput.Name = "checkboxExistingUser"
-        CType(ctlInput, System.Windows.Forms.CheckBox).Text = "Existing user?"
+        ctlInput.Text = "Existing user?"
         ' The empty label fills the left cell so the checkbox lands in the input column.
         lbl.Text = ""
         lbl.Margin = New Padding(5, 6, 0, 0)
@@ -600,7 +600,7 @@ Partial Public Class ProductActivation
                     CType(ctlInput, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
                     ' Tag holds "Displayname|Manditory|Fieldname". A '|' inside any of these
                     ' values would shift the parts for anything that splits the tag.
-                    CType(ctlInput, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    ctlInput.Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
                     lbl.Margin = New Padding(5, 6, 0, 0)
                     ctlInput.Margin = New Padding(10, 0, 100, 0)
@@ -611,7 +611,7 @@ Partial Public Class ProductActivation
                 Case "2" ' Dropdown list
                     ctlInput = New ComboBox()
                     lbl = New Label()
-                    CType(ctlInput, System.Windows.Forms.ComboBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    ctlInput.Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
 
                     Dim sXML As String
@@ -644,7 +644,7 @@ Partial Public Class ProductActivation
                     ctlInput = New TextBox()
                     lbl = New Label()
                     CType(ctlInput, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
-                    CType(ctlInput, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    ctlInput.Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
                     lbl.Margin = New Padding(5, 6, 0, 0)
                     ctlInput.Margin = New Padding(10, 0, 100, 0)
@@ -657,7 +657,7 @@ Partial Public Class ProductActivation
                     CType(ctlInput, System.Windows.Forms.TextBox).MaxLength = CInt(dr("maxlength"))
                     ' Masks typed characters on screen only. Text still holds the plain value.
                     CType(ctlInput, System.Windows.Forms.TextBox).PasswordChar = "*"
-                    CType(ctlInput, System.Windows.Forms.TextBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    ctlInput.Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
                     lbl.Text = dr("Displayname").ToString
                     lbl.Margin = New Padding(5, 6, 0, 0)
                     ctlInput.Margin = New Padding(10, 0, 100, 0)
@@ -667,8 +667,8 @@ Partial Public Class ProductActivation
                 Case "5" ' Check Box
                     ctlInput = New CheckBox()
                     lbl = New Label()
-                    CType(ctlInput, System.Windows.Forms.CheckBox).Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
-                    CType(ctlInput, System.Windows.Forms.CheckBox).Text = dr("Displayname").ToString
+                    ctlInput.Tag = dr("Displayname").ToString & "|" & dr("Manditory").ToString & "|" & dr("Fieldname").ToString
+                    ctlInput.Text = dr("Displayname").ToString
                     lbl.Text = ""
                     lbl.Margin = New Padding(5, 6, 0, 0)
                     ctlInput.Margin = New Padding(10, 0, 100, 0)

@@ -122,7 +122,7 @@ Partial Public Class ProductActivation
         Next
 
         If Not IsNothing(strPasswordCtrl) And Not IsNothing(strConfirmPasswordCtrl) Then
-            If CStr(strPasswordCtrl.Text) <> CStr(strConfirmPasswordCtrl.Text) Then
+            If strPasswordCtrl.Text <> strConfirmPasswordCtrl.Text Then
                 'Dim the password text box
                 ErrorProvider1.SetError(strPasswordCtrl, My.Settings.CA_Registration_Password_Mismatch)
                 'Dim the "confirm password" text box
