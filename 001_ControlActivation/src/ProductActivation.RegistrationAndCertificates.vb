@@ -215,11 +215,11 @@ Partial Public Class ProductActivation
         ds.DataSetName = "DRegDefault"
         ds.Tables(0).WriteXml(pXMLData, XmlWriteMode.WriteSchema)
 
-        Dim sRemovelDelimeter As String
+        Dim sLicenseNumber As String
 
         ' The license code must be placed in a computer independent manner. 
         ' Therefore this key should always be the same. Use removedelimiters to make it computer-independent
-        sRemovelDelimeter = oProductActivation.RemoveDelimiters(txtLicense.Text)
+        sLicenseNumber = oProductActivation.RemoveDelimiters(txtLicense.Text)
 
 
         ' Get the Installation ID and Computer ID
@@ -268,7 +268,7 @@ Partial Public Class ProductActivation
         End If
 
         ' Compute Installation Key ID and initialized
-        sInstallationID = buf + sRemovelDelimeter + sGetComputerID
+        sInstallationID = buf + sLicenseNumber + sGetComputerID
 
         Dim sCrptedReg As String
         Dim sCrptedOrgReg As String
