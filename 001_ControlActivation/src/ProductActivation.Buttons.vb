@@ -475,11 +475,9 @@ Partial Public Class ProductActivation
 
     Private Sub btnHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnHelp.Click
         Try
-            Dim S As String
-            S = Application.StartupPath.ToString
             ' The help file is looked up in the application's startup folder and opened at topic
             ' ID "1". Any failure shows the not-found message.
-            Help.ShowHelp(Me, S & "/" & My.Settings.CA_Help_Filename, HelpNavigator.TopicId, "1")
+            Help.ShowHelp(Me, Application.StartupPath & "/" & My.Settings.CA_Help_Filename, HelpNavigator.TopicId, "1")
 
         Catch oErr As Exception
             MessageBox.Show("Help file not found: " & My.Settings.CA_Help_Filename, My.Settings.CA_Information)
@@ -515,8 +513,7 @@ Partial Public Class ProductActivation
             PanelProgress.Visible = False
             ' Any service failure is replaced by an ApplicationException carrying the CODE_30
             ' message. The original exception is not passed on.
-            Dim oAppEx As New System.ApplicationException(My.Settings.CA_CPROT_ERROR_RETURN_CODE_30)
-            Throw oAppEx
+            Throw New System.ApplicationException(My.Settings.CA_CPROT_ERROR_RETURN_CODE_30)
         End Try
 
         Dim Reader As New StringReader(oProductActivation.Decrypt(sDefinition))
@@ -623,8 +620,7 @@ Partial Public Class ProductActivation
                     Catch ex As Exception
                         Timer1.Enabled = False
                         PanelProgress.Visible = False
-                        Dim oAppEx As New System.ApplicationException(My.Settings.CA_CPROT_ERROR_RETURN_CODE_30)
-                        Throw oAppEx
+                        Throw New System.ApplicationException(My.Settings.CA_CPROT_ERROR_RETURN_CODE_30)
                     End Try
 
                     Reader1 = LoadXMLReader(oProductActivation.Decrypt(sXML))

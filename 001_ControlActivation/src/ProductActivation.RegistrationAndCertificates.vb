@@ -243,8 +243,7 @@ Partial Public Class ProductActivation
         End Try
 
         If sInstallationID <> "" Then
-            Dim userException As New ApplicationException(sInstallationID)
-            Throw userException
+            Throw New ApplicationException(sInstallationID)
         End If
 
         sGetComputerID = ""
@@ -263,8 +262,7 @@ Partial Public Class ProductActivation
         End Try
 
         If sInstallationID <> "" Then
-            Dim userException As New ApplicationException(sInstallationID)
-            Throw userException
+            Throw New ApplicationException(sInstallationID)
         End If
 
         ' Compute Installation Key ID and initialized
@@ -463,8 +461,7 @@ Partial Public Class ProductActivation
 
                 ' The license is already removed when this throws.
                 If sError <> "" Then
-                    Dim userException As New ApplicationException(sError)
-                    Throw userException
+                    Throw New ApplicationException(sError)
                 Else
                     txtInstallationID2.Text = oProductActivation.ReformatString(sInstallationID, 4, "-"c)
                 End If

@@ -8,8 +8,6 @@ Partial Public Class ProductActivation
     Inherits System.Windows.Forms.Form
 
     Private Sub VersionConfigure()
-        Dim oException As ApplicationException
-
         Dim returnResult As Integer = oProductActivation.nReturnVersion()
 
         ' The version is compared as one number with the dots dropped, so "5.9.3" becomes 593.
@@ -18,8 +16,7 @@ Partial Public Class ProductActivation
         If CDec(oProductActivation.Version.Replace(".", "")) >= 593 Then
             returnResult = oProductActivation.nGetHostName()
             If returnResult <> 0 Then
-                oException = New ApplicationException(My.Settings.CA_CPROT_ERROR_RETURN_CODE_30)
-                Throw oException
+                Throw New ApplicationException(My.Settings.CA_CPROT_ERROR_RETURN_CODE_30)
             End If
         End If
 
