@@ -594,10 +594,10 @@ Partial Public Class ProductActivation
                     PanelProgress.Visible = False
                     Timer1.Enabled = True
                     Application.DoEvents()
-                    Dim ig1 As Integer
+                    Dim iLoop As Integer
                     ' These hundred DoEvents passes let the form repaint and the timer start
                     ' before nInternetActivate blocks the UI thread.
-                    For ig1 = 1 To 100
+                    For iLoop = 1 To 100
                         Application.DoEvents()
                     Next
 
