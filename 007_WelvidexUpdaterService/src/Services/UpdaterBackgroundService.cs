@@ -342,7 +342,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
     }
 
-#if UBS_DUPLICATE_MEMBER // DeferUpdateAsync: the copy in UpdaterBackgroundService.6.cs is built (it defers for UserSettings.LaterDeferDuration hours); this one stays out of the build
+#if UBS_DUPLICATE_MEMBER // DeferUpdateAsync: the copy in UpdaterBackgroundService.DeferAndManualCheck.cs is built (it defers for UserSettings.LaterDeferDuration hours); this one stays out of the build
     /// <summary>
     /// Defers an update installation to the next application launch.
     /// </summary>
