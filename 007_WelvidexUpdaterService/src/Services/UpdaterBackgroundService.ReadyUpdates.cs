@@ -10,7 +10,7 @@ namespace Welvidex.Updater.Service.Services;
 
 internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterService
 {
-    private async Task PerformServiceDiscoveryScanAsync( string productName )
+    private async Task NotifyUpdateReadyAsync( string productName )
     {
         try
         {
@@ -84,7 +84,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
         }
     }
 
-    private async Task LoadAndApplyManualUpdatePolicyAsync( ManualUpdatePolicyMode mode )
+    private async Task SaveLastKnownPolicyModeAsync( ManualUpdatePolicyMode mode )
     {
         try
         {

@@ -32,7 +32,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
             await _policyTransitionHandler.ApplyPolicyOnStartupAsync(initialPolicy);
         }
 
-        await LoadAndApplyManualUpdatePolicyAsync(initialPolicy);
+        await SaveLastKnownPolicyModeAsync(initialPolicy);
     }
 
 #if UBS_DUPLICATE_MEMBER // OnPolicyChanged: the copy in UpdaterBackgroundService.cs is built (fullest); this one stays out of the build

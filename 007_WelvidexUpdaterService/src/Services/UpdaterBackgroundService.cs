@@ -1025,7 +1025,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         try
         {
-            await PerformServiceDiscoveryScanAsync(productName);
+            await NotifyUpdateReadyAsync(productName);
             _logger.LogInformation("[{ProductName}] Update available notification sent to user", productName);
         }
         catch (Exception ex)
