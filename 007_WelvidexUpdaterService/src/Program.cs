@@ -97,16 +97,16 @@ internal class Program
             }
 
             var pid = Environment.ProcessId;
-            var loadingExe = showManager
+            var restartArguments = showManager
                 ? $"{ShadowCopyLauncher.WaitPidFlag} {pid} {ShadowCopyLauncher.ShowManagerFlag}"
                 : $"{ShadowCopyLauncher.WaitPidFlag} {pid}";
 
-            logger.LogInformation(UpdaterService.RestartingApp, loadingExe);
+            logger.LogInformation(UpdaterService.RestartingApp, restartArguments);
 
             var startInfo = new ProcessStartInfo
                                 {
                                     FileName = exePath,
-                                    Arguments = loadingExe,
+                                    Arguments = restartArguments,
                                     UseShellExecute = false,
                                     CreateNoWindow = true
                                 };

@@ -258,22 +258,22 @@ internal static class ServiceCollectionExtensions
             {
                 var logger = sp.GetRequiredService<ILogger<ManagerHomePageViewModel>>();
                 var translator = sp.GetRequiredService<ITranslator>();
-                var dbContextFactory = sp.GetRequiredService<IProductStorageProvider>();
+                var storageProvider = sp.GetRequiredService<IProductStorageProvider>();
                 var skipPreferenceManager = sp.GetRequiredService<IUpdateSkipPreferenceManager>();
                 var downloadProgressTracker = sp.GetRequiredService<IDownloadProgressTracker>();
                 var userSettingsProvider = sp.GetRequiredService<IUserSettingsProvider>();
-                var cacheRoot = sp.GetRequiredService<IUpdaterService>();
+                var updaterService = sp.GetRequiredService<IUpdaterService>();
                 var policyProvider = sp.GetRequiredService<IManualUpdatePolicyProvider>();
 
                 var managerHomePage = new ManagerHomePage();
                 var viewModel = new ManagerHomePageViewModel(
                     logger,
                     translator,
-                    dbContextFactory,
+                    storageProvider,
                     skipPreferenceManager,
                     downloadProgressTracker,
                     userSettingsProvider,
-                    cacheRoot,
+                    updaterService,
                     policyProvider);
 
                 return new NavigatorWindowBuilder(translator, sp)

@@ -84,8 +84,8 @@ internal class ProductRegistrationService
         {
             _logger.LogInformation("[Service] Registering {Product} version {Version}.", registration.Name, registration.Version);
 
-            var anchorPath = await FileChecksumHelper.ComputeSha256ChecksumAsync(registration.AnchorFilePath);
-            if (string.IsNullOrEmpty(anchorPath))
+            var anchorChecksum = await FileChecksumHelper.ComputeSha256ChecksumAsync(registration.AnchorFilePath);
+            if (string.IsNullOrEmpty(anchorChecksum))
             {
                 _logger.LogError("[Service] Rejecting registration: no anchor checksum could be computed from the anchor file '{Url}'.",
                     registration.AnchorFilePath);
@@ -94,7 +94,7 @@ internal class ProductRegistrationService
                 return new UpdateResult { Success = false, Message = anchorMsg, Status = UpdateStatus.Failed };
             }
 
-            registration.AnchorFileChecksum = anchorPath;
+            registration.AnchorFileChecksum = anchorChecksum;
 
             if (!force)
             {
@@ -208,8 +208,8 @@ internal class ProductRegistrationService
             {
                 if (UrlValidator.IsAllowedSource(existing.AnchorFilePath))
                 {
-                    var currentAnchorPath = await FileChecksumHelper.ComputeSha256ChecksumAsync(existing.AnchorFilePath);
-                    if (CommonUtils.EqualsOrDefault(currentAnchorPath, existing.AnchorFileChecksum))
+                    var currentAnchorChecksum = await FileChecksumHelper.ComputeSha256ChecksumAsync(existing.AnchorFilePath);
+                    if (CommonUtils.EqualsOrDefault(currentAnchorChecksum, existing.AnchorFileChecksum))
                     {
                         _logger.LogInformation("[Service] {Product}: Incoming v{Incoming} is older than registered v{Existing}. Keeping existing registration.",
                             registration.Name, registration.Version, existing.Version);

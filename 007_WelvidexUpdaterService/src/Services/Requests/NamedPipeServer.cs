@@ -128,10 +128,10 @@ internal class NamedPipeServer
             var messageBuffer = new byte[messageLength];
             await pipeServer.ReadExactlyAsync(messageBuffer, 0, messageLength, cts.Token);
 
-            var jsonResponse = "";
+            var jsonRequest = "";
             try
             {
-                jsonResponse = Encoding.UTF8.GetString(messageBuffer);
+                jsonRequest = Encoding.UTF8.GetString(messageBuffer);
             }
 
             catch (Exception ex)
@@ -142,7 +142,7 @@ internal class NamedPipeServer
             }
 
             // Validate JSON structure before deserialization
-            if (!IsValidJsonStructure(jsonResponse))
+            if (!IsValidJsonStructure(jsonRequest))
             {
                 _logger.LogWarning("Invalid JSON structure received");
                 await SendErrorResponse(pipeServer, "Invalid JSON structure", cts.Token);
@@ -150,17 +150,17 @@ internal class NamedPipeServer
             }
 
             // Check for null bytes or control characters that could cause issues
-            if (ContainsDangerousCharacters(jsonResponse))
+            if (ContainsDangerousCharacters(jsonRequest))
             {
                 _logger.LogWarning("Request contains dangerous characters");
                 await SendErrorResponse(pipeServer, "Invalid request format", cts.Token);
                 return;
             }
 
-            _logger.LogInformation("Received request: {Request}", jsonResponse);
+            _logger.LogInformation("Received request: {Request}", jsonRequest);
 
             // Dispatch the request
-            var response = await _requestDispatcher.DispatchAsync(jsonResponse);
+            var response = await _requestDispatcher.DispatchAsync(jsonRequest);
 
             // Send response with cancellation support
             var responseJson = JsonSerializer.Serialize(response, _jsonOptions);
