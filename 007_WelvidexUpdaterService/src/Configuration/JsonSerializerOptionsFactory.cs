@@ -20,7 +20,7 @@ internal static class JsonSerializerOptionsFactory
 
 		options.Converters.Add( new FullVersionJsonConverter() );
 		options.Converters.Add( new PartialVersionJsonConverter() );
-		options.Converters.Add( new DriveVolmlabelJsonConverter() );
+		options.Converters.Add( new DriveInfoJsonConverter() );
 
 		return options;
 	}

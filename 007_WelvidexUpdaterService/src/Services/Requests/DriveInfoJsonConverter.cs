@@ -6,7 +6,7 @@ namespace Welvidex.Updater.Service.Services.Requests;
 /// <summary>
 /// Writes a drive as its name (root path) and reads it back from that name.
 /// </summary>
-internal class DriveVolmlabelJsonConverter : JsonConverter<DriveInfo>
+internal class DriveInfoJsonConverter : JsonConverter<DriveInfo>
 {
     public override DriveInfo Read(ref Utf8JsonReader reader, Type typeToConvert, JsonSerializerOptions options) =>
         new(reader.GetString() ?? throw new JsonException("Expected a drive name"));
