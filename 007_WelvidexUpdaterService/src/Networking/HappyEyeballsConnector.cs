@@ -53,7 +53,7 @@ internal sealed class HappyEyeballsConnector
         // Resolve DNS once; pass result into the race to avoid a second lookup
         var addresses = await ResolveDnsAsync(host, cts.Token).ConfigureAwait(false);
         if (addresses.Length == 0)
-            throw new System.Net.Sockets.SocketException(11001); // WSAHOST_NOT_FOUND
+            throw new System.Net.Sockets.SocketException((int)SocketError.HostNotFound); // WSAHOST_NOT_FOUND
 
         var interleaved = InterleaveAddresses(addresses);
         _logger.LogInformation("[HappyEyeballs] {Host}:{Port}: {Count} addresses ({V6} IPv6, {V4} IPv4)",

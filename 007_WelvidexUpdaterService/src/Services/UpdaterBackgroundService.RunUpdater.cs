@@ -23,7 +23,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, Welvidex.Up
     /// <returns>Task</returns>
     private async Task RunUpdaterAsync(ProductRegistration product, UpdateInfo updateInfo)
     {
-        var operationKey = $"{"install"}_{product.Name}_{product.Version}";
+        var operationKey = $"{OperationKeyPrefix_Install}_{product.Name}_{product.Version}";
 
         try
         {

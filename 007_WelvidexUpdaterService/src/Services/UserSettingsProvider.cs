@@ -38,7 +38,7 @@ internal partial class UserSettingsProvider(
                 _logger.LogInformation(
                     "GtraitechCode prĂ©sent en settings mais ULS non encore notifiĂ© (`{Reported}` â†’ `{Code}`). Notification...",
                     entity.SchemaVersion,
-                    3);
+                    CurrentSchemaVersion);
                 UpdateEntity(entity, settings);
                 await dbContext.SaveChangesAsync();
             }

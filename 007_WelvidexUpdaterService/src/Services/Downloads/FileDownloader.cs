@@ -143,7 +143,7 @@ internal class FileDownloader : IFileDownloader
                     }
 
                     // Check HTTP 416 Range Not Satisfiable — data is corrupted or already complete
-                    if ((int)response.StatusCode == 416)
+                    if (response.StatusCode == System.Net.HttpStatusCode.RequestedRangeNotSatisfiable)
                     {
                         _logger?.LogWarning("HTTP 416! : File is already complete or data is corrupted. Discarding and restarting.");
                         // Not transient, so this leaves the method with the partial data still in

@@ -100,7 +100,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
 
                 switch (exitCode)
                 {
-                    case 0:
+                    case (int)MsiExitCode.Success:
                         return new UpdateResult
                         {
                             Success = true,
@@ -108,7 +108,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                             Status = UpdateStatus.Installed
                         };
 
-                    case 3010:
+                    case (int)MsiExitCode.SuccessRebootRequired:
                         return new UpdateResult
                         {
                             Success = true,
@@ -116,7 +116,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                             Status = UpdateStatus.Installed
                         };
 
-                    case 1602: // ERROR_INSTALL_USEREXIT
+                    case (int)MsiExitCode.UserCancelled: // ERROR_INSTALL_USEREXIT
                         _logger.LogInformation("{InstallerType} installation cancelled by user", installerTypeName);
                         return new UpdateResult
                         {
@@ -125,7 +125,7 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
                             Status = UpdateStatus.Cancelled
                         };
 
-                    case 1603: // ERROR_INSTALL_FAILURE (Fatal Error During Installation)
+                    case (int)MsiExitCode.FatalError: // ERROR_INSTALL_FAILURE (Fatal Error During Installation)
                         _logger.LogWarning("{InstallerType} Fatal Error (1603)", installerTypeName);
 
                         if (!showsUi)
@@ -200,9 +200,9 @@ internal abstract class MsiBasedInstaller : IUpdateInstaller
 
     private bool IsRetryableExitCode(int exitCode) =>
         exitCode is 
-            1618 or // ERROR_INSTALL_ALREADY_RUNNING
-            1619 or 
-            1620;
+            (int)MsiExitCode.AnotherInstallInProgress or // ERROR_INSTALL_ALREADY_RUNNING
+            (int)MsiExitCode.PackageCouldNotBeOpened or 
+            (int)MsiExitCode.PackageInvalid;
 
     protected abstract string GetCommandSwitch();
 
