@@ -38,7 +38,7 @@ internal sealed class HappyEyeballsConnector
         SocketsHttpConnectionContext context,
         CancellationToken cancellationToken)
     {
-        var endpoint = (DnsEndPoint)context.DnsEndPoint;
+        var endpoint = context.DnsEndPoint;
         var host = endpoint.Host;
         var port = endpoint.Port;
 

@@ -576,9 +576,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
     {
         _logger.LogInformation("[{ProductName}] Installing update for version {Version}", productName, version);
 
-        var updateInstaller = _installationManager;
-
-        var updateResult = await updateInstaller.InstallUpdateUnderLockAsync(productName, version, targetVersion);
+        var updateResult = await _installationManager.InstallUpdateUnderLockAsync(productName, version, targetVersion);
         if (updateResult.Status != UpdateStatus.LockNotAcquired)
             await InstallationLock.Instance.ReleaseAsync();
 
