@@ -32,10 +32,8 @@ namespace Welvidex.Updater.ClientApi
                 System.Diagnostics.Debug.WriteLine("Sending request to service.");
                 
                 // Send the request to the service
-                var response = await NamedPipeClient.SendRequestAsync<T>(PipeName, request, 5000)
+                return await NamedPipeClient.SendRequestAsync<T>(PipeName, request, 5000)
                     .ConfigureAwait(false);
-                    
-                return response;
             }
             catch (TimeoutException)
             {
@@ -53,10 +51,8 @@ namespace Welvidex.Updater.ClientApi
                 System.Diagnostics.Debug.WriteLine("Service started, sending the request again.");
                 
                 // Try again after starting the service
-                var response = await NamedPipeClient.SendRequestAsync<T>(PipeName, request, 5000)
+                return await NamedPipeClient.SendRequestAsync<T>(PipeName, request, 5000)
                     .ConfigureAwait(false);
-                    
-                return response;
             }
             catch (Exception ex)
             {
