@@ -32,7 +32,7 @@ namespace Welvidex.Updater.ClientApi
                 System.Diagnostics.Debug.WriteLine("Sending request to service.");
                 
                 // Send the request to the service
-                return await NamedPipeClient.SendRequestAsync<T>(PipeName, request, 5000)
+                return await NamedPipeClient.SendRequestAsync<T>(PipeName, request, Core.Constants.UpdaterConstants.DEFAULT_COMMUNICATION_TIMEOUT)
                     .ConfigureAwait(false);
             }
             catch (TimeoutException)
@@ -51,7 +51,7 @@ namespace Welvidex.Updater.ClientApi
                 System.Diagnostics.Debug.WriteLine("Service started, sending the request again.");
                 
                 // Try again after starting the service
-                return await NamedPipeClient.SendRequestAsync<T>(PipeName, request, 5000)
+                return await NamedPipeClient.SendRequestAsync<T>(PipeName, request, Core.Constants.UpdaterConstants.DEFAULT_COMMUNICATION_TIMEOUT)
                     .ConfigureAwait(false);
             }
             catch (Exception ex)
