@@ -13,8 +13,7 @@ internal static class VersionHelper
 	/// <returns>The full version string, or "0.0.0.0" if the version cannot be determined</returns>
 	public static string GetCallingAssemblyFileVersion()
 	{
-		var assembly = Assembly.GetCallingAssembly();
-		return GetAssemblyFileVersion(assembly);
+		return GetAssemblyFileVersion(Assembly.GetCallingAssembly());
 	}
 
 	/// <summary>
