@@ -107,8 +107,7 @@ internal class CultureToLanguageMapper
                 continue;
             }
 
-            LanguageId languageId = (LanguageId)language.IdLanguage;
-            _cultureToLanguageMap[language.CultureCode] = languageId;
+            _cultureToLanguageMap[language.CultureCode] = (LanguageId)language.IdLanguage;
         }
 
         AddBaseCultureMappings();
