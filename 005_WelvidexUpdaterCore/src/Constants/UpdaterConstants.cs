@@ -145,7 +145,7 @@ namespace Welvidex.Updater.Core.Constants
         /// <summary>
         /// Translation key of the manager window's title
         /// </summary>
-        public const string CultureResolverKey = "interface_window_title";
+        public const string WindowTitleKey = "interface_window_title";
 
         /// <summary>
         /// Registry value name for updater environment used in API endpoints

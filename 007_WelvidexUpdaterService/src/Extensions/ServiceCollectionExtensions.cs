@@ -277,7 +277,7 @@ internal static class ServiceCollectionExtensions
                     policyProvider);
 
                 return new NavigatorWindowBuilder(translator, sp)
-                    .WithTitleKey(UpdaterConstants.CultureResolverKey)
+                    .WithTitleKey(UpdaterConstants.WindowTitleKey)
                     .WithStartPage(managerHomePage, viewModel)
                     .Build();
             };
