@@ -120,8 +120,8 @@ namespace LicenseUtility
             {
                 // Removing " (x86)" maps the 32-bit Common Files folder that a 32-bit process sees
                 // to the 64-bit one.
-                var is64BitPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonProgramFiles).Replace(" (x86)", string.Empty), "Welvidex", "LicenseUtilityX64.exe");
-                if (File.Exists(is64BitPath))
+                var x64Path = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonProgramFiles).Replace(" (x86)", string.Empty), "Welvidex", "LicenseUtilityX64.exe");
+                if (File.Exists(x64Path))
                 {
                     // Only command-line runs wait and share the console, so the 64-bit child's
                     // output and completion happen in the caller's terminal.
@@ -133,7 +133,7 @@ namespace LicenseUtility
 
                     var startInfo = new ProcessStartInfo
                     {
-                        FileName = is64BitPath,
+                        FileName = x64Path,
                         Arguments = string.Join(" ", args.Select(arg => "\"" + arg + "\"")),
                         UseShellExecute = false
                     };
@@ -146,7 +146,7 @@ namespace LicenseUtility
                     // start.
                     return true;
                 }
-                Trace.WriteLine($"Error: {is64BitPath} not found.");
+                Trace.WriteLine($"Error: {x64Path} not found.");
             }
             catch (Exception ex)
             {

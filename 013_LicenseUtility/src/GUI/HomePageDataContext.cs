@@ -208,8 +208,8 @@ namespace LicenseUtility.GUI
     public string StrActivateLicenseOfflineToolTip => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrActivateLicenseOfflineToolTip, "Activate a license without an internet connection.\r\n\r\nUse this option if your computer cannot access the internet.");
     public string StrLicenseManagerToolTip => NavigatorDataContext.Translator.Translate(TranslatableStringIds.StrLicenseManagerToolTip, "Open the License Manager to view, return or troubleshoot existing licenses.");
 
-    public HomePageDataContext(NavigatorDataContext parentWindow, System.Windows.Controls.UserControl parent)
-        : base(parentWindow, parent)
+    public HomePageDataContext(NavigatorDataContext navigatorDataContext, System.Windows.Controls.UserControl parentControl)
+        : base(navigatorDataContext, parentControl)
     {
     }
 
@@ -248,9 +248,9 @@ namespace LicenseUtility.GUI
       if (IsAuthenticated || HasExistingUser)
       {
         // A missing manager counts as a failed sign-out.
-        bool sorted = CryptlexManager?.CleanupExistingAuthentication(ref message) ?? false;
+        bool signedOut = CryptlexManager?.CleanupExistingAuthentication(ref message) ?? false;
 
-        if (sorted)
+        if (signedOut)
         {
           MessageBox.Show(StrSignedOutSuccessfully, StrSignOut, MessageBoxButton.OK, MessageBoxImage.Information);
         }

@@ -147,7 +147,7 @@ namespace LicenseUtility.GUI
                 return true;
             }
 
-            if (licenseData is CloudFloatingLicenseDataCs nativeFloatingLicenseDataCs && !nativeFloatingLicenseDataCs.fetched)
+            if (licenseData is CloudFloatingLicenseDataCs cloudFloatingLicenseDataCs && !cloudFloatingLicenseDataCs.fetched)
             {
                 return true;
             }

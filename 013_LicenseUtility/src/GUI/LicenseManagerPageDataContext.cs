@@ -636,8 +636,8 @@ namespace LicenseUtility.GUI
             // is empty.
             if (item.IsFlex)
             {
-                FlexLicenseUtilityManagerCs serialNumberTool = NavigatorDataContext.GetService<FlexLicenseUtilityManagerCs>();
-                deactivationSuccess = serialNumberTool.DeactivateOnline(item.ActivationKey, ref errorMessage);
+                FlexLicenseUtilityManagerCs flexService = NavigatorDataContext.GetService<FlexLicenseUtilityManagerCs>();
+                deactivationSuccess = flexService.DeactivateOnline(item.ActivationKey, ref errorMessage);
             }
             else if (item.IsCryptlex)
             {

@@ -25,7 +25,7 @@ namespace LicenseUtility.Utils
                 return false;
             }
             // Do not initialize with an already active license
-            bool takeInitialSerialAndKey = false;
+            bool isAlreadyActive = false;
             foreach (var service in services)
             {
                 foreach (var lic in service.GetAllActiveLicenses())
@@ -33,18 +33,18 @@ namespace LicenseUtility.Utils
                     // Both values must match exactly, compared case-sensitively.
                     if (lic.serialNumber == lastSerial && lic.key == lastKey)
                     {
-                        // Despite its name, this flag is true when the stored pair is already
+                        // This flag is true when the stored pair is already
                         // active, which blocks prefilling it.
-                        takeInitialSerialAndKey = true;
+                        isAlreadyActive = true;
                         break;
                     }
                 }
-                if (takeInitialSerialAndKey)
+                if (isAlreadyActive)
                 {
                     break;
                 }
             }
-            if (!takeInitialSerialAndKey)
+            if (!isAlreadyActive)
             {
                 activationKey = lastKey;
                 serialNumber = lastSerial;
