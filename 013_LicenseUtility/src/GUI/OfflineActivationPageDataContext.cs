@@ -392,8 +392,7 @@ namespace LicenseUtility.GUI
         private void ExecuteGenerateCommand(object parameter)
         {
             using var folderBrowserDialog = new FolderBrowserDialog();
-            var folderBrowserDialogResult = folderBrowserDialog.ShowDialog();
-            if (folderBrowserDialogResult != System.Windows.Forms.DialogResult.OK || string.IsNullOrWhiteSpace(folderBrowserDialog.SelectedPath))
+            if (folderBrowserDialog.ShowDialog() != System.Windows.Forms.DialogResult.OK || string.IsNullOrWhiteSpace(folderBrowserDialog.SelectedPath))
                 return;
 
             var folderSelected = folderBrowserDialog.SelectedPath;

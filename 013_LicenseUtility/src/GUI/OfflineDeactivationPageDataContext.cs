@@ -307,8 +307,7 @@ namespace LicenseUtility.GUI
 
             using (var folderBrowserDialog = new FolderBrowserDialog())
             {
-                var folderBrowserDialogResult = folderBrowserDialog.ShowDialog();
-                if (folderBrowserDialogResult != System.Windows.Forms.DialogResult.OK || string.IsNullOrWhiteSpace(folderBrowserDialog.SelectedPath))
+                if (folderBrowserDialog.ShowDialog() != System.Windows.Forms.DialogResult.OK || string.IsNullOrWhiteSpace(folderBrowserDialog.SelectedPath))
                     return;
 
                 var folderSelected = folderBrowserDialog.SelectedPath;
