@@ -99,8 +99,7 @@ namespace resourcesGui.Network
             if (!initiallyHadServers && !hadAnything)
             {
                 // Nothing to do.
-                var exit = true;
-                return exit;
+                return true;
             }
 
             // The first pass registers with a test checkout. On failure the user may rerun without
@@ -112,8 +111,7 @@ namespace resourcesGui.Network
                 if (!shouldForceSave)
                 {
                     // Cancel
-                    var exit = false;
-                    return exit;
+                    return false;
                 }
 
                 // Save anyway.
@@ -122,8 +120,7 @@ namespace resourcesGui.Network
                     // Something funny with it. Didn't succeed.
                     var action = MessageBox.Show(StrServersSaveIncomplete, StrResult, MessageBoxButton.OKCancel, MessageBoxImage.Information);
                     // OK closes the dialog; Cancel keeps it open with the errors shown.
-                    var exit = !(action == MessageBoxResult.Cancel);
-                    return exit;
+                    return !(action == MessageBoxResult.Cancel);
                 }
             }
 

@@ -1769,8 +1769,7 @@ namespace resourcesGui.WelvidexLicenseWizard
                 case "CZ": url = "https://vendor.example/cz/contact/"; break;
                 case "DE": url = "https://vendor.example/de/contact/"; break;
                 case "CA":
-                    CultureInfo ci = CultureInfo.CurrentCulture;
-                    if (ci.Name == "en-CA")
+                    if (CultureInfo.CurrentCulture.Name == "en-CA")
                         url = "https://vendor.example/ca-en/contact/";
                     else
                         url = "https://vendor.example/ca-fr/contact/";
