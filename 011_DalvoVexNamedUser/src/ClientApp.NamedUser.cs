@@ -22,16 +22,16 @@ namespace DalvoVex.NamedUser
     public class NamedAccountSorcerer
     {
         #region Singleton
-        private static NamedAccountSorcerer saruman;
+        private static NamedAccountSorcerer instance;
         public static NamedAccountSorcerer TheOneAndOnly
         {
             get
             {
-                if (saruman == null)
+                if (instance == null)
                 {
-                    saruman = new NamedAccountSorcerer();
+                    instance = new NamedAccountSorcerer();
                 }
-                return saruman;
+                return instance;
             }
         }
 
