@@ -340,11 +340,11 @@ namespace DalvoVex.NamedUser
                     string contentJsonString = JsonUtility.Serialize(response.data);
                     var content = Newtonsoft.Json.Linq.JObject.Parse(contentJsonString);
                     Newtonsoft.Json.Linq.JToken flushIntervalToken = content["flushInterval"];
-                    Newtonsoft.Json.Linq.JToken daysLeftTokenToken = content["daysLeft"];
-                    if (flushIntervalToken != null && daysLeftTokenToken != null)
+                    Newtonsoft.Json.Linq.JToken daysLeftToken = content["daysLeft"];
+                    if (flushIntervalToken != null && daysLeftToken != null)
                     {
                         flushInterval = flushIntervalToken.Value<int>();
-                        daysLeftTillNextFlush = (int)Math.Ceiling(daysLeftTokenToken.Value<double>()); // Use double for days left to allow rounding up to the next day
+                        daysLeftTillNextFlush = (int)Math.Ceiling(daysLeftToken.Value<double>()); // Use double for days left to allow rounding up to the next day
                     }
                 }
                 catch { }
