@@ -1,5 +1,3 @@
-global using ClientApp = Microsoft.Identity.Client.IPublicClientApplication;
-global using B2CAuthenticationResult = Microsoft.Identity.Client.AuthenticationResult;
 using System;
 using System.IO;
 using System.Linq;
@@ -19,15 +17,15 @@ namespace DalvoVex.NamedUser
         // B2C answers this error when the user picks "Forgot your password?" on the sign-in page.
         private const string PasswordResetRequested = "AADB2C90118";
 
-        protected ClientApp clientApp;
+        protected IPublicClientApplication clientApp;
         protected string[] scopes;
         private string resetPasswordAuthority;
 
-        public ClientApp App => clientApp;
+        public IPublicClientApplication App => clientApp;
 
-        protected ClientApp ConfigureAuth(string clientId, string policy)
+        protected IPublicClientApplication ConfigureAuth(string clientId, string policy)
         {
-            ClientApp app = PublicClientApplicationBuilder.Create(clientId)
+            IPublicClientApplication app = PublicClientApplicationBuilder.Create(clientId)
                 .WithB2CAuthority(Authority(policy))
                 .WithRedirectUri(RedirectUri)
                 .Build();
@@ -38,17 +36,17 @@ namespace DalvoVex.NamedUser
             return app;
         }
 
-        protected void SetPolicy(ClientApp app, string resetPasswordPolicy)
+        protected void SetPolicy(IPublicClientApplication app, string resetPasswordPolicy)
         {
             resetPasswordAuthority = Authority(resetPasswordPolicy);
         }
 
-        public async Task<(string umn, string accessToken, B2CAuthenticationResult authResult, DateTimeOffset expiresOn, string error)> AuthenticateAsync()
+        public async Task<(string umn, string accessToken, AuthenticationResult authResult, DateTimeOffset expiresOn, string error)> AuthenticateAsync()
         {
             try
             {
                 IAccount account = (await clientApp.GetAccountsAsync()).FirstOrDefault();
-                B2CAuthenticationResult result;
+                AuthenticationResult result;
                 try
                 {
                     result = await clientApp.AcquireTokenInteractive(scopes).WithAccount(account).WithPrompt(Prompt.SelectAccount).ExecuteAsync();
@@ -70,7 +68,7 @@ namespace DalvoVex.NamedUser
             try
             {
                 IAccount account = (await clientApp.GetAccountsAsync()).FirstOrDefault();
-                B2CAuthenticationResult result = await clientApp.AcquireTokenSilent(scopes, account).ExecuteAsync();
+                AuthenticationResult result = await clientApp.AcquireTokenSilent(scopes, account).ExecuteAsync();
                 return (result.Account?.Username, result.AccessToken, result.ExpiresOn, string.Empty);
             }
             catch (Exception ex)

@@ -1,5 +1,6 @@
 using DalvoVex.GAC;
 using DalvoVex.NamedUser;
+using Microsoft.Identity.Client;
 using Newtonsoft.Json.Linq;
 using System;
 using System.Collections.Generic;
@@ -46,7 +47,7 @@ namespace DalvoVex.NamedUser
             set => umn = value;
         }
 
-        public ClientApp App => advantageAuthenticator?.App;
+        public IPublicClientApplication App => advantageAuthenticator?.App;
 
         private string umn = string.Empty;
 
@@ -104,7 +105,7 @@ namespace DalvoVex.NamedUser
 
 
         #region Authentication
-        public (string UMN, string GAUMN, string SessionUMN, B2CAuthenticationResult AuthResult, DateTimeOffset ExpiresOn, string LastError) Authenticate()
+        public (string UMN, string GAUMN, string SessionUMN, AuthenticationResult AuthResult, DateTimeOffset ExpiresOn, string LastError) Authenticate()
         {
             // Runs the authentication on a separate thread that ends as soon as authentication is completed
             return RunIsolated(() => AuthenticateAsync().GetAwaiter().GetResult());
@@ -143,7 +144,7 @@ namespace DalvoVex.NamedUser
             return result;
         }
 
-        private async Task<(string UMN, string GAUMN, string SessionUMN, B2CAuthenticationResult AuthResult, DateTimeOffset ExpiresOn, string LastError)> AuthenticateAsync()
+        private async Task<(string UMN, string GAUMN, string SessionUMN, AuthenticationResult AuthResult, DateTimeOffset ExpiresOn, string LastError)> AuthenticateAsync()
         {
             var (umn, accessToken, authResult, expiresOn, advantageError) = await advantageAuthenticator?.AuthenticateAsync();
 
