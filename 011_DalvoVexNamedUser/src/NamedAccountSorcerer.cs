@@ -78,8 +78,7 @@ namespace DalvoVex.NamedUser
             Process currentProcess = Process.GetCurrentProcess();
             if (currentProcess != null)
             {
-                int id = currentProcess.Id;
-                this.processId = id.ToString("G");
+                this.processId = currentProcess.Id.ToString("G");
             }
             else
             {
@@ -118,8 +117,7 @@ namespace DalvoVex.NamedUser
 
         public bool ClearAuthentication()
         {
-            Task<bool> task = Task.Run(() => ClearAuthenticationAsync());
-            return task.GetAwaiter().GetResult();
+            return Task.Run(() => ClearAuthenticationAsync()).GetAwaiter().GetResult();
         }
 
         // Runs a function on a separate thread and waits for it to finish
@@ -338,8 +336,7 @@ namespace DalvoVex.NamedUser
                 // We cannot flush right now, try to get the days from response
                 try
                 {
-                    string contentJsonString = JsonUtility.Serialize(response.data);
-                    var content = Newtonsoft.Json.Linq.JObject.Parse(contentJsonString);
+                    var content = Newtonsoft.Json.Linq.JObject.Parse(JsonUtility.Serialize(response.data));
                     Newtonsoft.Json.Linq.JToken flushIntervalToken = content["flushInterval"];
                     Newtonsoft.Json.Linq.JToken daysLeftToken = content["daysLeft"];
                     if (flushIntervalToken != null && daysLeftToken != null)
@@ -499,8 +496,7 @@ namespace DalvoVex.NamedUser
 
         private string FilterByUmnAndKey(string activationKey)
         {
-            string query = $"?umn={Uri.EscapeDataString(umn)}&activationKey={Uri.EscapeDataString(activationKey)}";
-            return query;
+            return $"?umn={Uri.EscapeDataString(umn)}&activationKey={Uri.EscapeDataString(activationKey)}";
         }
 
         /// <summary>
@@ -585,9 +581,7 @@ namespace DalvoVex.NamedUser
                 commonFilesPath = commonFilesPath.Replace(" (x86)", string.Empty);
             }
 
-            string watcherPath = Path.Combine(commonFilesPath, "Welvidex\\Licensing_Client\\" + watcherName, watcherName + ".exe");
-
-            return watcherPath;
+            return Path.Combine(commonFilesPath, "Welvidex\\Licensing_Client\\" + watcherName, watcherName + ".exe");
         }
 
         private static bool IsWatcherRunning()
