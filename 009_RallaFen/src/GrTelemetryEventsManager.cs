@@ -1075,7 +1075,7 @@ namespace RallaFen
                 using (var reader = new System.IO.BinaryReader(fs))
                 {
                     // Verify header
-                    if (fs.Length < 5)
+                    if (fs.Length < PersistenceHeaderSize)
                     {
                         DeletePersistedFile();
                         return null;
@@ -1113,7 +1113,7 @@ namespace RallaFen
                         // Each record needs at least a 4-byte length and a 4-byte CRC. Fewer
                         // trailing bytes means a partly written record, and the whole file is
                         // discarded.
-                        if (remaining < 8) // 4 bytes for length + 4 bytes for CRC minimum
+                        if (remaining < RecordOverheadSize) // 4 bytes for length + 4 bytes for CRC minimum
                         {
                             Trace.WriteLine("[Telemetry] Corrupted persistence file (truncated record header). Deleting.");
                             fs.Close();
