@@ -497,12 +497,11 @@ namespace RallaFen
                 nameVal = nameVal.Substring(0, MaxEventNameLength);
             }
 
-            GrTelemetryEvent? telemetryEventData = new GrTelemetryEvent()
+            return new GrTelemetryEvent()
             {
                 Name = nameVal,
                 Params = parameters
             };
-            return telemetryEventData;
         }
 
         private GrTelemetryEvents? ConvertToGrTelemetryEvents(ITelemetryEvent telemetryEvent)
@@ -511,13 +510,12 @@ namespace RallaFen
             if (telemetryEventData == null)
                 return null;
 
-            GrTelemetryEvents? telemetryEvents = new GrTelemetryEvents()
+            return new GrTelemetryEvents()
             {
                 Client_Id = umn,
                 User_Id = userId,
                 Events = new[] { telemetryEventData }
             };
-            return telemetryEvents;
         }
 
         private GrTelemetryEvents? ConvertBatchToGrTelemetryEvents(List<ITelemetryEvent> telemetryEvents)
@@ -537,13 +535,12 @@ namespace RallaFen
             if (events.Count == 0)
                 return null;
 
-            GrTelemetryEvents? grTelemetryEvents = new GrTelemetryEvents()
+            return new GrTelemetryEvents()
             {
                 Client_Id = umn,
                 User_Id = userId,
                 Events = events.ToArray()
             };
-            return grTelemetryEvents;
         }
 
         /// <summary>
@@ -681,15 +678,13 @@ namespace RallaFen
         public async Task<HttpResponseMessage> SendBatch(List<ITelemetryEvent> telemetryEvents)
         {
             GrTelemetryEvents? grTelemetryEvents = ConvertBatchToGrTelemetryEvents(telemetryEvents);
-            var response = await SendTelemetryData(grTelemetryEvents!);
-            return response;
+            return await SendTelemetryData(grTelemetryEvents!);
         }
 
         public async Task<HttpResponseMessage> Send(ITelemetryEvent telemetryEvent)
         {
             GrTelemetryEvents? grTelemetryEvents = ConvertToGrTelemetryEvents(telemetryEvent);
-            var response = await SendTelemetryData(grTelemetryEvents!);
-            return response;
+            return await SendTelemetryData(grTelemetryEvents!);
         }
 
         /// <summary>
@@ -1004,8 +999,7 @@ namespace RallaFen
                 if (records == null)
                     return true;
 
-                const long headerSize = PersistenceHeaderSize;
-                long runningSize = headerSize;
+                long runningSize = PersistenceHeaderSize;
                 int keepFromIndex = records.Count;
 
                 // Walks from the newest record backwards and keeps as many as fit in the cleanup
@@ -1426,8 +1420,7 @@ namespace RallaFen
         {
             try
             {
-                string systemDir = Environment.SystemDirectory;
-                string kernelPath = systemDir + "\\kernel32.dll";
+                string kernelPath = Environment.SystemDirectory + "\\kernel32.dll";
 
                 FileVersionInfo version = FileVersionInfo.GetVersionInfo(kernelPath);
                 if (version != null)
