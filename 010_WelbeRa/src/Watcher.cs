@@ -62,13 +62,11 @@ public class Watcher
         var namedUserClient = NamedUserServiceClient.Client;
         namedUserClient.Init(this);
 
-        string assemblyPath = AssemblyPath;
-
         var newProcess = new Process();
         newProcess.StartInfo = new ProcessStartInfo
         {
             Arguments = Constants.ArgumentIsSubprocess,
-            FileName = assemblyPath,
+            FileName = AssemblyPath,
             RedirectStandardOutput = true,
             UseShellExecute = false,
             CreateNoWindow = true
@@ -92,8 +90,7 @@ public class Watcher
         }
 
         // Repopulate the set of Welvidex processes related to the NamedUserUri
-        var runningIds = FindAllWelvidexProcessIds();
-        foreach (var processId in runningIds)
+        foreach (var processId in FindAllWelvidexProcessIds())
             AddNamedUserProcessId(processId);
 
         return result;
