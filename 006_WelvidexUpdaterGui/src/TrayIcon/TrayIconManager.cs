@@ -81,11 +81,11 @@ internal class TrayIconManager(
                 if (e.Button == MouseButtons.Right)
                 {
                     int cmd = _contextMenu.Show(System.Windows.Forms.Control.MousePosition.X, System.Windows.Forms.Control.MousePosition.Y, _canExit());
-                    if (cmd == 1)
+                    if (cmd == TrayContextMenu.CmdOpenManager)
                     {
                         ShowManagerWindow();
                     }
-                    else if (cmd == 2)
+                    else if (cmd == TrayContextMenu.CmdExit)
                     {
                         _requestExit();
                     }
