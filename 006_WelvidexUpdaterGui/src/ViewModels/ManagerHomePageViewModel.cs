@@ -570,17 +570,17 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
             foreach (var download in activeDownloads)
             {
                 var matchingProduct = products.FirstOrDefault(p => p.Name == download.ProductName);
-                var componentName = (matchingProduct is not null && !string.IsNullOrEmpty(matchingProduct.DisplayName)) ? matchingProduct.DisplayName : download.ProductName;
-                bool isApprovalPending = !await _skipPreferenceManager.ShouldSkipUpdateAsync(download.ProductName, download.CurrentVersion, download.TargetVersion).ConfigureAwait(true);
+                var displayName = (matchingProduct is not null && !string.IsNullOrEmpty(matchingProduct.DisplayName)) ? matchingProduct.DisplayName : download.ProductName;
+                bool isNotSkipped = !await _skipPreferenceManager.ShouldSkipUpdateAsync(download.ProductName, download.CurrentVersion, download.TargetVersion).ConfigureAwait(true);
                 var isApprovalRequestPending = !_isViewOnlyMode && download.State == DownloadState.AvailableUpdate;
                 int? downloadProgressPercent = null;
-                bool downloadVisibilityProgressBar = false;
+                bool isIndeterminate = false;
 
                 Brush? progressBarForegroundBrush = null;
                 switch (download.State)
                 {
                     case DownloadState.Pending:
-                        downloadVisibilityProgressBar = true;
+                        isIndeterminate = true;
                         progressBarForegroundBrush = UiColors.PendingColor;
                         break;
                     case DownloadState.Downloading:
@@ -592,7 +592,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                         progressBarForegroundBrush = UiColors.DownloadingColor;
                         break;
                     case DownloadState.Installing:
-                        downloadVisibilityProgressBar = true;
+                        isIndeterminate = true;
                         progressBarForegroundBrush = UiColors.InstallingColor;
                         break;
                     case DownloadState.Installed:
@@ -608,7 +608,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                 var displayItem = new DownloadStateDisplay
                 {
                     ProductName = download.ProductName,
-                    DisplayName = componentName,
+                    DisplayName = displayName,
                     CurrentVersion = download.CurrentVersion,
                     TargetVersion = download.TargetVersion,
                     State = download.State,
@@ -616,12 +616,12 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
                     ProgressText = FormatProgress(download.State, download.ProductName, download.CurrentVersion),
                     ErrorMessage = download.ErrorMessage ?? string.Empty,
                     ShowInstallButton = isApprovalRequestPending,
-                    IsEnabled = isApprovalPending,
+                    IsEnabled = isNotSkipped,
                     HasDeferredUpdate = !isTopPendingDownload,
                 };
                 displayItem.IsComponent = matchingProduct is not null ? matchingProduct.IsComponent : false;
                 displayItem.ProgressPercentage = downloadProgressPercent;
-                displayItem.IsIndeterminate = downloadVisibilityProgressBar;
+                displayItem.IsIndeterminate = isIndeterminate;
                 displayItem.ProgressBarColor = progressBarForegroundBrush;
                 displayItem.ReleaseDate = download.ReleaseDate;
                 displayItem.ReleaseDateFormatted = FormatReleaseDate(download.ReleaseDate);
