@@ -184,8 +184,7 @@ internal class TrayIconManager(
 
             // NotifyIcon.Text has a 128-character limit for tooltips.
             // If the formatted text exceeds it, truncate with ellipsis.
-            string finalText = fullText.Length > 128 ? string.Concat(fullText.AsSpan(0, 125), "...") : fullText;
-            _notifyIcon.Text = finalText;
+            _notifyIcon.Text = fullText.Length > 128 ? string.Concat(fullText.AsSpan(0, 125), "...") : fullText;
         });
     }
 

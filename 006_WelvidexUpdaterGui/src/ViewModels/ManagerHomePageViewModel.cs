@@ -723,8 +723,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
         // Single pending task with progress tracking
         if (pending.ProgressPercentage.HasValue)
         {
-            double value = pending.ProgressPercentage.Value / 100.0;
-            NavigationService.SetTaskbarProgress(TaskbarItemProgressState.Normal, value);
+            NavigationService.SetTaskbarProgress(TaskbarItemProgressState.Normal, pending.ProgressPercentage.Value / 100.0);
         }
     }
 
