@@ -45,6 +45,7 @@ internal class TrayIconManager(
     private TrayIconStatus _currentStatus = TrayIconStatus.Idle;
     // Native context menu
     private TrayContextMenu? _contextMenu;
+    private EventHandler? _balloonTipClickedHandler;
 
     private ITranslator StringTranslatorCs { get; } = translator;
 
@@ -182,9 +183,9 @@ internal class TrayIconManager(
                 fullText = string.Concat(productConst, " - ", tooltip);
             }
 
-            // NotifyIcon.Text has a 128-character limit for tooltips.
+            // NotifyIcon.Text has a 127-character limit for tooltips.
             // If the formatted text exceeds it, truncate with ellipsis.
-            _notifyIcon.Text = fullText.Length > 128 ? string.Concat(fullText.AsSpan(0, 125), "...") : fullText;
+            _notifyIcon.Text = fullText.Length > 127 ? string.Concat(fullText.AsSpan(0, 124), "...") : fullText;
         });
     }
 
@@ -290,8 +291,8 @@ internal class TrayIconManager(
 
                 string finalText = string.Join(", ", tooltipParts);
 
-                _notifyIcon.Text = finalText.Length > 128
-                    ? string.Concat(finalText.AsSpan(0, 125), "...")
+                _notifyIcon.Text = finalText.Length > 127
+                    ? string.Concat(finalText.AsSpan(0, 124), "...")
                     : finalText;
             }
         });
@@ -331,7 +332,7 @@ internal class TrayIconManager(
         {
             if (_notifyIcon != null)
             {
-                _notifyIcon.BalloonTipClicked -= OnBalloonTipClicked;
+                _notifyIcon.BalloonTipClicked -= _balloonTipClickedHandler;
                 
                 if (onClicked != null)
                 {
@@ -350,6 +351,7 @@ internal class TrayIconManager(
                         }
                     };
                     _notifyIcon.BalloonTipClicked += handler;
+                    _balloonTipClickedHandler = handler;
                 }
 
                 _notifyIcon.BalloonTipTitle = title;

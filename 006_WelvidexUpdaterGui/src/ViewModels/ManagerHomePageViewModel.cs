@@ -921,7 +921,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
 
     private string GetSucceededTooltip(DateTimeOffset lastChecked)
     {
-        string timeText = lastChecked.ToLocalTime().ToString("en-us");
+        string timeText = lastChecked.ToLocalTime().ToString(System.Globalization.CultureInfo.GetCultureInfo("en-us"));
         if (lastChecked == default || lastChecked == DateTimeOffset.MinValue)
             timeText = GetNeverString();
         var prefix = string.Empty;
@@ -933,7 +933,7 @@ internal class ManagerHomePageViewModel : NavigatorPageViewModel
     {
         if (lastFailed == default || lastFailed == DateTimeOffset.MinValue)
             return string.Empty;
-        string timeText = lastFailed.ToLocalTime().ToString("en-us");
+        string timeText = lastFailed.ToLocalTime().ToString(System.Globalization.CultureInfo.GetCultureInfo("en-us"));
         var prefix = string.Empty;
         StringTranslatorCs.Translate("interface_lastCheckedFailedPrefix", "interface", 100, out prefix);
         return string.Format(prefix, timeText);
