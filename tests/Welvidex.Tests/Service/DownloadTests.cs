@@ -88,15 +88,33 @@ public class DownloadTests(DownloadServerFixture server) : IClassFixture<Downloa
         public HttpClient CreateClient(string name) => new();
     }
 
-    [Fact]
-    public async Task AnInterruptedDownloadResumesFromWhatIsOnDisk()
+    /// <summary>Answers 503 once, to the first request that <paramref name="busy"/> picks.</summary>
+    private sealed class BusyOnce(Func<HttpRequestMessage, bool> busy) : DelegatingHandler(new HttpClientHandler())
+    {
+        private bool _answered;
+
+        protected override Task<HttpResponseMessage> SendAsync(HttpRequestMessage request, CancellationToken cancellationToken)
+        {
+            if (_answered || !busy(request))
+                return base.SendAsync(request, cancellationToken);
+            _answered = true;
+            return Task.FromResult(new HttpResponseMessage(System.Net.HttpStatusCode.ServiceUnavailable));
+        }
+    }
+
+    [Theory]
+    [InlineData("none")]
+    [InlineData("first")]
+    [InlineData("ranged")]
+    public async Task AnInterruptedDownloadResumesFromWhatIsOnDisk(string busyRequest)
     {
         using var file = new MemoryStream();
         file.Write(server.Package, 0, 100_000);
         var reported = new List<long>();
+        var client = new HttpClient(new BusyOnce(r => busyRequest == "first" || busyRequest == "ranged" && r.Headers.Range != null));
 
-        await new FileDownloader(new HttpClient()).DownloadWithResumeAsync(server.PackageUrl, file, server.Package.Length,
-            () => null, TimeSpan.FromSeconds(10), new SynchronousProgress(p => reported.Add(p.bytes)));
+        await new FileDownloader(client, retryBaseDelay: TimeSpan.FromMilliseconds(10)).DownloadWithResumeAsync(server.PackageUrl, file,
+            server.Package.Length, () => null, TimeSpan.FromSeconds(10), new SynchronousProgress(p => reported.Add(p.bytes)));
 
         Assert.Equal(server.Package, file.ToArray());
         Assert.True(reported[0] > 100_000);

@@ -93,8 +93,6 @@ internal class FileDownloader : IFileDownloader
 
             using (response)
             {
-                response.EnsureSuccessStatusCode();
-
                 // Check Accept-Ranges header — does the server support resume?
                 var supportsResume = response.Headers.AcceptRanges.Contains("bytes", StringComparer.OrdinalIgnoreCase);
                 // Resume is still attempted; the status and range checks below decide whether the
@@ -107,6 +105,8 @@ internal class FileDownloader : IFileDownloader
 
                 try
                 {
+                    response.EnsureSuccessStatusCode();
+
                     // Reset consecutive failures when we made significant progress
                     if (destinationStream.Length - bytesAtLastSuccessfulConnection >= RetryResetThreshold)
                     {
@@ -133,13 +133,10 @@ internal class FileDownloader : IFileDownloader
                         using var resumeLinkedCts = CancellationTokenSource.CreateLinkedTokenSource(
                             cancellationToken, resumeConnectCts.Token);
 
-                        // SendAsync without a completion option buffers the whole body before
-                        // returning, so the read timeout in StreamContentAsync only guards the
-                        // buffered copy, not the network transfer.
                         response = await _httpClient.SendAsync(new HttpRequestMessage(HttpMethod.Get, url)
                         {
                             Headers = { Range = rangeRequest }
-                        }, resumeLinkedCts.Token);
+                        }, HttpCompletionOption.ResponseHeadersRead, resumeLinkedCts.Token);
                     }
 
                     // Check HTTP 416 Range Not Satisfiable — data is corrupted or already complete
@@ -200,6 +197,8 @@ internal class FileDownloader : IFileDownloader
                         && response.StatusCode != System.Net.HttpStatusCode.PartialContent
                         && response.StatusCode != System.Net.HttpStatusCode.OK)
                     {
+                        var statusError = new HttpRequestException(response.ReasonPhrase, null, response.StatusCode);
+                        if (IsTransientError(statusError, cancellationToken)) throw statusError;
                         _logger?.LogWarning("Server did not return an expected status code (got {Status}). Discarding local file and restarting.", response.StatusCode);
                         destinationStream.SetLength(0);
                         progress?.Report((0L, totalBytes, 0));

@@ -174,7 +174,7 @@ internal class UpdateDownloadManager : IUpdateDownloadManager
             var downloadTimeout = CalculateDownloadTimeout(totalBytes);
             _logger.LogInformation(EmbeddedStringDecoder.DecodeString("", 62855), downloadTimeout);
             using var downloadTimeoutCts = new CancellationTokenSource(TimeSpan.FromSeconds(downloadTimeout));
-            using var downloadCombinedToken = CancellationTokenSource.CreateLinkedTokenSource(combinedToken.Token, downloadTimeoutCts.Token);
+            using var downloadCombinedToken = CancellationTokenSource.CreateLinkedTokenSource(linkedCts.Token, downloadTimeoutCts.Token);
 
             // A file already holding every byte has nothing left to fetch (the server would answer 416): it goes
             // straight to the checksum check.
