@@ -91,6 +91,11 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
         Assert.True(Parse(Register("Upgraded", """{"major":1,"minor":1,"patch":0,"build":2}""", anchor)).GetProperty("success").GetBoolean());
 
         Assert.Equal([("Upgraded", "1.1.0.2")], service.Products().Where(p => p.Name == "Upgraded"));
+
+        // The newer version was uninstalled and the older one installed again at the same anchor path.
+        File.WriteAllText(anchor, "old build again");
+        Assert.True(Parse(Register("Upgraded", """{"major":1,"minor":0,"patch":0,"build":1}""", anchor)).GetProperty("success").GetBoolean());
+        Assert.Equal([("Upgraded", "1.0.0.1")], service.Products().Where(p => p.Name == "Upgraded"));
     }
 
     [Fact]
@@ -124,6 +129,15 @@ public class ServiceJobsTests(ServiceFixture service) : IClassFixture<ServiceFix
     public void UnregisteringAnUnknownProductFails()
     {
         Assert.Equal(2, service.RunCli("unregister", "--name", "NeverRegistered", "--version", "1.0.0"));
+    }
+
+    [Fact]
+    public void AStringEndingInAnEscapedBackslashIsNotTakenForBadFraming()
+    {
+        var anchor = Anchor("Slashed");
+        var answer = Parse(service.Send($$"""{"requestType":"register-product","clientVersion":{{ClientVersion}},"productInfo":{"name":"Slashed","version":{"major":1,"minor":0,"patch":0,"build":1},"anchorFilePath":{{JsonSerializer.Serialize(anchor)}},"anchorPath":"C:\\Tools\\"},"force":false}"""));
+
+        Assert.True(answer.GetProperty("success").GetBoolean());
     }
 
     [Theory]

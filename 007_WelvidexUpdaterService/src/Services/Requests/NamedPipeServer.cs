@@ -225,7 +225,7 @@ internal class NamedPipeServer
                     return false; // More closing than opening braces
             }
 
-            previous = c;
+            previous = previous == '\\' && c == '\\' ? '\0' : c; // an escaped backslash escapes nothing
         }
 
         return braceCount == 0; // All braces should be balanced
