@@ -1,3 +1,4 @@
+using System.Collections.Concurrent;
 using Welvidex.Updater.Translations.Data;
 
 namespace Welvidex.Updater.Translations;
@@ -11,7 +12,7 @@ internal class MultiLanguageEfTranslator : ITranslator
 {
     private readonly Func<TranslationDbContext> _dbContextFactory;
     private readonly CultureToLanguageMapper _cultureMapper;
-    private readonly Dictionary<LanguageId, ITranslator> _translatorsByLanguage;
+    private readonly ConcurrentDictionary<LanguageId, ITranslator> _translatorsByLanguage;
     private readonly object _cacheLock = new();
 
     public MultiLanguageEfTranslator(Func<TranslationDbContext> dbContextFactory,
@@ -19,7 +20,7 @@ internal class MultiLanguageEfTranslator : ITranslator
     {
         _dbContextFactory = dbContextFactory;
         _cultureMapper = cultureMapper;
-        _translatorsByLanguage = [];
+        _translatorsByLanguage = new();
     }
 
     public void StaticTranslateString(string defaultTranslation, ref string translatedString)

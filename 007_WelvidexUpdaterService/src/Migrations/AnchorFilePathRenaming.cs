@@ -46,7 +46,7 @@ namespace Welvidex.Updater.Service.Migrations
         {
 #pragma warning disable 612, 618
             modelBuilder
-                .HasAnnotation("Relational:MaxIdentifierLength", "64");
+                .HasAnnotation("Relational:MaxIdentifierLength", 64);
 
             modelBuilder.Entity("Welvidex.Updater.Service.Entities.AppTypeEntity", b =>
                 {

@@ -96,8 +96,8 @@ internal class ManualUpdatePolicyProvider : IManualUpdatePolicyProvider
         var localMachineValue = ReadRegistryValue(Microsoft.Win32.Registry.LocalMachine);
         var currentUserValue = ReadRegistryValue(Microsoft.Win32.Registry.CurrentUser);
         var effectiveValue = Math.Min(
-            localMachineValue.GetValueOrDefault(),
-            currentUserValue.GetValueOrDefault());
+            localMachineValue ?? currentUserValue.GetValueOrDefault(),
+            currentUserValue ?? localMachineValue.GetValueOrDefault());
         return effectiveValue switch
         {
             0 => ManualUpdatePolicyMode.ViewOnly,

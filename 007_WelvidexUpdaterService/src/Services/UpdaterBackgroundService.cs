@@ -1321,10 +1321,10 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     // Check install operations against pending downloads
                     else if (kvp.Key.StartsWith($"{OperationKeyPrefix_Install}_"))
                     {
-                        var productName = kvp.Key.Replace($"{OperationKeyPrefix_Install}_", "");
+                        var productName = kvp.Value.ProductName;
                         
-                        // Synchronous check for any pending download indicator
-                        var hasPending = _downloadStateManager.AllDownloads.Any(d => 
+                        // Synchronous check for a running installation or any pending download indicator
+                        var hasPending = InstallationLock.Instance.Holder == productName || _downloadStateManager.AllDownloads.Any(d => 
                             d.IsActive && d.Progress.ProductName == productName && 
                             d.Progress.Status == DownloadOperationStatus.InProgress);
                         

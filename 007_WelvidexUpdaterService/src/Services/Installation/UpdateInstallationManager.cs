@@ -198,6 +198,7 @@ internal class UpdateInstallationManager
 		catch (OperationCanceledException)
 		{
 			_logger.LogInformation("Update installation was cancelled for {ProductName}", productName);
+			await _downloadStateManager.UpdateDownloadStateAsync(productName, currentVersion, Core.Enums.DownloadState.Verified);
 
 			var cancelErrorMessage = StringTranslatorCs.Translate("Installation was cancelled");
 
