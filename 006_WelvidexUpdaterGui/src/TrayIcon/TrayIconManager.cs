@@ -311,6 +311,7 @@ internal class TrayIconManager(
         {
             if (_notifyIcon != null)
             {
+                _notifyIcon.BalloonTipClicked -= _balloonTipClickedHandler;
                 _notifyIcon.BalloonTipTitle = title;
                 _notifyIcon.BalloonTipText = message;
                 _notifyIcon.ShowBalloonTip(5000);

@@ -1309,7 +1309,7 @@ internal partial class UpdaterBackgroundService : BackgroundService, IUpdaterSer
                     // Check download operations against active downloads
                     if (kvp.Key.StartsWith($"{OperationKeyPrefix_Download}_"))
                     {
-                        var productName = kvp.Key.Replace($"{OperationKeyPrefix_Download}_", "");
+                        var productName = kvp.Value.ProductName;
                         var isActive = _downloadStateManager.IsDownloadActive(productName);
                         
                         if (!isActive)
